@@ -1,0 +1,645 @@
+Imports System.ComponentModel
+Imports WidgetControl
+Imports WidgetControl.WidgetSharedLibrary
+Imports WidgetControl.WidgetManagement
+
+Public Class DFile
+    Implements ICustomTypeDescriptor
+    Implements WidgetControl.IDialog
+    Implements WidgetControl.IDialogAttributes
+    'Label Anchor
+    Private m_LabelAnchor As Point
+    Private m_fWidgAnchor As Point
+    ''' <summary>
+    ''' The property names exposed through GetProperties. Members not listed here, such as
+    ''' Background, FONTS and PromptString, are filtered out.
+    ''' </summary>
+    Private VisibleProperties() As String = _
+        {"Maximizable", "Minimizable", "Movable", "Resizable", _
+         "SystemMenu", "SystemMenuCount", "SystemMenuEvent", "Title", _
+         "DefaultButton", "DialogButtons", "Closeable", "Directory", _
+         "Pattern", "Pen", "Selection", "Location", "Size"}
+    Private m_hFont As IntPtr
+    Dim m_selection As String = String.Empty
+
+    Public Sub New()
+        ' This call is required by the Windows Form Designer.
+        InitializeComponent()
+        ' The designer positions are kept as anchors, which both layout routines restore before
+        ' they measure.
+        m_LabelAnchor = m_Label.Location
+        m_fWidgAnchor = m_fileWidget.Location
+    End Sub
+
+    Private Sub DFile_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    End Sub
+
+    Private Sub CenterPrompt()
+        Dim wf As Rectangle = ImmediateParentForm.ClientRectangle
+        Dim ImageBoxBounds As Rectangle = m_ImageBox.Bounds
+        Dim LabelBounds As Rectangle = m_Label.Bounds
+        Dim ValueBounds = Me.Bounds
+        Dim FormPoint As Integer = CInt(wf.Size.Width / 2)
+        Dim ValuePoint As Integer = CInt(ValueBounds.Size.Width / 2)
+        Dim LabPoint As Integer = CInt(LabelBounds.Size.Width / 2)
+        ' The label X is half the control width minus half the label width, plus half the
+        ' client-area slack. CInt rounds halves to even, so 477 / 2 gives 238.
+        Dim interval As Integer = ValuePoint - LabPoint
+        Dim BorderSize As Integer = CInt((wf.Width - ValueBounds.Width) / 2)
+        Dim s As Integer = interval + BorderSize
+        Dim CurRight = LabelBounds.Y
+        ' A centred X to the left of the current X is applied only when the label starts below the
+        ' icon, so a centred label never moves left over the icon.
+        If (s > LabelBounds.X Or CurRight > ImageBoxBounds.Bottom) Then
+            m_Label.Location = New Point(s, LabelBounds.Y)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Centres the widget the same way and puts its top at the label bottom. It must run after the
+    ''' label has its final position.
+    ''' </summary>
+    Private Sub CenterWidget()
+        Dim wf As Rectangle = ImmediateParentForm.ClientRectangle
+        Dim ValueBounds = Me.Bounds
+        Dim LabelBounds = m_Label.Bounds
+        Dim fBounds = m_fileWidget.Bounds
+        Dim FormPoint As Integer = CInt(wf.Size.Width / 2)
+        Dim ValuePoint As Integer = CInt(ValueBounds.Size.Width / 2)
+        Dim fPoint As Integer = CInt(fBounds.Size.Width / 2)
+        Dim interval As Integer = ValuePoint - fPoint
+        Dim BorderSize As Integer = CInt((wf.Width - ValueBounds.Width) / 2)
+        Dim s As Integer = interval + BorderSize
+        Dim t As Integer = LabelBounds.Bottom
+        m_fileWidget.Location = New Point(s, t)
+    End Sub
+
+    Private Sub LeftJustPrompt()
+        m_Label.Location = New Point(m_LabelAnchor.X, m_Label.Location.Y)
+    End Sub
+
+    ''' <summary>
+    ''' Grows the form to fit the label and the file widget, then stacks them centred. Both children
+    ''' are first put back at their designer anchors, so repeated calls start from the same layout.
+    ''' </summary>
+    Private Sub AutoSizeAdjust()
+        'We need to restore the anchors to their pre-fixed sizes so that we can expand them
+        m_Label.Location = m_LabelAnchor
+        m_fileWidget.Location = m_fWidgAnchor
+        Dim wf = ImmediateParentForm.Bounds
+        Dim cs = Me.Bounds
+        Dim ip = m_ImageBox.Bounds
+        Dim LabelBounds = m_Label.Bounds
+        Dim v = m_fileWidget.Bounds
+        Dim h As Integer = Math.Max(v.Width, LabelBounds.Width)
+        Dim nuw As Integer = wf.Width - cs.Width
+        Dim nuh As Integer = wf.Height - ImmediateParentForm.ClientRectangle.Height
+
+        Dim l As Integer
+        Dim r As Integer = 0
+        Dim b As Integer = 0
+        r += LabelBounds.Y
+        r += LabelBounds.Height
+        r += v.Height
+        r += 10
+        Dim announce As Integer
+        ' When the widget starts less than 4 px below the icon, twice that overlap is added to the
+        ' height asked for. With the designer layout the icon ends at 50 and the widget starts at
+        ' 38, so 16 is added twice: 12 + 23 + 331 + 10 + 32 = 408.
+        If (v.Top < ip.Bottom + 4) Then
+            announce = ip.Bottom - v.Top + 4
+            r += (announce * 2)
+        End If
+        b += Math.Max(LabelBounds.Width, v.Width)
+        b += (nuw * 2)
+        ' Both values are the differences from the current size, not new sizes. The width adds the
+        ' form-minus-control frame on each side.
+        l = r - cs.Height
+        Dim frms As Integer = b - wf.Width
+        ImmediateParentForm.AutoSizeInflate(frms, l)
+        ' The bounds are read again because the inflate call changes both the form and this
+        ' control.
+        wf = ImmediateParentForm.Bounds
+        cs = Me.Bounds
+        Dim trt As Integer = LabelBounds.Height + v.Height
+        Dim ctlHeight As Integer = cs.Height
+        ' This centres the label and widget block vertically. For example, a control height of 400
+        ' with a 354 px block gives a top of 200 - 177 = 23.
+        Dim upon As Integer = CInt((ctlHeight / 2) - (trt / 2))
+        m_Label.Location = New Point(LabelBounds.X, upon)
+        LabelBounds = m_Label.Bounds
+        m_fileWidget.Location = New Point(v.X, LabelBounds.Bottom)
+        v = m_fileWidget.Bounds
+        If (Justification = DialogJustification.Center) Then
+            CenterPrompt()
+        Else
+            LeftJustPrompt()
+        End If
+        CenterWidget()
+
+    End Sub
+
+    ''' <summary>
+    ''' Keeps the form size and fits the file widget into this control: 20 px narrower than the
+    ''' control and as tall as the space left. The form is only widened, and only when the prompt
+    ''' overflows the right edge.
+    ''' </summary>
+    Private Sub FixedSizeAdjust()
+        m_Label.Location = m_LabelAnchor
+        m_fileWidget.Location = m_fWidgAnchor
+        Dim wf = ImmediateParentForm.Bounds
+        Dim cs = Me.Bounds
+        Dim LabelBounds = m_Label.Bounds
+        Dim v = m_fileWidget.Bounds
+        Dim ip = m_ImageBox.Bounds
+        ' Only the width overflow is passed to the inflate call. The height is never grown on this
+        ' path.
+        If (LabelBounds.Right > cs.Right) Then
+            Dim wre As Integer = LabelBounds.Right - cs.Right
+            ImmediateParentForm.AutoSizeInflate(wre, 0)
+            wf = ImmediateParentForm.Bounds
+            cs = Me.Bounds
+        End If
+
+        Dim h As Integer = cs.Height
+        h -= LabelBounds.Y
+        h -= LabelBounds.Height
+        Dim announce As Integer
+        ' If the label ends less than 5 px below the icon, twice that gap is taken from the widget
+        ' height. For example, a label bottom of 35 against an icon bottom of 50 gives (55 - 35) *
+        ' 2 = 40.
+        If (LabelBounds.Bottom < ip.Bottom + 5) Then
+            announce = (((ip.Bottom + 5) - LabelBounds.Bottom) * 2)
+            h -= (announce)
+        End If
+        Dim w As Integer = cs.Width
+        w -= 20
+
+        m_fileWidget.Size = New Size(w, h)
+        v = m_fileWidget.Bounds
+        Dim nc As Integer = LabelBounds.Height + v.Height
+        Dim ctlHeight As Integer = cs.Height
+        Dim upon As Integer = CInt((ctlHeight / 2) - (nc / 2))
+        ' This pushes the centred block down so the label ends at least 5 px below the icon. For
+        ' example, a height of 388 gives a top of 26, and 26 + 23 < 55 moves it to 32.
+        If ((upon + LabelBounds.Height) < (ip.Bottom + 5)) Then
+            upon += (ip.Bottom + 5) - (upon + LabelBounds.Height)
+        End If
+        m_Label.Location = New Point(LabelBounds.X, upon)
+        LabelBounds = m_Label.Bounds
+        m_fileWidget.Location = New Point(v.X, LabelBounds.Bottom)
+        v = m_fileWidget.Bounds
+
+        If (Justification = DialogJustification.Center) Then
+            CenterPrompt()
+        Else
+            LeftJustPrompt()
+        End If
+
+        CenterWidget()
+    End Sub
+    ''' <summary>
+    ''' Only names listed in VisibleProperties pass through, compared case-sensitively. A new public
+    ''' property stays hidden from TypeDescriptor consumers until its name is added there.
+    ''' </summary>
+    Private Function FilterProperties(ByVal pdc As PropertyDescriptorCollection) As PropertyDescriptorCollection
+        Dim visibleOnes As New List(Of String)
+        For Each p As String In VisibleProperties
+            visibleOnes.Add(p)
+        Next
+        FilterProperties = New PropertyDescriptorCollection({})
+        For Each pd As PropertyDescriptor In pdc
+            If (visibleOnes.Contains(pd.Name) = True) Then
+                FilterProperties.Add(pd)
+            End If
+        Next
+    End Function
+#Region "ICustomTypeDescriptor Members"
+    Public Function GetAttributes() As System.ComponentModel.AttributeCollection Implements System.ComponentModel.ICustomTypeDescriptor.GetAttributes
+        Return System.ComponentModel.TypeDescriptor.GetAttributes(Me, True)
+    End Function
+
+    Public Function GetClassName() As String Implements System.ComponentModel.ICustomTypeDescriptor.GetClassName
+        Return System.ComponentModel.TypeDescriptor.GetClassName(Me, True)
+    End Function
+
+    Public Function GetComponentName() As String Implements System.ComponentModel.ICustomTypeDescriptor.GetComponentName
+        Return System.ComponentModel.TypeDescriptor.GetComponentName(Me, True)
+    End Function
+
+    Public Function GetConverter() As System.ComponentModel.TypeConverter Implements System.ComponentModel.ICustomTypeDescriptor.GetConverter
+        Return System.ComponentModel.TypeDescriptor.GetConverter(Me, True)
+    End Function
+
+    Public Function GetDefaultEvent() As System.ComponentModel.EventDescriptor Implements System.ComponentModel.ICustomTypeDescriptor.GetDefaultEvent
+        Return System.ComponentModel.TypeDescriptor.GetDefaultEvent(Me, True)
+    End Function
+
+    Public Function GetDefaultProperty() As System.ComponentModel.PropertyDescriptor Implements System.ComponentModel.ICustomTypeDescriptor.GetDefaultProperty
+        Return System.ComponentModel.TypeDescriptor.GetDefaultProperty(Me, True)
+    End Function
+
+    Public Function GetEditor(ByVal editorBaseType As System.Type) As Object Implements System.ComponentModel.ICustomTypeDescriptor.GetEditor
+        Return System.ComponentModel.TypeDescriptor.GetEditor(Me, editorBaseType, True)
+    End Function
+
+    Public Function GetEvents(ByVal attributes() As System.Attribute) As System.ComponentModel.EventDescriptorCollection Implements System.ComponentModel.ICustomTypeDescriptor.GetEvents
+        Return System.ComponentModel.TypeDescriptor.GetEvents(Me, attributes, True)
+    End Function
+
+    Public Function GetEvents() As System.ComponentModel.EventDescriptorCollection Implements System.ComponentModel.ICustomTypeDescriptor.GetEvents
+        Return System.ComponentModel.TypeDescriptor.GetEvents(Me, True)
+    End Function
+
+    Public Function GetProperties(ByVal attributes() As System.Attribute) As System.ComponentModel.PropertyDescriptorCollection Implements System.ComponentModel.ICustomTypeDescriptor.GetProperties
+        Return FilterProperties(System.ComponentModel.TypeDescriptor.GetProperties(Me, attributes, True))
+    End Function
+
+    Public Function GetProperties() As System.ComponentModel.PropertyDescriptorCollection Implements System.ComponentModel.ICustomTypeDescriptor.GetProperties
+        Return FilterProperties(System.ComponentModel.TypeDescriptor.GetProperties(Me, True))
+    End Function
+
+    ''' <summary>
+    ''' Every exposed property is owned by this control itself.
+    ''' </summary>
+    Public Function GetPropertyOwner(ByVal pd As System.ComponentModel.PropertyDescriptor) As Object _
+    Implements System.ComponentModel.ICustomTypeDescriptor.GetPropertyOwner
+        Return Me
+    End Function
+
+    Public Property Maximizable() As Boolean Implements WidgetControl.IDialog.Maximizable
+        Get
+            Return WidgetControl.WidgetSharedLibrary.Maximizable(Me)
+        End Get
+        Set(ByVal value As Boolean)
+            WidgetControl.WidgetSharedLibrary.Maximizable(Me) = value
+        End Set
+    End Property
+
+    Public Property Minimizable() As Boolean Implements WidgetControl.IDialog.Minimizable
+        Get
+            Return WidgetControl.WidgetSharedLibrary.Minimizable(Me)
+        End Get
+        Set(ByVal value As Boolean)
+            WidgetControl.WidgetSharedLibrary.Minimizable(Me) = value
+        End Set
+    End Property
+
+    Public Property Movable() As Boolean Implements WidgetControl.IDialog.Movable
+        Get
+            Return WidgetControl.WidgetSharedLibrary.Movable(Me)
+        End Get
+        Set(ByVal value As Boolean)
+            WidgetControl.WidgetSharedLibrary.Movable(Me) = value
+        End Set
+    End Property
+
+    Public Property Resizable() As Boolean Implements WidgetControl.IDialog.Resizable
+        Get
+            Return WidgetControl.WidgetSharedLibrary.Resizable(Me)
+        End Get
+        Set(ByVal value As Boolean)
+            WidgetControl.WidgetSharedLibrary.Resizable(Me) = value
+        End Set
+    End Property
+
+    Public Property SystemMenu() As String() Implements WidgetControl.IDialog.SystemMenu
+        Get
+            Return WidgetControl.WidgetSharedLibrary.SystemMenu(Me)
+        End Get
+        Set(ByVal value As String())
+            WidgetControl.WidgetSharedLibrary.SystemMenu(Me) = value
+        End Set
+    End Property
+
+    Public Property S_SYS_MENU() As String _
+        Implements WidgetControl.IDialog.S_SYS_MENU
+        Get
+            ' An empty menu reads as an empty string; otherwise the first entry is returned.
+            If (SystemMenu.Length = 0) Then Return String.Empty
+            Return SystemMenu(0)
+        End Get
+        Set(ByVal value As String)
+            ' Setting replaces the whole menu with this single entry.
+            Dim m As New List(Of String)
+            m.Add(value)
+            SystemMenu = m.ToArray
+        End Set
+    End Property
+
+    Public Property A_SYS_MENU() As String() _
+    Implements WidgetControl.IDialog.A_SYS_MENU
+        Get
+            Return SystemMenu
+        End Get
+        Set(ByVal value As String())
+            SystemMenu = value
+        End Set
+    End Property
+
+    Public ReadOnly Property SystemMenuCount() As Integer Implements WidgetControl.IDialog.SystemMenuCount
+        Get
+            Return WidgetControl.WidgetSharedLibrary.SystemMenuCount(Me)
+        End Get
+    End Property
+
+    Public ReadOnly Property SystemMenuEvent() As Integer Implements WidgetControl.IDialog.SystemMenuEvent
+        Get
+            Return WidgetControl.WidgetSharedLibrary.SystemMenuEvent(Me)
+        End Get
+    End Property
+
+    Public Property Title() As String Implements WidgetControl.IDialog.Title
+        Get
+            Return WidgetControl.WidgetSharedLibrary.Title(Me)
+        End Get
+        Set(ByVal value As String)
+            WidgetControl.WidgetSharedLibrary.Title(Me) = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' This is Nothing when the control is not on a WidgetDialog. The layout routines, X, Y,
+    ''' Background and Closeable use it without a check, so they require that host.
+    ''' </summary>
+    Private ReadOnly Property ImmediateParentForm() As WidgetControl.WidgetDialog
+        Get
+            Return TryCast(Me.FindForm(), WidgetControl.WidgetDialog)
+        End Get
+    End Property
+
+    Public Property Attribute(ByVal name As String) As Object Implements WidgetControl.IDialogAttributes.Attribute
+        Get
+            Return WidgetControl.WidgetSharedLibrary.Attribute(Me, name)
+        End Get
+        Set(ByVal value As Object)
+            ' The name is matched case-insensitively. A name of Nothing throws at ToUpper, and a
+            ' value that is not a Font throws at the DirectCast.
+            If (name.ToUpper = "FONT") Then
+                SetFont(DirectCast(value, Drawing.Font))
+            Else
+                WidgetControl.WidgetSharedLibrary.Attribute(Me, name) = value
+            End If
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The icon size, label padding and child positions are saved before the font changes and put
+    ''' back afterwards, so a new font changes only the text and not this layout.
+    ''' </summary>
+    Private Sub SetFont(ByVal value As Drawing.Font)
+        Dim sz = m_ImageBox.Image.Size
+        Dim padding = m_Label.Padding
+        Dim lp = m_Label.Location
+        Dim fwp As Point = m_fileWidget.Location
+        Me.Font = value
+        Me.ImmediateParentForm.Font = value
+        m_ImageBox.Size = sz
+        m_Label.Padding = padding
+        m_Label.Location = lp
+        m_fileWidget.Location = fwp
+        Me.ImmediateParentForm.AdjustBPSize()
+    End Sub
+
+    Public ReadOnly Property AttributeType(ByVal name As String) As Type Implements WidgetControl.IDialogAttributes.AttributeType
+        Get
+            Return WidgetControl.WidgetSharedLibrary.AttributeType(Me, name)
+        End Get
+    End Property
+
+    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements WidgetControl.IDialogAttributes.HasAttribute
+        Get
+            Return WidgetControl.WidgetSharedLibrary.HasAttribute(Me, name)
+        End Get
+    End Property
+#End Region
+#Region "Interface Properties"
+    Public Shared ReadOnly Property WidgetName() As String
+        Get
+            Return "FILE"
+        End Get
+    End Property
+
+    Public Property DefaultButton() As Integer Implements WidgetControl.IDialog.DefaultButton
+        Get
+            ' Without a host form this reads 0, and setting it does nothing.
+            If (ImmediateParentForm IsNot Nothing) Then
+                Return ImmediateParentForm.DefaultButton
+            Else
+                Return 0
+            End If
+        End Get
+        Set(ByVal value As Integer)
+            If (ImmediateParentForm IsNot Nothing) Then
+                ImmediateParentForm.DefaultButton = value
+            End If
+        End Set
+    End Property
+
+    Public Property DialogButtons() As String() Implements WidgetControl.IDialog.DialogButtons
+        Get
+            ' Without a host form this reads Nothing, and setting it does nothing.
+            If (ImmediateParentForm IsNot Nothing) Then
+                Return ImmediateParentForm.DialogButtons
+            Else
+                Return Nothing
+            End If
+        End Get
+        Set(ByVal value As String())
+            If (ImmediateParentForm IsNot Nothing) Then
+                If (ImmediateParentForm IsNot Nothing) Then
+                    ImmediateParentForm.DialogButtons = value
+                End If
+            End If
+        End Set
+    End Property
+
+    Public ReadOnly Property DefaultButtons() As String() Implements WidgetControl.IDialog.DefaultButtons
+        Get
+            Return New String() {"OK", "Cancel"}
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The form AutoSize flag picks the path. Setting Width or Height turns it off, so afterwards
+    ''' the fixed-size layout is used.
+    ''' </summary>
+    Public Sub FinalizeLayout() Implements WidgetControl.IDialog.FinalizeLayout
+        Me.SuspendLayout()
+        If (ImmediateParentForm.AutoSize = True) Then
+            AutoSizeAdjust()
+        Else
+            FixedSizeAdjust()
+        End If
+        Me.ResumeLayout()
+        Me.PerformLayout()
+    End Sub
+
+    Public Property Background() As System.Drawing.Color
+        Get
+            Return m_fileWidget.Background
+        End Get
+        Set(ByVal value As System.Drawing.Color)
+            ' The form back colour follows too, but the getter reads only the widget.
+            m_fileWidget.Background = value
+            ImmediateParentForm.BackColor = value
+        End Set
+    End Property
+
+    Public Property Closeable() As Boolean Implements WidgetControl.IDialog.Closeable
+        Get
+            Return CType(ImmediateParentForm, WidgetControl.WidgetForm).Closeable
+        End Get
+        Set(ByVal value As Boolean)
+            CType(ImmediateParentForm, WidgetControl.WidgetForm).Closeable = value
+        End Set
+    End Property
+
+    Public Property Directory() As String Implements WidgetControl.IDialog.Directory
+        Get
+            Return m_fileWidget.Directory
+        End Get
+        Set(ByVal value As String)
+            m_fileWidget.Directory = value
+        End Set
+    End Property
+
+    Public Property FONTS() As String Implements WidgetControl.IDialog.FONTS
+        Get
+            Dim f As String = WidgetGetFontSpec(m_hFont)
+            Return f
+        End Get
+        Set(ByVal value As String)
+            Dim fontHandle As IntPtr
+            Dim f As Font = WidgetCreateFont(value, fontHandle)
+            ' The handle is kept so the getter can report the spec of the font set last.
+            m_hFont = fontHandle
+            SetFont(f)
+        End Set
+    End Property
+
+    Public Property Justification() As WidgetControl.DialogJustification Implements WidgetControl.IDialog.Justification
+        Get
+            ' Only TopLeft reads back as Left; every other alignment reads as Center.
+            If (m_Label.TextAlign = Drawing.ContentAlignment.TopLeft) Then
+                Return DialogJustification.Left
+            Else
+                Return DialogJustification.Center
+            End If
+        End Get
+        Set(ByVal value As WidgetControl.DialogJustification)
+            ' Values other than Center and Left leave the alignment unchanged.
+            Select Case value
+                Case DialogJustification.Center
+                    m_Label.TextAlign = Drawing.ContentAlignment.TopCenter
+                Case DialogJustification.Left
+                    m_Label.TextAlign = Drawing.ContentAlignment.TopLeft
+            End Select
+        End Set
+    End Property
+
+    Public Property Pattern() As String Implements WidgetControl.IDialog.Pattern
+        Get
+            Return m_fileWidget.Pattern
+        End Get
+        Set(ByVal value As String)
+            m_fileWidget.Pattern = value
+        End Set
+    End Property
+
+    Public Property Pen() As System.Drawing.Color Implements WidgetControl.IDialog.Pen
+        Get
+            Return m_fileWidget.Pen
+        End Get
+        Set(ByVal value As System.Drawing.Color)
+            ' The prompt and the widget share the pen colour, but the getter reads only the
+            ' widget.
+            m_Label.ForeColor = value
+            m_fileWidget.Pen = value
+        End Set
+    End Property
+
+    Public Property Selection() As String Implements WidgetControl.IDialog.Selection
+        Get
+            Return m_fileWidget.Selection
+        End Get
+        Set(ByVal value As String)
+            m_fileWidget.Selection = value
+        End Set
+    End Property
+
+
+    Public Shadows Property Width() As Integer Implements WidgetControl.IDialog.Width
+        Get
+            If (ImmediateParentForm IsNot Nothing) Then
+                Return CType(ImmediateParentForm, WidgetControl.WidgetForm).Width
+            Else
+                Return MyBase.Width
+            End If
+        End Get
+        Set(ByVal value As Integer)
+            If (ImmediateParentForm IsNot Nothing) Then
+                ' AutoSize is cleared so this width survives the next FinalizeLayout.
+                ImmediateParentForm.AutoSize = False
+                CType(ImmediateParentForm, WidgetControl.WidgetForm).Width = value
+            Else
+                Me.ParentForm.Width = value
+            End If
+        End Set
+    End Property
+
+    Public Shadows Property Height() As Integer Implements WidgetControl.IDialog.Height
+        Get
+            If (ImmediateParentForm IsNot Nothing) Then
+                Return CType(ImmediateParentForm, WidgetControl.WidgetForm).Height
+            Else
+                Return MyBase.Height
+            End If
+
+        End Get
+        Set(ByVal value As Integer)
+            If (ImmediateParentForm IsNot Nothing) Then
+                ' AutoSize is cleared so this height survives the next FinalizeLayout.
+                ImmediateParentForm.AutoSize = False
+                CType(ImmediateParentForm, WidgetControl.WidgetForm).Height = value
+            Else
+                Me.ParentForm.Height = value
+            End If
+        End Set
+    End Property
+
+    Public Shadows Property X() As Integer Implements WidgetControl.IDialog.X
+        Get
+            Return ImmediateParentForm.Location.X
+        End Get
+        Set(ByVal value As Integer)
+            ' With Manual start position, Windows Forms keeps the given location when the form is
+            ' shown instead of placing it itself.
+            ImmediateParentForm.StartPosition = Windows.Forms.FormStartPosition.Manual
+            ImmediateParentForm.Location = New Point(value, ImmediateParentForm.Location.Y)
+        End Set
+    End Property
+
+    Public Shadows Property Y() As Integer Implements WidgetControl.IDialog.Y
+        Get
+            Return ImmediateParentForm.Location.Y
+        End Get
+        Set(ByVal value As Integer)
+            ' With Manual start position, Windows Forms keeps the given location when the form is
+            ' shown instead of placing it itself.
+            ImmediateParentForm.StartPosition = Windows.Forms.FormStartPosition.Manual
+            ImmediateParentForm.Location = New Point(ImmediateParentForm.Location.X, value)
+        End Set
+    End Property
+
+    Public Property PromptString() As String Implements WidgetControl.IDialog.PromptString
+        Get
+            Return m_Label.Text
+        End Get
+        Set(ByVal value As String)
+            m_Label.Text = value
+        End Set
+    End Property
+
+#End Region
+End Class

@@ -1,0 +1,79 @@
+Imports System
+Imports System.Drawing
+Imports System.Drawing.Imaging
+Imports System.Drawing.Drawing2D
+Imports System.ComponentModel
+Imports System.Windows.Forms
+
+Public Partial Class Transparent : Inherits Form
+    Dim loaded As Boolean = False
+	Dim rect, prevRect As Rectangle
+	Dim g As Graphics
+	Dim bitmapPen As Pen
+	Dim inversePen As Pen
+	Dim prevCursor As Cursor
+
+	Public Sub New()
+        InitializeComponent()
+        AddHandler MouseDown, AddressOf Transparent_MouseDown
+        AddHandler MouseMove, AddressOf Transparent_MouseMove
+    End Sub
+
+    Public ReadOnly Property ResultRectangle() As Rectangle
+        Get
+		Return rect
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' OnLoad runs before the form is first shown, so the copied screen does not contain this form.
+    ''' </summary>
+    Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+        MyBase.OnLoad(e)
+		'
+		' Change cursor
+		' 
+		prevCursor = Cursor
+		Cursor = Cursors.Cross
+		'
+        ' Take a screenshot and use it as background
+		'
+		Dim screenshot As Bitmap = New Bitmap(Width, Height)
+		Dim temp As Graphics = Graphics.FromImage(screenshot)
+		temp.CopyFromScreen(0, 0, 0, 0, screenshot.Size)
+		Dim textureBrush As TextureBrush = New TextureBrush(screenshot)
+		' Drawing with this pen paints the original screen pixels, so redrawing an old rectangle
+		' erases it.
+		bitmapPen = New Pen(textureBrush, 3)
+		temp.Dispose()
+		'
+		' create a negative color matrix
+		'
+		Dim colorMatrix As ColorMatrix = New ColorMatrix(New Single()() {New Single() {-1, 0, 0, 0, 0}, New Single() {0, -1, 0, 0, 0}, New Single() {0, 0, -1, 0, 0}, New Single() {0, 0, 0, 1, 0}, New Single() {1, 1, 1, 0, 1}})
+		Dim attributes As ImageAttributes = New ImageAttributes()
+		attributes.SetColorMatrix(colorMatrix)
+		'
+		' Convert to inverse image (which is used as brush)
+		' 
+        Dim inverse As Bitmap = New Bitmap(Width, Height)
+        temp = Graphics.FromImage(inverse)
+        ' This local shadows the field, so ResultRectangle is unaffected.
+        Dim rect As Rectangle = New Rectangle(0, 0, Width, Height)
+        temp.DrawImage(screenshot, rect, 0, 0, Width, Height, GraphicsUnit.Pixel, attributes)
+        temp.Dispose()
+
+        textureBrush = New TextureBrush(inverse)
+        ' A dashed line in inverted colours stays visible over any background.
+        inversePen = New Pen(textureBrush, 1)
+        inversePen.DashStyle = DashStyle.Dash
+		textureBrush.Dispose()
+    End Sub
+
+    Protected Overrides Sub OnPaintBackground(ByVal e As PaintEventArgs)
+    End Sub
+
+	Private Sub Transparent_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles MyBase.MouseUp
+		Cursor = prevCursor
+		Me.Close()
+	End Sub
+End Class
