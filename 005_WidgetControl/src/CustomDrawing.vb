@@ -459,6 +459,50 @@ Public NotInheritable Class CustomDrawing
     End Try
   End Sub
 
+  ''' <summary>
+  ''' A bar barWidth thick, centred across rect, from origin to value on the min..max scale (values
+  ''' are clamped to the scale). It is drawn in highPen above highLimit, lowPen below lowLimit and
+  ''' middlePen between, with a line at each limit when limitsLine is set.
+  ''' </summary>
+  Public Shared Sub DrawBar(ByVal g As Graphics, ByVal rect As Rectangle, ByVal highPen As Color, ByVal middlePen As Color, ByVal lowPen As Color, ByVal barWidth As Integer, ByVal max As Double, ByVal min As Double, ByVal value As Double, ByVal origin As Double, ByVal highLimit As Double, ByVal lowLimit As Double, ByVal orientation As BarOrientation, ByVal limitsLine As Boolean, ByVal appearance As Appearance)
+    If max <= min OrElse rect.Width <= 0 OrElse rect.Height <= 0 Then Return
+    Dim vertical As Boolean = (orientation = BarOrientation.Vertical)
+    Dim length As Integer = If(vertical, rect.Height, rect.Width)
+    Dim thickness As Integer = Math.Min(barWidth, If(vertical, rect.Width, rect.Height))
+    ' Offset along the bar from its start (bottom or left) for a value on the scale.
+    Dim position As Func(Of Double, Integer) = Function(v As Double) CInt((Math.Max(min, Math.Min(max, v)) - min) / (max - min) * length)
+    Dim p1 As Integer = position(origin)
+    Dim p2 As Integer = position(value)
+    Dim c As Color = middlePen
+    If value > highLimit Then
+      c = highPen
+    ElseIf value < lowLimit Then
+      c = lowPen
+    End If
+    Dim bar As Rectangle
+    If vertical Then
+      bar = New Rectangle(rect.X + (rect.Width - thickness) \ 2, rect.Bottom - Math.Max(p1, p2), thickness, Math.Abs(p2 - p1))
+    Else
+      bar = New Rectangle(rect.X + Math.Min(p1, p2), rect.Y + (rect.Height - thickness) \ 2, Math.Abs(p2 - p1), thickness)
+    End If
+    DrawBar(g, bar, c, orientation, VisibleBorderEdge.Top Or VisibleBorderEdge.Bottom Or VisibleBorderEdge.Left Or VisibleBorderEdge.Right, appearance)
+    If appearance = Appearance.Standard Then DrawHighlight(g, bar, orientation)
+    If limitsLine Then
+      DrawLimitLine(g, rect, vertical, position(lowLimit), lowPen)
+      DrawLimitLine(g, rect, vertical, position(highLimit), highPen)
+    End If
+  End Sub
+
+  Private Shared Sub DrawLimitLine(ByVal g As Graphics, ByVal rect As Rectangle, ByVal vertical As Boolean, ByVal at As Integer, ByVal c As Color)
+    Using p As New Pen(c, 2)
+      If vertical Then
+        g.DrawLine(p, rect.X, rect.Bottom - at, rect.Right, rect.Bottom - at)
+      Else
+        g.DrawLine(p, rect.X + at, rect.Y, rect.X + at, rect.Bottom)
+      End If
+    End Using
+  End Sub
+
   Public Shared Sub DrawHighlight(ByVal g As Graphics, ByVal rect As Rectangle, ByVal orientation As BarOrientation)
     Try
       Dim up As Boolean = (orientation = BarOrientation.Up)
