@@ -56,10 +56,10 @@ Imports System.ComponentModel
 	End Property
 
 	''' <summary>
-	''' Always refuses, so the meter cannot be attached to a parent through this call.
+	''' The meter never attaches itself; this answer asks the caller to embed it as a plain control.
 	''' </summary>
 	Public Function AddToParent(ByVal parent As Object) As WidgetControl.Errors Implements WidgetControl.IWidget.AddToParent
-		Return WidgetControl.Errors.LINK_TO_PARENT_NOT_POSSIBLE
+		Return WidgetControl.Errors.ParentWidgetDoesNotSupportChild
 	End Function
 
 	Public Shared ReadOnly Property WidgetName() As String
@@ -68,7 +68,13 @@ Imports System.ComponentModel
 		End Get
 	End Property
 
-	Private VisibleProperties() As String
+	Private VisibleProperties() As String = New String() {"Appearance", "AlarmRanges", "AlarmType", "ArcWidth", "AutoScale", "Background", _
+		"Border", "Center", "Closeable", "FONTS", "HelpFile", "HelpTopic", "HighLimit", "HighPen", "InsideHeight", "InsideWidth", _
+		"LimitsBackground", "LimitsPen", "Logarithmic", "LowLimit", "LowPen", "Maximizable", "Maximum", "MeterBackground", _
+		"MiddlePen", "Minimizable", "Minimum", "Movable", "NeedlePen", "NeedleWidth", "Orientation", "Resizable", "RestoreScreen", _
+		"ShowLimits", "ShowValue", "StackingOrder", "SweepAngle", "SystemMenu", "SystemMenuCount", "SystemMenuEvent", "TickLength", _
+		"TickLocation", "TickPen", "Title", "UserData", "Value", "ValueBackground", "ValuePen", "Version", "Visible", "Width", _
+		"X", "Y", "Location", "Size"}
 	Public ReadOnly Property PropertyNames() As String() Implements WidgetControl.IWidget.PropertyNames
 		Get
 			Return VisibleProperties
@@ -143,7 +149,7 @@ Imports System.ComponentModel
 	''' <summary>
 	''' Maps straight to BackColor, which OnPaint fills first.
 	''' </summary>
-	Public Shadows Property Background() As System.Drawing.Color Implements WidgetControl.IWidget.Background
+	Public Shadows Property Background() As System.Drawing.Color Implements WidgetControl.IGenericAttributes.Background
 		Get
 			Return Me.BackColor
 		End Get
@@ -153,7 +159,7 @@ Imports System.ComponentModel
 	End Property
 
 	Private m_border As Boolean
-	Public Property Border() As Boolean Implements WidgetControl.IWidget.Border
+	Public Property Border() As Boolean Implements WidgetControl.IGenericAttributes.Border
 		Get
 			Return Me.m_border
 		End Get
@@ -161,7 +167,7 @@ Imports System.ComponentModel
 			Me.m_border = Value
 		End Set
 	End Property
-	Public Shadows Property Focus() As Boolean Implements WidgetControl.IWidget.Focus
+	Public Shadows Property Focus() As Boolean Implements WidgetControl.IGenericAttributes.Focus
 		Get
 			Return Me.Focused
 		End Get
@@ -190,7 +196,7 @@ Imports System.ComponentModel
 	''' Size and position go through the shared dialog routines instead of the Control members they
 	''' shadow.
 	''' </summary>
-	Public Shadows Property Height() As Integer Implements WidgetControl.IWidget.Height
+	Public Shadows Property Height() As Integer Implements WidgetControl.IGenericAttributes.Height
 		Get
 			Return WidgetControl.WidgetSharedLibrary.DialogHeight(Me)
 		End Get
@@ -200,7 +206,7 @@ Imports System.ComponentModel
 	End Property
 
 	Private m_helpFile As String
-	Public Property HelpFile() As String Implements WidgetControl.IWidget.HelpFile
+	Public Property HelpFile() As String Implements WidgetControl.IGenericAttributes.HelpFile
 		Get
 			Return Me.m_helpFile
 		End Get
@@ -209,7 +215,7 @@ Imports System.ComponentModel
 		End Set
 	End Property
 	Private m_helpTopic As String
-	Public Property HelpTopic() As String Implements WidgetControl.IWidget.HelpTopic
+	Public Property HelpTopic() As String Implements WidgetControl.IGenericAttributes.HelpTopic
 		Get
 			Return Me.m_helpTopic
 		End Get
@@ -217,7 +223,7 @@ Imports System.ComponentModel
 			Me.m_helpTopic = Value
 		End Set
 	End Property
-	Public ReadOnly Property InsideHeight() As Integer Implements WidgetControl.IWidget.InsideHeight
+	Public ReadOnly Property InsideHeight() As Integer Implements WidgetControl.IGenericAttributes.InsideHeight
 		Get
 			Dim height As Integer = Me.ClientSize.Height
 			' A level-0 widget reports its form's client size instead of its own.
@@ -225,7 +231,7 @@ Imports System.ComponentModel
 			Return height
 		End Get
 	End Property
-	Public ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IWidget.InsideWidth
+	Public ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IGenericAttributes.InsideWidth
 		Get
 			Dim width As Integer = Me.ClientSize.Width
 			If WidgetControl.WidgetSharedLibrary.IsLevel0Widget(Me) Then width = Me.ImmediateParentForm.ClientSize.Width
@@ -235,14 +241,14 @@ Imports System.ComponentModel
 	''' <summary>
 	''' Always False, and the setter ignores its value.
 	''' </summary>
-	Public Property RestoreScreen() As Boolean Implements WidgetControl.IWidget.RestoreScreen
+	Public Property RestoreScreen() As Boolean Implements WidgetControl.IGenericAttributes.RestoreScreen
 		Get
 			Return False
 		End Get
 		Set(ByVal Value As Boolean)
 		End Set
 	End Property
-	Public Shadows Property StackingOrder() As Integer Implements WidgetControl.IWidget.StackingOrder
+	Public Shadows Property StackingOrder() As Integer Implements WidgetControl.IGenericAttributes.StackingOrder
 		Get
 			' This is the index in the parent's Controls. Without a parent the getter falls
 			' through and returns 0.
@@ -258,7 +264,7 @@ Imports System.ComponentModel
 	End Property
 
 	Private m_userData As String
-	Public Property UserData() As String Implements WidgetControl.IWidget.UserData
+	Public Property UserData() As String Implements WidgetControl.IGenericAttributes.UserData
 		Get
 			Return Me.m_userData
 		End Get
@@ -268,13 +274,13 @@ Imports System.ComponentModel
 	End Property
 
 	Private Const m_Version As String = "10.0"
-	Public ReadOnly Property Version() As String Implements WidgetControl.IWidget.Version
+	Public ReadOnly Property Version() As String Implements WidgetControl.IGenericAttributes.Version
 		Get
 			Return m_Version
 		End Get
 	End Property
 
-	Public Shadows Property Visible() As Boolean Implements WidgetControl.IWidget.Visible
+	Public Shadows Property Visible() As Boolean Implements WidgetControl.IGenericAttributes.Visible
 		Get
 			Return MyBase.Visible
 		End Get
@@ -282,7 +288,7 @@ Imports System.ComponentModel
 			WidgetControl.WidgetSharedLibrary.Visible(Me) = Value
 		End Set
 	End Property
-	Public Shadows Property Width() As Integer Implements WidgetControl.IWidget.Width
+	Public Shadows Property Width() As Integer Implements WidgetControl.IGenericAttributes.Width
 		Get
 			Return WidgetControl.WidgetSharedLibrary.DialogWidth(Me)
 		End Get
@@ -290,7 +296,7 @@ Imports System.ComponentModel
 			WidgetControl.WidgetSharedLibrary.DialogWidth(Me) = Value
 		End Set
 	End Property
-	Public Shadows Property X() As Integer Implements WidgetControl.IWidget.X
+	Public Shadows Property X() As Integer Implements WidgetControl.IGenericAttributes.X
 		Get
 			Return WidgetControl.WidgetSharedLibrary.DialogX(Me)
 		End Get
@@ -298,7 +304,7 @@ Imports System.ComponentModel
 			WidgetControl.WidgetSharedLibrary.DialogX(Me) = Value
 		End Set
 	End Property
-	Public Shadows Property Y() As Integer Implements WidgetControl.IWidget.Y
+	Public Shadows Property Y() As Integer Implements WidgetControl.IGenericAttributes.Y
 		Get
 			Return WidgetControl.WidgetSharedLibrary.DialogY(Me)
 		End Get
@@ -306,7 +312,7 @@ Imports System.ComponentModel
 			WidgetControl.WidgetSharedLibrary.DialogY(Me) = Value
 		End Set
 	End Property
-	Public Property Maximizable() As Boolean Implements WidgetControl.IWidget.Maximizable
+	Public Property Maximizable() As Boolean Implements WidgetControl.IDialogAttributes.Maximizable
 		Get
 			Return WidgetControl.WidgetSharedLibrary.Maximizable(Me)
 		End Get
@@ -314,7 +320,7 @@ Imports System.ComponentModel
 			WidgetControl.WidgetSharedLibrary.Maximizable(Me) = Value
 		End Set
 	End Property
-	Public Property Minimizable() As Boolean Implements WidgetControl.IWidget.Minimizable
+	Public Property Minimizable() As Boolean Implements WidgetControl.IDialogAttributes.Minimizable
 		Get
 			Return WidgetControl.WidgetSharedLibrary.Minimizable(Me)
 		End Get
@@ -322,7 +328,7 @@ Imports System.ComponentModel
 			WidgetControl.WidgetSharedLibrary.Minimizable(Me) = Value
 		End Set
 	End Property
-	Public Property Movable() As Boolean Implements WidgetControl.IWidget.Movable
+	Public Property Movable() As Boolean Implements WidgetControl.IDialogAttributes.Movable
 		Get
 			Return WidgetControl.WidgetSharedLibrary.Movable(Me)
 		End Get
@@ -330,7 +336,7 @@ Imports System.ComponentModel
 			WidgetControl.WidgetSharedLibrary.Movable(Me) = Value
 		End Set
 	End Property
-	Public Property Resizable() As Boolean Implements WidgetControl.IWidget.Resizable
+	Public Property Resizable() As Boolean Implements WidgetControl.IDialogAttributes.Resizable
 		Get
 			Return WidgetControl.WidgetSharedLibrary.Resizable(Me)
 		End Get
@@ -409,7 +415,7 @@ Imports System.ComponentModel
 	''' <summary>
 	''' Defaults are applied through the dialog routines, so they land on the host window.
 	''' </summary>
-	Public Sub Initialize()
+	Public Sub Initialize() Implements WidgetControl.IWidget.Initialize
 		Me.Title = "Meter"
 		Me.Width = 220
 		Me.Height = 180
@@ -499,7 +505,7 @@ Imports System.ComponentModel
 				highBound = Math.Log10(m_highLimit)
 				meterValue = Math.Log10(m_value.n)
 			Else
-				WidgetControl.WidgetManagement.Report_Error(CType(WidgetControl.Errors.INVLTIC, WidgetControl.Errors))
+				WidgetControl.WidgetManagement.Report_Error(CType(WidgetControl.Errors.LogOfNonPositiveNumber, WidgetControl.Errors))
 			End If
 		Else
 			minLimit = m_minimum.n
@@ -517,7 +523,7 @@ Imports System.ComponentModel
 		Dim brush As Brush
 		' The shaded gradient runs diagonally from 5% lighter at the top-left to 5% darker at the
 		' bottom-right.
-		If Appearance = WidgetControl.Appearance.Shaded Then
+		If Appearance = WidgetControl.Appearance.Standard Then
 			brush = New Drawing2D.LinearGradientBrush(New Point(rect.X, rect.Y), New Point(rect.Right, rect.Bottom), ControlPaint.Light(MeterBackground, 0.05F), ControlPaint.Dark(MeterBackground, 0.05F))
 			CType(brush, Drawing2D.LinearGradientBrush).GammaCorrection = True
 		Else
@@ -560,8 +566,8 @@ Imports System.ComponentModel
 
 			'The meter is traditionally drawn in the normally orgination for 0 radians (left - right), so to accomodate the vertical orientations
 			'we need to invert the width and height if the orentation is either up or down.
-			If Me.Orientation = MeterOrientation.Right OrElse Me.Orientation = MeterOrientation.Left Then
-				' For Right and Left the arc opens sideways, so the unit width and height trade
+			If Me.Orientation = MeterOrientation.Right OrElse Me.Orientation = MeterOrientation.Horizontal OrElse Me.Orientation = MeterOrientation.Left Then
+				' For Right, Horizontal and Left the arc opens sideways, so the unit width and height trade
 				' places before scaling.
 				Dim temp As Single = meterBounds.Width
 				meterBounds.Width = meterBounds.Height
@@ -583,7 +589,7 @@ Imports System.ComponentModel
 			meterBounds.Height *= CSng(percent)
 
 			'Set the meter (x,y) starting location.
-			If Me.Orientation = MeterOrientation.Right Then
+			If Me.Orientation = MeterOrientation.Right OrElse Me.Orientation = MeterOrientation.Horizontal Then
 				meterBounds.Y = CSng(innerRect.Y + innerRect.Height / 2 - (meterBounds.Height / 2))
 				If Center Then
 					meterBounds.X = CSng(innerRect.X + innerRect.Width / 2 - (meterBounds.Width / 2))
@@ -627,7 +633,7 @@ Imports System.ComponentModel
 			'line to the correct location on the screen you must add CLeft to XValue and bottom - CTop - Yvalue
 			'you have to handle standing and left needles differently here
 			Select Case Me.Orientation
-				Case MeterOrientation.Up
+				Case MeterOrientation.Up, MeterOrientation.Vertical
 					' Unless Center is set, the pivot is moved down onto the meter rectangle's
 					' bottom edge, and meterBounds moves with it.
 					centerPoint = New Point(CInt(meterBounds.X + (meterBounds.Width / 2)), CInt(meterBounds.Top + meterScale))
@@ -641,7 +647,7 @@ Imports System.ComponentModel
 						End If
 					End If
 
-				Case MeterOrientation.Vertical, MeterOrientation.Down
+				Case MeterOrientation.Down
 					' Unless Center is set, the pivot is lifted to the meter rectangle's top edge,
 					' and meterBounds moves with it.
 					centerPoint = New Point(CInt(meterBounds.X + meterBounds.Width / 2), CInt(meterBounds.Bottom - meterScale))
@@ -655,7 +661,7 @@ Imports System.ComponentModel
 						End If
 					End If
 
-				Case MeterOrientation.Horizontal, MeterOrientation.Left
+				Case MeterOrientation.Left
 					' Unless Center is set, the pivot is moved right onto the meter rectangle's
 					' right edge.
 					centerPoint = New Point(CInt(meterBounds.Left + meterScale), CInt(meterBounds.Y + meterBounds.Height / 2))
@@ -669,7 +675,7 @@ Imports System.ComponentModel
 						End If
 					End If
 
-				Case MeterOrientation.Right
+				Case MeterOrientation.Right, MeterOrientation.Horizontal
 					' Unless Center is set, the pivot is moved left onto the meter rectangle's
 					' left edge.
 					centerPoint = New Point(CInt(meterBounds.Right - meterScale), CInt(meterBounds.Y + meterBounds.Height / 2))
@@ -930,7 +936,7 @@ Imports System.ComponentModel
 	End Function
 
 	Private m_appearance As WidgetControl.Appearance
-	<CategoryAttribute("Appearance")> Public Property Appearance() As WidgetControl.Appearance Implements WidgetControl.IGenericAttributes.Appearance
+	<CategoryAttribute("Appearance")> Public Property Appearance() As WidgetControl.Appearance
 		Get
 			Return Me.m_appearance
 		End Get
@@ -941,7 +947,7 @@ Imports System.ComponentModel
 	End Property
 
 	Private m_AlarmRanges As String
-	<CategoryAttribute("Data")> Public Property AlarmRanges() As String Implements WidgetControl.IGenericAttributes.AlarmRanges
+	<CategoryAttribute("Data")> Public Property AlarmRanges() As String
 		Get
 			Return Me.m_AlarmRanges
 		End Get
@@ -951,7 +957,7 @@ Imports System.ComponentModel
 			' unknown token reports PRPVLINV, but the string is stored either way.
 			For Each element As String In value.Split(New Char() {" "c, ","c})
 				If Not String.IsNullOrEmpty(element) AndAlso element.ToLower <> "high" AndAlso element.ToLower <> "low" AndAlso element.ToLower <> "middle" Then
-					WidgetControl.WidgetManagement.Report_Error(CType(WidgetControl.Errors.PRPVLINV, WidgetControl.Errors))
+					WidgetControl.WidgetManagement.Report_Error(CType(WidgetControl.Errors.InvalidValue, WidgetControl.Errors))
 				Else
 					'nop
 				End If
@@ -979,7 +985,7 @@ Imports System.ComponentModel
 			' Accepts 0..10. Out of range reports PRPVLBAD and keeps the old width without
 			' repainting.
 			If Value < 0 Or Value > 10 Then
-				WidgetControl.WidgetManagement.Report_Error(CType(WidgetControl.Errors.PRPVLBAD, WidgetControl.Errors))
+				WidgetControl.WidgetManagement.Report_Error(CType(WidgetControl.Errors.ValueOutOfRange, WidgetControl.Errors))
 			Else
 				Me.m_arcWidth = Value
 				Me.Invalidate()
@@ -1008,7 +1014,7 @@ Imports System.ComponentModel
 			Me.Invalidate()
 		End Set
 	End Property
-	<CategoryAttribute("WindowStyle")> Public Property Closeable() As Boolean Implements WidgetControl.IGenericAttributes.Closeable
+	<CategoryAttribute("WindowStyle")> Public Property Closeable() As Boolean
 		Get
 			Return WidgetControl.WidgetSharedLibrary.Closable(Me)
 		End Get
@@ -1119,7 +1125,7 @@ Imports System.ComponentModel
 			' Non-positive limits are rejected only if Logarithmic is already on. Turning it on
 			' later does not recheck them, and DrawMeter checks again at paint time.
 			If Logarithmic AndAlso Value.n <= 0 Then
-				WidgetControl.WidgetManagement.Report_Error(CType(WidgetControl.Errors.INVLTIC, WidgetControl.Errors))
+				WidgetControl.WidgetManagement.Report_Error(CType(WidgetControl.Errors.LogOfNonPositiveNumber, WidgetControl.Errors))
 			Else
 				Me.m_maximum = Value
 				Me.Invalidate()
@@ -1181,7 +1187,7 @@ Imports System.ComponentModel
 			' This is the same rule as Maximum: in logarithmic mode a non-positive minimum is
 			' reported and the old value kept.
 			If Logarithmic AndAlso Value.n <= 0 Then
-				WidgetControl.WidgetManagement.Report_Error(CType(WidgetControl.Errors.INVLTIC, WidgetControl.Errors))
+				WidgetControl.WidgetManagement.Report_Error(CType(WidgetControl.Errors.LogOfNonPositiveNumber, WidgetControl.Errors))
 			Else
 				Me.m_minimum = Value
 				Me.Invalidate()
@@ -1273,7 +1279,7 @@ Imports System.ComponentModel
 		Set(ByVal Value As Integer)
 			' Accepts 1..360. Out of range reports PRPVLBAD and keeps the previous sweep.
 			If Value < 1 Or Value > 360 Then
-				WidgetControl.WidgetManagement.Report_Error(CType(WidgetControl.Errors.PRPVLBAD, WidgetControl.Errors))
+				WidgetControl.WidgetManagement.Report_Error(CType(WidgetControl.Errors.ValueOutOfRange, WidgetControl.Errors))
 			Else
 				Me.m_sweepAngle = Value
 				Me.Invalidate()
@@ -1289,7 +1295,7 @@ Imports System.ComponentModel
 		Set(ByVal Value As Integer)
 			' Accepts 0..100. Out of range reports PRPVLBAD and keeps the previous length.
 			If Value < 0 Or Value > 100 Then
-				WidgetControl.WidgetManagement.Report_Error(CType(WidgetControl.Errors.PRPVLBAD, WidgetControl.Errors))
+				WidgetControl.WidgetManagement.Report_Error(CType(WidgetControl.Errors.ValueOutOfRange, WidgetControl.Errors))
 			Else
 				Me.m_tickLength = Value
 				Me.Invalidate()
@@ -1335,6 +1341,7 @@ Imports System.ComponentModel
 		Set(ByVal Value As Double)
 			Dim myValue As New WidgetControl.NumberOrString(Value)
 			Me.m_value = myValue
+			CheckAlarms()
 			Me.Invalidate()
 		End Set
 	End Property
@@ -1345,6 +1352,7 @@ Imports System.ComponentModel
 		Set(ByVal Value As String)
 			Dim myValue As New WidgetControl.NumberOrString(Value)
 			Me.m_value = myValue
+			CheckAlarms()
 			Me.Invalidate()
 		End Set
 	End Property
@@ -1370,6 +1378,17 @@ Imports System.ComponentModel
 			Me.Invalidate()
 		End Set
 	End Property
+	''' <summary>
+	''' Raises the alarm once for each range in AlarmRanges that the value lies in. A value equal
+	''' to a limit counts as high or low, never middle.
+	''' </summary>
+	Private Sub CheckAlarms()
+		If String.IsNullOrEmpty(AlarmRanges) Then Return
+		If AlarmRanges.ToLower.Contains("high") AndAlso m_value.n >= HighLimit Then RaiseAlarm()
+		If AlarmRanges.ToLower.Contains("low") AndAlso m_value.n <= LowLimit Then RaiseAlarm()
+		If AlarmRanges.ToLower.Contains("middle") AndAlso m_value.n > LowLimit AndAlso m_value.n < HighLimit Then RaiseAlarm()
+	End Sub
+
 	Private Sub RaiseAlarm()
 		'E.g., Do the configured alarm action here.
 		If AlarmType = MeterAlarmType.Beep Then

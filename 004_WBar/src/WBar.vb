@@ -62,7 +62,7 @@ Imports WidgetControl
     Private m_helpFile As String
     Private m_helpTopic As String
     Private m_userData As String
-    Private m_appearance As WidgetControl.Appearance = WidgetControl.Appearance.Flat
+    Private m_appearance As WidgetControl.Appearance = WidgetControl.Appearance.Legacy
     'Widget Specific                   
     Private m_AlarmRanges As String = String.Empty
     Private m_AlarmType As BarAlarmType = BarAlarmType.Beep
@@ -121,7 +121,7 @@ Imports WidgetControl
     ''' <remarks>
     '''        This routine is called automatically and is used to prepare an instance of the widget
     ''' </remarks>
-    Public Sub Initialize()
+    Public Sub Initialize() Implements WidgetControl.IWidget.Initialize
         ' This runs when the widget is placed, after the constructor has finished.
         Title = "Bar"
     End Sub
@@ -191,7 +191,7 @@ Imports WidgetControl
     ''' </summary>
     ''' <remarks>
     ''' </remarks>
-    Public Property Attribute(ByVal name As String) As Object Implements WidgetControl.IGenericAttributes.Attribute
+    Public Property Attribute(ByVal name As String) As Object Implements WidgetControl.IWidget.Attribute
         Get
             Return WidgetControl.WidgetSharedLibrary.Attribute(Me, name)
         End Get
@@ -207,7 +207,7 @@ Imports WidgetControl
     ''' <summary>
     '''         Returns the type of an attribute
     ''' </summary>
-    Public ReadOnly Property AttributeType(ByVal name As String) As Type Implements WidgetControl.IGenericAttributes.AttributeType
+    Public ReadOnly Property AttributeType(ByVal name As String) As Type Implements WidgetControl.IWidget.AttributeType
         Get
             Return WidgetControl.WidgetSharedLibrary.AttributeType(Me, name)
         End Get
@@ -220,7 +220,7 @@ Imports WidgetControl
     ''' <summary>
     '''         Returns if the widget has and attribute of the passed value
     ''' </summary>
-    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements WidgetControl.IGenericAttributes.HasAttribute
+    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements WidgetControl.IWidget.HasAttribute
         Get
             Return WidgetControl.WidgetSharedLibrary.HasAttribute(Me, name)
         End Get
@@ -234,8 +234,8 @@ Imports WidgetControl
     '''    Used to place widget in parent container
     ''' </summary>
     Public Function AddToParent(ByVal parent As Object) As WidgetControl.Errors Implements WidgetControl.IWidget.AddToParent
-        ' The widget never places itself, and every call returns NotSupported.
-        Return Errors.NotSupported
+        ' The widget never places itself; this answer asks the caller to embed it as a plain control.
+        Return Errors.ParentWidgetDoesNotSupportChild
     End Function
 
 #End Region
@@ -504,7 +504,7 @@ Imports WidgetControl
     ''' </summary>
     ''' <remarks></remarks>
     <Browsable(False)> _
-    Shadows Property Background() As System.Drawing.Color Implements WidgetControl.IDialogAttributesCommon.Background
+    Shadows Property Background() As System.Drawing.Color Implements WidgetControl.IGenericAttributes.Background
         Get
             Return MyBase.BackColor
         End Get
@@ -523,7 +523,7 @@ Imports WidgetControl
     ''' </summary>
     ''' <remarks></remarks>
     <Browsable(False)> _
-      Property Border() As Boolean Implements WidgetControl.IDialogAttributesCommon.Border
+      Property Border() As Boolean Implements WidgetControl.IGenericAttributes.Border
         Get
             Return m_border
         End Get
@@ -541,7 +541,7 @@ Imports WidgetControl
     ''' </summary>
     ''' <remarks></remarks>
     <Browsable(False)> _
-    Property Focus() As Boolean Implements WidgetControl.IDialogAttributesCommon.Focus
+    Property Focus() As Boolean Implements WidgetControl.IGenericAttributes.Focus
         Get
             Return MyBase.Focused
         End Get
@@ -565,7 +565,7 @@ Imports WidgetControl
     '''   Attribute:     The Height of the control
     ''' </summary>
     ''' <remarks></remarks>
-    Shadows Property Height() As Integer Implements WidgetControl.IDialogAttributesCommon.Height
+    Shadows Property Height() As Integer Implements WidgetControl.IGenericAttributes.Height
         Get
             Return WidgetControl.WidgetSharedLibrary.DialogHeight(Me)
         End Get
@@ -581,7 +581,7 @@ Imports WidgetControl
     ''' <summary>
     '''   Attribute:       Used to support Winforms behavior
     ''' </summary>
-    Property HelpFile() As String Implements WidgetControl.IDialogAttributesCommon.HelpFile
+    Property HelpFile() As String Implements WidgetControl.IGenericAttributes.HelpFile
         Get
             Return m_helpFile
         End Get
@@ -597,7 +597,7 @@ Imports WidgetControl
     ''' <summary>
     '''   Attribute:        Used to support Winforms behavior
     ''' </summary>
-    Property HelpTopic() As String Implements WidgetControl.IDialogAttributesCommon.HelpTopic
+    Property HelpTopic() As String Implements WidgetControl.IGenericAttributes.HelpTopic
         Get
             Return m_helpTopic
         End Get
@@ -613,7 +613,7 @@ Imports WidgetControl
     ''' <summary>
     '''   Attribute:   Return the inside height of the Widget (working surface)
     ''' </summary>
-    ReadOnly Property InsideHeight() As Integer Implements WidgetControl.IDialogAttributesCommon.InsideHeight
+    ReadOnly Property InsideHeight() As Integer Implements WidgetControl.IGenericAttributes.InsideHeight
         Get
             Dim Height As Integer
             ' For a widget placed directly on the form, the form's client height is reported
@@ -633,7 +633,7 @@ Imports WidgetControl
     ''' <summary>
     '''   Attribute:     Return the inside width of the Widget (working surface)
     ''' </summary>
-    ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IDialogAttributesCommon.InsideWidth
+    ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IGenericAttributes.InsideWidth
         Get
             Dim Width As Integer
             ' For a widget placed directly on the form, the form's client width is reported
@@ -654,7 +654,7 @@ Imports WidgetControl
     '''   Restores the screen after a close operation
     ''' </summary>
     ''' <remarks></remarks>
-    Property RestoreScreen() As Boolean Implements WidgetControl.IDialogAttributesCommon.RestoreScreen
+    Property RestoreScreen() As Boolean Implements WidgetControl.IGenericAttributes.RestoreScreen
         Get
             ' This always reads False, and any value set is discarded.
             Return False
@@ -674,7 +674,7 @@ Imports WidgetControl
     ''' <value>new order of the control</value>
     ''' <returns>current order of the control</returns>
     ''' <remarks>Not callable by scripting host</remarks>
-    Property StackingOrder() As Integer Implements WidgetControl.IDialogAttributesCommon.StackingOrder
+    Property StackingOrder() As Integer Implements WidgetControl.IGenericAttributes.StackingOrder
         Get
             ' Index 0 is the front of the parent's z-order. Without a parent the getter falls
             ' through and returns 0.
@@ -696,7 +696,7 @@ Imports WidgetControl
     ''' <summary>
     '''   Attribute:        Used to support Winforms behavior
     ''' </summary>
-    Property UserData() As String Implements WidgetControl.IDialogAttributesCommon.UserData
+    Property UserData() As String Implements WidgetControl.IGenericAttributes.UserData
         Get
             Return m_userData
         End Get
@@ -712,7 +712,7 @@ Imports WidgetControl
     ''' <summary>
     '''         The version of the control
     ''' </summary>
-    ReadOnly Property Version() As String Implements WidgetControl.IDialogAttributesCommon.Version
+    ReadOnly Property Version() As String Implements WidgetControl.IGenericAttributes.Version
         Get
             Return m_Version
         End Get
@@ -726,7 +726,7 @@ Imports WidgetControl
     '''   Attribute:     Hides the standard Visible property
     ''' </summary>
     ''' <remarks></remarks>
-    Shadows Property Visible() As Boolean Implements WidgetControl.IDialogAttributesCommon.Visible
+    Shadows Property Visible() As Boolean Implements WidgetControl.IGenericAttributes.Visible
         Get
             Return MyBase.Visible
         End Get
@@ -742,7 +742,7 @@ Imports WidgetControl
     ''' <summary>
     '''   Attribute:       Hides the standard Width property
     ''' </summary>
-    Shadows Property Width() As Integer Implements WidgetControl.IDialogAttributesCommon.Width
+    Shadows Property Width() As Integer Implements WidgetControl.IGenericAttributes.Width
         Get
             Return WidgetControl.WidgetSharedLibrary.DialogWidth(Me)
         End Get
@@ -758,7 +758,7 @@ Imports WidgetControl
     ''' <summary>
     '''   Returns or sets the X position of the control
     ''' </summary>
-    Property X() As Integer Implements WidgetControl.IDialogAttributesCommon.X
+    Property X() As Integer Implements WidgetControl.IGenericAttributes.X
         Get
             Return WidgetControl.WidgetSharedLibrary.DialogX(Me)
         End Get
@@ -775,7 +775,7 @@ Imports WidgetControl
     '''   Control the top of the control
     ''' </summary>
     ''' <remarks></remarks>
-    Property Y() As Integer Implements WidgetControl.IDialogAttributesCommon.Y
+    Property Y() As Integer Implements WidgetControl.IGenericAttributes.Y
         Get
             Return WidgetControl.WidgetSharedLibrary.DialogY(Me)
         End Get
@@ -795,7 +795,7 @@ Imports WidgetControl
     ''' <summary>
     '''   Configures the widget to permit maximization at runtime
     ''' </summary>
-    Property Maximizable() As Boolean Implements WidgetControl.IDialogAttributesTitleBar.Maximizable
+    Property Maximizable() As Boolean Implements WidgetControl.IDialogAttributes.Maximizable
         Get
             Return WidgetControl.WidgetSharedLibrary.Maximizable(Me)
         End Get
@@ -811,7 +811,7 @@ Imports WidgetControl
     ''' <summary>
     '''   Configures the widget to permit minimization at runtime
     ''' </summary>
-    Property Minimizable() As Boolean Implements WidgetControl.IDialogAttributesTitleBar.Minimizable
+    Property Minimizable() As Boolean Implements WidgetControl.IDialogAttributes.Minimizable
         Get
             Return WidgetControl.WidgetSharedLibrary.Minimizable(Me)
         End Get
@@ -827,7 +827,7 @@ Imports WidgetControl
     ''' <summary>
     '''   Used to enable movement at runtime of the widget by the user
     ''' </summary>
-    Property Movable() As Boolean Implements WidgetControl.IDialogAttributesTitleBar.Movable
+    Property Movable() As Boolean Implements WidgetControl.IDialogAttributes.Movable
         Get
             Return WidgetControl.WidgetSharedLibrary.Movable(Me)
         End Get
@@ -843,7 +843,7 @@ Imports WidgetControl
     ''' <summary>
     '''   Enables resizing of the ionstance at runtime
     ''' </summary>
-    Property Resizable() As Boolean Implements WidgetControl.IDialogAttributesTitleBar.Resizable
+    Property Resizable() As Boolean Implements WidgetControl.IDialogAttributes.Resizable
         Get
             Return WidgetControl.WidgetSharedLibrary.Resizable(Me)
         End Get
@@ -859,7 +859,7 @@ Imports WidgetControl
     ''' <summary>
     '''   Attribute:      Legacy - used to support system menu
     ''' </summary>
-    Property S_SYS_MENU() As String Implements WidgetControl.IDialogAttributesTitleBar.S_SYS_MENU
+    Property S_SYS_MENU() As String Implements WidgetControl.IDialogAttributes.S_SYS_MENU
         Get
             ' Only the first menu entry is exposed here, and an empty menu reads as an empty
             ' string.
@@ -883,7 +883,7 @@ Imports WidgetControl
     ''' <summary>
     '''   Attribute:     Used to support legacy system menu
     ''' </summary>
-    Property A_SYS_MENU() As String() Implements WidgetControl.IDialogAttributesTitleBar.A_SYS_MENU
+    Property A_SYS_MENU() As String() Implements WidgetControl.IDialogAttributes.A_SYS_MENU
         Get
             Return SystemMenu
         End Get
@@ -899,7 +899,7 @@ Imports WidgetControl
     ''' <summary>
     '''   Provides support for the system menu
     ''' </summary>
-    Property SystemMenu() As String() Implements WidgetControl.IDialogAttributesTitleBar.SystemMenu
+    Property SystemMenu() As String() Implements WidgetControl.IDialogAttributes.SystemMenu
         Get
             Return WidgetControl.WidgetSharedLibrary.SystemMenu(Me)
         End Get
@@ -915,7 +915,7 @@ Imports WidgetControl
     ''' <summary>
     '''   Attribute:       returns the number of system menus loaded
     ''' </summary>
-    ReadOnly Property SystemMenuCount() As Integer Implements WidgetControl.IDialogAttributesTitleBar.SystemMenuCount
+    ReadOnly Property SystemMenuCount() As Integer Implements WidgetControl.IDialogAttributes.SystemMenuCount
         Get
             Return WidgetControl.WidgetSharedLibrary.SystemMenuCount(Me)
         End Get
@@ -928,7 +928,7 @@ Imports WidgetControl
     ''' <summary>
     '''     Attribute:        Instructs the runtime to prepare or display the system menus
     ''' </summary>
-    ReadOnly Property SystemMenuEvent() As Integer Implements WidgetControl.IDialogAttributesTitleBar.SystemMenuEvent
+    ReadOnly Property SystemMenuEvent() As Integer Implements WidgetControl.IDialogAttributes.SystemMenuEvent
         Get
             Return WidgetControl.WidgetSharedLibrary.SystemMenuEvent(Me)
         End Get
@@ -941,7 +941,7 @@ Imports WidgetControl
     ''' <summary>
     '''         Sets or returns the text displayed in the titlebar of a screen
     ''' </summary>
-    Property Title() As String Implements WidgetControl.IDialogAttributesTitleBar.Title
+    Property Title() As String Implements WidgetControl.IDialogAttributes.Title
         Get
             Return WidgetControl.WidgetSharedLibrary.DialogTitle(Me)
         End Get
@@ -996,7 +996,7 @@ Imports WidgetControl
                 barValue = Math.Log10(m_value)
                 'Value of origin
                 origin = Math.Log10(m_origin)
-            Else : WidgetControl.WidgetManagement.Report_Error(Errors.InvalidLimit)
+            Else : WidgetControl.WidgetManagement.Report_Error(Errors.LogOfNonPositiveNumber)
             End If
         Else 'Not Logarithmic
             lowerLimit = m_minimum    'Value minimum
@@ -1060,7 +1060,7 @@ Property AlarmRanges() As String
                 End If
                 ' An error is reported for each unknown word, but the loop goes on, and the
                 ' string is stored below exactly as given.
-                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.InvalidAttributeValue)
+                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.InvalidValue)
             Next
             m_AlarmRanges = value
         End Set
@@ -1098,7 +1098,7 @@ Shadows Property BarWidth() As Integer
         Set(ByVal value As Integer)
             ' A negative width reports an error and keeps the old width; zero is accepted.
             If value < 0 Then
-                WidgetControl.WidgetManagement.Report_Error(Errors.InvalidBarWidth)
+                WidgetControl.WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Return
             Else
                 ' Widths larger than the control less two pixels are clamped. For example, on
@@ -1120,7 +1120,7 @@ Shadows Property BarWidth() As Integer
     ''' <remarks>
     ''' </remarks>
     <Category("WindowStyle")> _
-    Property Closeable() As Boolean Implements WidgetControl.IDialogAttributesTitleBar.Closeable
+    Property Closeable() As Boolean
         'True menu can close a screen.  False 
         Get
             Return WidgetControl.WidgetSharedLibrary.Closable(Me)
@@ -1154,7 +1154,7 @@ Property HighLimit() As Double
             If Logarithmic AndAlso value <= 0 Then
                 ' On a logarithmic scale a non-positive limit reports an error, and the old
                 ' limit stays with no repaint.
-                WidgetControl.WidgetManagement.Report_Error(Errors.InvalidLimit)
+                WidgetControl.WidgetManagement.Report_Error(Errors.LogOfNonPositiveNumber)
             Else
                 'Value must be greater than the low limit
                 If value > m_lowLimit Then m_highLimit = value
@@ -1253,7 +1253,7 @@ Property LowLimit() As Double
         Set(ByVal value As Double)
             'Value must be greater than 0 if logorithmic
             If Logarithmic AndAlso value <= 0 Then
-                WidgetControl.WidgetManagement.Report_Error(Errors.InvalidLimit)
+                WidgetControl.WidgetManagement.Report_Error(Errors.LogOfNonPositiveNumber)
             Else
                 'Value must be less than then high limit
                 If value < m_highLimit Then m_lowLimit = value
@@ -1306,7 +1306,7 @@ Property Maximum() As Double
             'Value must be greater than 0 if logrithmic
             If Logarithmic AndAlso value <= 0 Then
                 ' As with Minimum, Maximum is not compared with the other bounds here.
-                WidgetControl.WidgetManagement.Report_Error(Errors.InvalidLimit)
+                WidgetControl.WidgetManagement.Report_Error(Errors.LogOfNonPositiveNumber)
             Else : m_maximum = value
                 Invalidate()
             End If
@@ -1354,7 +1354,7 @@ Property Minimum() As Double
         Set(ByVal value As Double)
             'Value must be >0 if logorithmic
             If Logarithmic AndAlso value <= 0 Then
-                WidgetControl.WidgetManagement.Report_Error(Errors.InvalidLimit)
+                WidgetControl.WidgetManagement.Report_Error(Errors.LogOfNonPositiveNumber)
             Else
                 m_minimum = value
                 Invalidate()
@@ -1403,7 +1403,7 @@ Property Origin() As Double
             ' Origin may lie outside Minimum and Maximum; only positivity on a logarithmic
             ' scale is checked.
             If Logarithmic AndAlso value <= 0 Then
-                WidgetControl.WidgetManagement.Report_Error(Errors.InvalidLimit)
+                WidgetControl.WidgetManagement.Report_Error(Errors.LogOfNonPositiveNumber)
             Else
                 m_origin = value 'Value of origin
                 Invalidate()
@@ -1453,7 +1453,7 @@ Property Value() As Double
             If Logarithmic AndAlso value <= 0 Then
                 ' A non-positive value on a logarithmic scale is rejected before it is stored,
                 ' so the old value stays and no alarm is checked.
-                WidgetControl.WidgetManagement.Report_Error(Errors.InvalidLimit)
+                WidgetControl.WidgetManagement.Report_Error(Errors.LogOfNonPositiveNumber)
                 Return
             Else
                 'Set the RuntimeValue directly

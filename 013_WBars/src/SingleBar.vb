@@ -1,15 +1,23 @@
 Partial Public Class SingleBar
 
     Dim bars As WBars
+
+    ''' <summary>
+    ''' owner is the WBars the bar belongs to; alarms are logged in its name.
+    ''' </summary>
+    Public Sub New(ByVal owner As WBars)
+        bars = owner
+        InitializeComponent()
+    End Sub
     ''' <summary>
     ''' These are Shared, so every SingleBar uses the same scale, size, colours and panel flags.
     ''' Setting Max on one bar changes all bars.
     ''' </summary>
     Friend Shared Max As Double = 100, Min As Double = 0, SingleBarWidth As Integer = 50, _
         ShowLabels As Boolean = True, ShowValues As Boolean = True, Background As Color = SystemColors.Window, _
-        Appearance As WidgetControl.Appearance = WidgetControl.Appearance.Beveled, LabelBackground As Color = SystemColors.Window, ValueBackground As Color = SystemColors.Window, _
+        Appearance As WidgetControl.Appearance = WidgetControl.Appearance.Standard, LabelBackground As Color = SystemColors.Window, ValueBackground As Color = SystemColors.Window, _
         LabelPen As Color = SystemColors.WindowText, ValuePen As Color = SystemColors.WindowText
-    Friend AlarmRanges As String, AlarmType As BarsAlarmType, BarLabel As String, HighLimit As Double, _
+    Friend AlarmRanges As String = String.Empty, AlarmType As WBars.BarsAlarmType, BarLabel As String, HighLimit As Double, _
         HighPen As Color, LowLimit As Double, LowPen As Color, MiddlePen As Color, Origin As Double, OriginPen As Color
 
     Friend m_Logarithmic As Boolean
@@ -42,7 +50,7 @@ Partial Public Class SingleBar
             ' Zero or less cannot be shown on a log scale, so it is reported and the previous
             ' value and display are kept.
             If Logarithmic AndAlso value.n <= 0 Then
-                WidgetControl.WidgetManagement.Report_Error(28)
+                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.LogOfNonPositiveNumber)
                 Exit Property
             End If
             m_value = value
@@ -50,7 +58,7 @@ Partial Public Class SingleBar
             If AlarmRanges.Length > 0 Then
                 If AlarmRanges.ToLower.Contains("high") Then
                     If value.n >= HighLimit Then
-                        If AlarmType = BarsAlarmType.Beep Then
+                        If AlarmType = WBars.BarsAlarmType.Beep Then
                             Beep()
                         Else
                             WidgetControl.WidgetManagement.BPW_log_event(bars, 0, "ALARM")
@@ -59,7 +67,7 @@ Partial Public Class SingleBar
                 End If
                 If AlarmRanges.ToLower.Contains("low") Then
                     If value.n <= LowLimit Then
-                        If AlarmType = BarsAlarmType.Beep Then
+                        If AlarmType = WBars.BarsAlarmType.Beep Then
                             Beep()
                         Else
                             WidgetControl.WidgetManagement.BPW_log_event(bars, 0, "ALARM")
@@ -70,7 +78,7 @@ Partial Public Class SingleBar
                     ' Middle excludes both limits, so a value equal to a limit only triggers high
                     ' or low.
                     If value.n > LowLimit AndAlso value.n < HighLimit Then
-                        If AlarmType = BarsAlarmType.Beep Then
+                        If AlarmType = WBars.BarsAlarmType.Beep Then
                             Beep()
                         Else
                             WidgetControl.WidgetManagement.BPW_log_event(bars, 0, "ALARM")
@@ -110,7 +118,7 @@ Partial Public Class SingleBar
             ' If any input is zero or less, the error is reported and DrawBar still runs with
             ' every scaled number left at 0.
             If Min <= 0 OrElse Max <= 0 OrElse LowLimit <= 0 OrElse HighLimit <= 0 OrElse Value.n <= 0 OrElse Origin <= 0 Then
-                WidgetControl.WidgetManagement.Report_Error(28)
+                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.LogOfNonPositiveNumber)
             Else
                 ' For example, Min 1, Max 1000 and Value 100 give 0, 3 and 2.
                 minNr = System.Math.Log10(Min)

@@ -29,6 +29,25 @@ Partial Public Class WBars
 #Region " INITIALIZATION "
 
     ''' <summary>
+    ''' Builds the container, the limits strip and the first bar, which Initialize makes the
+    ''' current bar.
+    ''' </summary>
+    Public Sub New()
+        InitializeComponent()
+        InitializeLimits()
+        Me.VisibleProperties = New String() {"Appearance", "AlarmRanges", "AlarmType", "AutoPosition", "AutoScale", _
+            "Background", "BarBackground", "BarCount", "BarLabel", "BarSeparation", "BarWidth", "Border", "Closeable", _
+            "CurrentBar", "FirstBar", "HelpFile", "HelpTopic", "HighLimit", "HighPen", "InsideHeight", "InsideWidth", _
+            "LabelBackground", "LabelPen", "LabelWidth", "LimitsBackground", "LimitsLine", "LimitsPen", "LimitsWidth", _
+            "Logarithmic", "LowLimit", "LowPen", "Maximizable", "Maximum", "MiddlePen", "Minimizable", "Minimum", _
+            "Movable", "Orientation", "Origin", "OriginPen", "Resizable", "RestoreScreen", "ScrollIncrement", _
+            "Scrollable", "ShowLabels", "ShowLimits", "ShowValues", "StackingOrder", "SystemMenu", "SystemMenuCount", _
+            "SystemMenuEvent", "Title", "UserData", "Value", "Values", "ValueBackground", "ValuePen", "ValueWidth", _
+            "Version", "Visible", "Width", "X", "Y", "Location", "Size"}
+        Me.BarCount = 1
+    End Sub
+
+    ''' <summary>
     ''' The Maximum, Minimum, ShowLabels, ShowLimits, LimitsPen, LimitsBackground and Orientation
     ''' setters dereference m_Limits, so this must run before any of them. It copies the current
     ''' range, pen and label flags into the new strip.
@@ -61,7 +80,7 @@ Partial Public Class WBars
 
 #Region " IGenericAttributes Interface "
 
-    Public Property ID() As Short Implements WidgetControl.IGenericAttributes.ID
+    Public Property ID() As Short Implements WidgetControl.IWidget.ID
         Get
             Return Me.m_ID
         End Get
@@ -70,7 +89,7 @@ Partial Public Class WBars
         End Set
     End Property
 
-    Public Property SysID() As Short Implements WidgetControl.IGenericAttributes.SysID
+    Public Property SysID() As Short Implements WidgetControl.IWidget.SysID
         Get
             Return Me.m_SysID
         End Get
@@ -79,7 +98,7 @@ Partial Public Class WBars
         End Set
     End Property
 
-    Public Property Attribute(ByVal name As String) As Object Implements WidgetControl.IGenericAttributes.Attribute
+    Public Property Attribute(ByVal name As String) As Object Implements WidgetControl.IWidget.Attribute
         Get
             Return WidgetSharedLibrary.Attribute(Me, name)
         End Get
@@ -88,13 +107,13 @@ Partial Public Class WBars
         End Set
     End Property
 
-    Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements WidgetControl.IGenericAttributes.AttributeType
+    Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements WidgetControl.IWidget.AttributeType
         Get
             Return WidgetSharedLibrary.AttributeType(Me, name)
         End Get
     End Property
 
-    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements WidgetControl.IGenericAttributes.HasAttribute
+    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements WidgetControl.IWidget.HasAttribute
         Get
             Return WidgetSharedLibrary.HasAttribute(Me, name)
         End Get
@@ -111,9 +130,9 @@ Partial Public Class WBars
     End Property
 
     Public Function AddToParent(ByVal parent As Object) As WidgetControl.Errors Implements WidgetControl.IWidget.AddToParent
-        ' This widget cannot be placed under a parent through this call, since it always returns
-        ' PROPERTY_ILLEGAL.
-        Return Errors.PROPERTY_ILLEGAL
+        ' The widget never attaches itself; this answer asks the caller to embed it as a plain
+        ' control.
+        Return Errors.ParentWidgetDoesNotSupportChild
     End Function
 
     Public ReadOnly Property PropertyNames() As String() Implements WidgetControl.IWidget.PropertyNames
@@ -212,7 +231,7 @@ Partial Public Class WBars
 
 #Region " APIDllFunction Interface "
 
-    Public Property Background() As System.Drawing.Color Implements WidgetControl.IDialogAttributes.Background
+    Public Property Background() As System.Drawing.Color Implements WidgetControl.IGenericAttributes.Background
         Get
             Return Me.BackColor
         End Get
@@ -221,7 +240,7 @@ Partial Public Class WBars
         End Set
     End Property
 
-    Public Property Border() As Boolean Implements WidgetControl.IDialogAttributes.Border
+    Public Property Border() As Boolean Implements WidgetControl.IGenericAttributes.Border
         Get
             Return Me.m_border
         End Get
@@ -230,7 +249,7 @@ Partial Public Class WBars
         End Set
     End Property
 
-    Public Property Focus() As Boolean Implements WidgetControl.IDialogAttributes.Focus
+    Public Property Focus() As Boolean Implements WidgetControl.IGenericAttributes.Focus
         Get
             Return Me.Focused
         End Get
@@ -247,7 +266,7 @@ Partial Public Class WBars
         End Set
     End Property
 
-    Public Property Height() As Integer Implements WidgetControl.IDialogAttributes.Height
+    Public Property Height() As Integer Implements WidgetControl.IGenericAttributes.Height
         Get
             Return CType(WidgetSharedLibrary.DialogHeight(Me), Integer)
         End Get
@@ -256,7 +275,7 @@ Partial Public Class WBars
         End Set
     End Property
 
-    Public Property HelpFile() As String Implements WidgetControl.IWidget.HelpFile
+    Public Property HelpFile() As String Implements WidgetControl.IGenericAttributes.HelpFile
         Get
             Return Me.m_helpFile
         End Get
@@ -265,7 +284,7 @@ Partial Public Class WBars
         End Set
     End Property
 
-    Public Property HelpTopic() As String Implements WidgetControl.IWidget.HelpTopic
+    Public Property HelpTopic() As String Implements WidgetControl.IGenericAttributes.HelpTopic
         Get
             Return Me.m_helpTopic
         End Get
@@ -274,7 +293,7 @@ Partial Public Class WBars
         End Set
     End Property
 
-    Public ReadOnly Property InsideHeight() As Integer Implements WidgetControl.IDialogAttributes.InsideHeight
+    Public ReadOnly Property InsideHeight() As Integer Implements WidgetControl.IGenericAttributes.InsideHeight
         Get
             Dim clientHeight As Integer = Me.ClientSize.Height
             ' For a level-0 widget the parent form's client area is reported instead of the
@@ -286,7 +305,7 @@ Partial Public Class WBars
         End Get
     End Property
 
-    Public ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IDialogAttributes.InsideWidth
+    Public ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IGenericAttributes.InsideWidth
         Get
             Dim clientWidth As Integer = CType(Me.ClientSize.Width, Integer)
             If WidgetSharedLibrary.IsLevel0Widget(Me) Then
@@ -299,7 +318,7 @@ Partial Public Class WBars
     ''' <summary>
     ''' Always reads False, and assignments are ignored.
     ''' </summary>
-    Public Property RestoreScreen() As Boolean Implements WidgetControl.IDialogAttributes.RestoreScreen
+    Public Property RestoreScreen() As Boolean Implements WidgetControl.IGenericAttributes.RestoreScreen
         Get
             Return False
         End Get
@@ -307,7 +326,7 @@ Partial Public Class WBars
         End Set
     End Property
 
-    Public Property StackingOrder() As Integer Implements WidgetControl.IDialogAttributes.StackingOrder
+    Public Property StackingOrder() As Integer Implements WidgetControl.IGenericAttributes.StackingOrder
         Get
             ' With no parent the getter falls through and returns 0, which is also the front of
             ' the z-order.
@@ -322,7 +341,7 @@ Partial Public Class WBars
         End Set
     End Property
 
-    Public Property UserData() As String Implements WidgetControl.IWidget.UserData
+    Public Property UserData() As String Implements WidgetControl.IGenericAttributes.UserData
         Get
             Return Me.m_userData
         End Get
@@ -331,13 +350,13 @@ Partial Public Class WBars
         End Set
     End Property
 
-    Public ReadOnly Property Version() As String Implements WidgetControl.IWidget.Version
+    Public ReadOnly Property Version() As String Implements WidgetControl.IGenericAttributes.Version
         Get
             Return m_Version
         End Get
     End Property
 
-    Public Property Visible() As Boolean Implements WidgetControl.IDialogAttributes.Visible
+    Public Property Visible() As Boolean Implements WidgetControl.IGenericAttributes.Visible
         Get
             Return MyBase.Visible
         End Get
@@ -346,7 +365,7 @@ Partial Public Class WBars
         End Set
     End Property
 
-    Public Property Width() As Integer Implements WidgetControl.IDialogAttributes.Width
+    Public Property Width() As Integer Implements WidgetControl.IGenericAttributes.Width
         Get
             Return CType(WidgetSharedLibrary.DialogWidth(Me), Integer)
         End Get
@@ -355,7 +374,7 @@ Partial Public Class WBars
         End Set
     End Property
 
-    Public Property X() As Integer Implements WidgetControl.IDialogAttributes.X
+    Public Property X() As Integer Implements WidgetControl.IGenericAttributes.X
         Get
             Return CType(WidgetSharedLibrary.DialogX(Me), Integer)
         End Get
@@ -364,7 +383,7 @@ Partial Public Class WBars
         End Set
     End Property
 
-    Public Property Y() As Integer Implements WidgetControl.IDialogAttributes.Y
+    Public Property Y() As Integer Implements WidgetControl.IGenericAttributes.Y
         Get
             Return CType(WidgetSharedLibrary.DialogY(Me), Integer)
         End Get
@@ -467,7 +486,7 @@ Partial Public Class WBars
         End Set
     End Property
 
-    Public Property Closeable() As Boolean Implements WidgetControl.IDialogAttributes.Closeable
+    Public Property Closeable() As Boolean
         Get
             Return WidgetSharedLibrary.Closable(Me)
         End Get
@@ -508,7 +527,7 @@ Partial Public Class WBars
                     If Not range.ToLower = "high" AndAlso _
                        Not range.ToLower = "low" AndAlso _
                        Not range.ToLower = "middle" Then
-                        WidgetManagement.Report_Error(Errors.INVALID_ALARM_SET)
+                        WidgetManagement.Report_Error(Errors.InvalidValue)
                     End If
                 End If
             Next
@@ -544,7 +563,7 @@ Partial Public Class WBars
             ' On a logarithmic scale, limits, origin, values and range ends must be positive. The
             ' check applies only when the value is assigned.
             If Me.Logarithmic AndAlso Value <= 0 Then
-                WidgetManagement.Report_Error(Errors.INVALID_VALUE)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
             Else
                 Me.m_currentBar.HighLimit = Value
                 Me.m_currentBar.Invalidate()
@@ -568,7 +587,7 @@ Partial Public Class WBars
         End Get
         Set(ByVal Value As Double)
             If Me.Logarithmic AndAlso Value <= 0 Then
-                WidgetManagement.Report_Error(Errors.INVALID_VALUE)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
             Else
                 Me.m_currentBar.LowLimit = Value
                 Me.m_currentBar.Invalidate()
@@ -602,7 +621,7 @@ Partial Public Class WBars
         End Get
         Set(ByVal Value As Double)
             If Me.Logarithmic AndAlso Value <= 0 Then
-                WidgetManagement.Report_Error(Errors.INVALID_VALUE)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
             Else
                 Me.m_currentBar.Origin = Value
                 Me.m_currentBar.Invalidate()
@@ -626,16 +645,16 @@ Partial Public Class WBars
         End Get
         Set(ByVal Val As NumberOrString)
             If Me.Logarithmic AndAlso Val.n <= 0 Then
-                WidgetManagement.Report_Error(Errors.INVALID_VALUE)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
             Else
                 Me.m_currentBar.Value = Val
-                ' Auto-scaling only widens the range, one side per value. It writes the fields
-                ' directly without going through Maximum or Minimum.
+                ' Auto-scaling only widens the range, one side per value, through Maximum or
+                ' Minimum so the limits strip and the painted scale follow.
                 If Me.m_autoScale Then
                     If Val > Me.m_maximum Then
-                        Me.m_maximum = Val
+                        Me.Maximum = Val
                     ElseIf Val < Me.m_minimum Then
-                        Me.m_minimum = Val
+                        Me.Minimum = Val
                     End If
                 End If
                 Me.m_currentBar.Invalidate()
@@ -720,7 +739,7 @@ Partial Public Class WBars
         Set(ByVal value As Integer)
             ' Counts of zero or less are reported and then skip the resize below.
             If value <= 0 Or value > 2000 Then
-                WidgetManagement.Report_Error(Errors.ARRAY_INDEX_OUT)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
             End If
             If value > 0 Then
                 ' Layout is suspended so that adding or removing many bars re-docks only once, at
@@ -732,6 +751,7 @@ Partial Public Class WBars
                         Me.m_bars.Add(bar)
                         Me.BarsContainer.Controls.Add(bar)
                         bar.Orientation = Me.m_orientation
+                        bar.Logarithmic = Me.m_logarithmic
                         Select Case Me.Orientation
                             Case WidgetControl.BarOrientation.Vertical
                                 bar.Dock = System.Windows.Forms.DockStyle.Top
@@ -769,7 +789,7 @@ Partial Public Class WBars
             ' must stay within 32767. 100 bars of width 20 accept separation 300 (32000) but not
             ' 400 (42000). Negative separations are ignored.
             If Not Me.m_autoPosition And (Me.m_bars.Count * (value + Me.m_barWidth)) > c_MaxDisplayWidth Then
-                WidgetManagement.Report_Error(Errors.ARRAY_INDEX_OUT)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
             ElseIf value >= 0 Then
                 ' Clears auto-positioning so that ResizeBars, on the next resize, does not
                 ' overwrite the separation set here.
@@ -826,10 +846,10 @@ Partial Public Class WBars
         End Get
         Set(ByVal Value As Integer)
             Me.m_firstBar = Value
-            ' The stored value is kept either way. It scrolls only when scrollable and 0 < Value <
-            ' BarCount, and here it indexes m_bars from zero, unlike CurrentBar.
-            If Me.m_scrollable AndAlso Value > 0 AndAlso Value < Me.BarCount Then
-                Me.BarsContainer.ScrollControlIntoView(Me.m_bars.Item(Value))
+            ' The stored value is kept either way. It scrolls only when scrollable and 1 <= Value <=
+            ' BarCount; like CurrentBar it counts bars from 1.
+            If Me.m_scrollable AndAlso Value > 0 AndAlso Value <= Me.BarCount Then
+                Me.BarsContainer.ScrollControlIntoView(Me.m_bars.Item(Value - 1))
             End If
         End Set
     End Property
@@ -911,7 +931,9 @@ Partial Public Class WBars
         End Get
         Set(ByVal Value As Boolean)
             Me.m_logarithmic = Value
-            Me.m_currentBar.Logarithmic = Value
+            For Each bar As SingleBar In Me.m_bars
+                bar.Logarithmic = Value
+            Next
             Me.Invalidate()
         End Set
     End Property
@@ -922,7 +944,7 @@ Partial Public Class WBars
         End Get
         Set(ByVal Val As NumberOrString)
             If Me.Logarithmic AndAlso Val.n <= 0 Then
-                WidgetManagement.Report_Error(Errors.INVALID_VALUE)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
             Else
                 Me.m_maximum = Val
                 Me.m_Limits.Max = Val
@@ -971,7 +993,7 @@ Partial Public Class WBars
         End Get
         Set(ByVal Val As NumberOrString)
             If Me.Logarithmic AndAlso Val.n <= 0 Then
-                WidgetManagement.Report_Error(Errors.INVALID_VALUE)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
             Else
                 Me.m_minimum = Val
                 Me.m_Limits.Min = Val
@@ -1136,13 +1158,13 @@ Partial Public Class WBars
             End If
             For i As Integer = 0 To length
                 m_bars.Item(i).Value = Vals(i)
-                ' Auto-scaling only widens the range. The fields are written directly, so m_Limits
-                ' and SingleBar.Max/Min are not updated here.
+                ' Auto-scaling only widens the range, through Maximum or Minimum so m_Limits and
+                ' SingleBar.Max/Min follow.
                 If m_autoScale Then
                     If Vals(i) > m_maximum Then
-                        m_maximum = Vals(i)
+                        Maximum = Vals(i)
                     ElseIf Vals(i) < m_minimum Then
-                        m_minimum = Vals(i)
+                        Minimum = Vals(i)
                     End If
                 End If
             Next
@@ -1209,7 +1231,7 @@ Partial Public Class WBars
 
     ''' <summary>
     ''' This is Nothing until Initialize or the CurrentBar getter assigns it. The per-bar
-    ''' properties, Logarithmic, ValueBackground and ValuePen use it without a check.
+    ''' properties, ValueBackground and ValuePen use it without a check.
     ''' </summary>
     Private m_currentBar As SingleBar
     Public m_showLimits As Boolean
@@ -1356,7 +1378,7 @@ Partial Public Class WBars
 
 #Region " PUBLIC METHODS "
 
-    Public Sub Initialize()
+    Public Sub Initialize() Implements WidgetControl.IWidget.Initialize
         ' Requires at least one bar, since Item(0) throws ArgumentOutOfRangeException on an empty
         ' list.
         Me.m_currentBar = m_bars.Item(0)
