@@ -14,7 +14,7 @@ Public Class WPanel
         BorderStyle = Windows.Forms.BorderStyle.FixedSingle
     End Sub
 
-    Public Sub Initialize()
+    Public Sub Initialize() Implements IWidget.Initialize
         ' The title is set here and not in the constructor, so it goes through DialogTitle only
         ' when the runtime calls Initialize.
         Title = "Panel"
@@ -50,7 +50,7 @@ Public Class WPanel
         End Set
     End Property
 
-    Property Attribute(ByVal name As String) As Object Implements IGenericAttributes.Attribute, IWidget.Attribute
+    Property Attribute(ByVal name As String) As Object Implements IBPlusBase.Attribute
         Get
             Return WidgetSharedLibrary.Attribute(Me, name)
         End Get
@@ -59,13 +59,13 @@ Public Class WPanel
         End Set
     End Property
 
-    ReadOnly Property AttributeType(ByVal name As String) As Type Implements IGenericAttributes.AttributeType, IWidget.AttributeType
+    ReadOnly Property AttributeType(ByVal name As String) As Type Implements IBPlusBase.AttributeType
         Get
             Return WidgetSharedLibrary.AttributeType(Me, name)
         End Get
     End Property
 
-    ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements IGenericAttributes.HasAttribute, IWidget.HasAttribute
+    ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements IBPlusBase.HasAttribute
         Get
             Return WidgetSharedLibrary.HasAttribute(Me, name)
         End Get
@@ -78,8 +78,8 @@ Public Class WPanel
     End Property
 
     Function AddToParent(ByVal parent As Object) As Errors Implements IWidget.AddToParent
-        ' This always returns ERR_NO_SUCH_ATTR, whatever parent is passed.
-        Return Errors.ERR_NO_SUCH_ATTR
+        ' This always answers the embed code, so the system widget embeds the panel in its parent.
+        Return Errors.ParentWidgetDoesNotSupportChild
     End Function
 
     Shared ReadOnly Property WidgetName() As String
@@ -105,7 +105,7 @@ Public Class WPanel
     ''' scripts and the descriptors shown. Properties such as ID, SysID, S_SYS_MENU and A_SYS_MENU
     ''' are not listed.
     ''' </summary>
-    Public ReadOnly Property PropertyNames() As String() Implements IGenericAttributes.PropertyNames
+    Public ReadOnly Property PropertyNames() As String() Implements IWidget.PropertyNames
         Get
             ' Return an array of the names of all properties that this widget has.
             Return VisibleProperties
@@ -191,7 +191,7 @@ Public Class WPanel
 
 #Region "IDialogAttributes"
 
-    Property Background() As System.Drawing.Color Implements IDialogAttributes.Background
+    Property Background() As System.Drawing.Color Implements IGenericAttributes.Background
         Get
             Return BackColor
         End Get
@@ -200,7 +200,7 @@ Public Class WPanel
         End Set
     End Property
 
-    Property Border() As Boolean Implements IDialogAttributes.Border
+    Property Border() As Boolean Implements IGenericAttributes.Border
         Get
             Return BorderStyle = Windows.Forms.BorderStyle.FixedSingle
         End Get
@@ -213,7 +213,7 @@ Public Class WPanel
         End Set
     End Property
 
-    Property Focus() As Boolean Implements IDialogAttributes.Focus
+    Property Focus() As Boolean Implements IGenericAttributes.Focus
         Get
             ' The getter reads the panel's own Focused state, while the setter acts on the form.
             Return Focused
@@ -230,7 +230,7 @@ Public Class WPanel
         End Set
     End Property
 
-    Property Height() As Integer Implements IDialogAttributes.Height
+    Property Height() As Integer Implements IGenericAttributes.Height
         Get
             Return WidgetSharedLibrary.DialogHeight(Me)
         End Get
@@ -241,7 +241,7 @@ Public Class WPanel
 
     Private m_helpFile As String
 
-    Property HelpFile() As String Implements IDialogAttributes.HelpFile
+    Property HelpFile() As String Implements IGenericAttributes.HelpFile
         Get
             Return m_helpFile
         End Get
@@ -252,7 +252,7 @@ Public Class WPanel
 
     Private m_helpTopic As String
 
-    Property HelpTopic() As String Implements IDialogAttributes.HelpTopic
+    Property HelpTopic() As String Implements IGenericAttributes.HelpTopic
         Get
             Return m_helpTopic
         End Get
@@ -261,7 +261,7 @@ Public Class WPanel
         End Set
     End Property
 
-    ReadOnly Property InsideHeight() As Integer Implements IDialogAttributes.InsideHeight
+    ReadOnly Property InsideHeight() As Integer Implements IGenericAttributes.InsideHeight
         Get
             'get the height of any MenuStrip controls
             Dim menuHeight As Integer = 0
@@ -290,7 +290,7 @@ Public Class WPanel
         End Get
     End Property
 
-    ReadOnly Property InsideWidth() As Integer Implements IDialogAttributes.InsideWidth
+    ReadOnly Property InsideWidth() As Integer Implements IGenericAttributes.InsideWidth
         Get
             Dim width As Integer = ClientSize.Width
 
@@ -302,7 +302,7 @@ Public Class WPanel
         End Get
     End Property
 
-    Property RestoreScreen() As Boolean Implements IDialogAttributes.RestoreScreen
+    Property RestoreScreen() As Boolean Implements IGenericAttributes.RestoreScreen
         Get
             Return False
         End Get
@@ -311,7 +311,7 @@ Public Class WPanel
         End Set
     End Property
 
-    Property StackingOrder() As Integer Implements IDialogAttributes.StackingOrder
+    Property StackingOrder() As Integer Implements IGenericAttributes.StackingOrder
         Get
             ' With no parent the getter falls through and returns 0. Index 0 is the front of the
             ' Windows Forms z-order.
@@ -326,7 +326,7 @@ Public Class WPanel
 
     Private m_userData As String
 
-    Property UserData() As String Implements IDialogAttributes.UserData
+    Property UserData() As String Implements IGenericAttributes.UserData
         Get
             Return m_userData
         End Get
@@ -337,13 +337,13 @@ Public Class WPanel
 
     Private Const m_Version As String = "10.0"
 
-    ReadOnly Property Version() As String Implements IDialogAttributes.Version
+    ReadOnly Property Version() As String Implements IGenericAttributes.Version
         Get
             Return m_Version
         End Get
     End Property
 
-    Property Visible() As Boolean Implements IDialogAttributes.Visible
+    Property Visible() As Boolean Implements IGenericAttributes.Visible
         Get
             ' The getter reads the base state directly, while the setter goes through
             ' WidgetSharedLibrary.
@@ -354,7 +354,7 @@ Public Class WPanel
         End Set
     End Property
 
-    Property Width() As Integer Implements IDialogAttributes.Width
+    Property Width() As Integer Implements IGenericAttributes.Width
         Get
             Return WidgetSharedLibrary.DialogWidth(Me)
         End Get
@@ -363,7 +363,7 @@ Public Class WPanel
         End Set
     End Property
 
-    Property X() As Integer Implements IDialogAttributes.X
+    Property X() As Integer Implements IGenericAttributes.X
         Get
             Return WidgetSharedLibrary.DialogX(Me)
         End Get
@@ -372,7 +372,7 @@ Public Class WPanel
         End Set
     End Property
 
-    Property Y() As Integer Implements IDialogAttributes.Y
+    Property Y() As Integer Implements IGenericAttributes.Y
         Get
             Return WidgetSharedLibrary.DialogY(Me)
         End Get
@@ -386,7 +386,7 @@ Public Class WPanel
 
 #Region "Attributes"
     ''' <summary> Can the panel be maximized? </summary>
-    Property Maximizable() As Boolean
+    Property Maximizable() As Boolean Implements IDialogAttributes.Maximizable
         Get
             Return WidgetSharedLibrary.Maximizable(Me)
         End Get
@@ -396,7 +396,7 @@ Public Class WPanel
     End Property
 
     ''' <summary> Can the panel be minimized? </summary>
-    Property Minimizable() As Boolean
+    Property Minimizable() As Boolean Implements IDialogAttributes.Minimizable
         Get
             Return WidgetSharedLibrary.Minimizable(Me)
         End Get
@@ -406,7 +406,7 @@ Public Class WPanel
     End Property
 
     ''' <summary> Can the panel be moved? </summary>
-    Property Movable() As Boolean
+    Property Movable() As Boolean Implements IDialogAttributes.Movable
         Get
             Return WidgetSharedLibrary.Movable(Me)
         End Get
@@ -416,7 +416,7 @@ Public Class WPanel
     End Property
 
     ''' <summary> Can the panel be resized? </summary>
-    Property Resizable() As Boolean
+    Property Resizable() As Boolean Implements IDialogAttributes.Resizable
         Get
             Return WidgetSharedLibrary.Resizable(Me)
         End Get
@@ -426,7 +426,7 @@ Public Class WPanel
     End Property
 
     ''' <summary> The menu items for the system menu. </summary>
-    Property SystemMenu() As String()
+    Property SystemMenu() As String() Implements IDialogAttributes.SystemMenu
         Get
             Return WidgetSharedLibrary.SystemMenu(Me)
         End Get
@@ -436,7 +436,7 @@ Public Class WPanel
     End Property
 
     ''' <summary> The menu items for the system menu. </summary>
-    Property S_SYS_MENU() As String
+    Property S_SYS_MENU() As String Implements IDialogAttributes.S_SYS_MENU
         Get
             ' When the menu is empty the result is String.Empty, otherwise it is only the first
             ' item.
@@ -454,7 +454,7 @@ Public Class WPanel
     End Property
 
     ''' <summary> The menu items for the system menu. </summary>
-    Property A_SYS_MENU() As String()
+    Property A_SYS_MENU() As String() Implements IDialogAttributes.A_SYS_MENU
         Get
             Return SystemMenu
         End Get
@@ -464,21 +464,21 @@ Public Class WPanel
     End Property
 
     ''' <summary> The number of items in the system menu. </summary>
-    ReadOnly Property SystemMenuCount() As Integer
+    ReadOnly Property SystemMenuCount() As Integer Implements IDialogAttributes.SystemMenuCount
         Get
             Return WidgetSharedLibrary.SystemMenuCount(Me)
         End Get
     End Property
 
     ''' <summary> The index of the most recently selected system menu item. </summary>
-    ReadOnly Property SystemMenuEvent() As Integer
+    ReadOnly Property SystemMenuEvent() As Integer Implements IDialogAttributes.SystemMenuEvent
         Get
             Return WidgetSharedLibrary.SystemMenuEvent(Me)
         End Get
     End Property
 
     ''' <summary> The title of the dialog. </summary>
-    Property Title() As String
+    Property Title() As String Implements IDialogAttributes.Title
         Get
             Return WidgetSharedLibrary.DialogTitle(Me)
         End Get
@@ -510,7 +510,7 @@ Public Class WPanel
                     ' Refresh triggers a repaint, which also logs a REPAINT event.
                     Refresh()
                 Else
-                    WidgetManagement.Report_Error(Errors.ERR_PIC_FILE_NOT_FOUND)
+                    WidgetManagement.Report_Error(Errors.FileOrPathNotFound)
                 End If
             End If
         End Set
@@ -567,7 +567,7 @@ Public Class WPanel
             ' px of scroll area. Lengths above 32767 are refused and the previous size stays.
             Dim length As Integer = (value + 1) * ScrollHeightUnits
             If length > Short.MaxValue Then
-                WidgetManagement.Report_Error(Errors.ERR_BAD_SCROLL_VALUE)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Return
             End If
             AutoScrollMinSize = New Size(AutoScrollMinSize.Width, length)
@@ -584,7 +584,7 @@ Public Class WPanel
             ' Units must be between 1 and 32767. SmallChange is set to match so that one arrow
             ' click moves one unit.
             If value < 1 Or value > Short.MaxValue Then
-                WidgetManagement.Report_Error(Errors.ERR_BAD_SCROLL_VALUE)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Return
             End If
             m_ScrollHeightUnits = value
@@ -606,7 +606,7 @@ Public Class WPanel
             ElseIf Value = "TOP" Then
                 m_ScrollJustification = Value
             Else
-                WidgetManagement.Report_Error(Errors.ERR_BAD_SCROLL_VALUE)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
             End If
         End Set
     End Property
@@ -623,7 +623,7 @@ Public Class WPanel
         Set(ByVal value As Integer)
             Dim length As Integer = (value + 1) * ScrollWidthUnits
             If length > Short.MaxValue Then
-                WidgetManagement.Report_Error(Errors.ERR_BAD_SCROLL_VALUE)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Return
             End If
             AutoScrollMinSize = New Size(length, AutoScrollMinSize.Height)
@@ -638,7 +638,7 @@ Public Class WPanel
         End Get
         Set(ByVal value As Integer)
             If value < 1 Or value > Short.MaxValue Then
-                WidgetManagement.Report_Error(Errors.ERR_BAD_SCROLL_VALUE)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Return
             End If
             m_ScrollWidthUnits = value
@@ -658,7 +658,7 @@ Public Class WPanel
             ' The setter accepts only zero or negative units. They are converted to a positive
             ' pixel offset because AutoScrollPosition is assigned positive values.
             If value > 0 Or value < Short.MinValue Then
-                WidgetManagement.Report_Error(Errors.ERR_BAD_SCROLL_VALUE)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Return
             End If
             Dim length As Integer = Math.Abs(value) * ScrollWidthUnits
@@ -676,7 +676,7 @@ Public Class WPanel
         End Get
         Set(ByVal value As Integer)
             If value > 0 Or value < Short.MinValue Then
-                WidgetManagement.Report_Error(Errors.ERR_BAD_SCROLL_VALUE)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Return
             End If
             Dim length As Integer = Math.Abs(value) * ScrollHeightUnits
@@ -710,7 +710,7 @@ Public Class WPanel
                 AutoScroll = False
                 m_ResizeChildren = True
             Else
-                WidgetManagement.Report_Error(Errors.ERR_BAD_SCROLL_VALUE)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
             End If
         End Set
     End Property
@@ -732,8 +732,8 @@ Public Class WPanel
     Private Const EVENT_RESIZED As Integer = 0
     Private Const EVENT_REPAINT As Integer = 1
 
-    Private m_OldWidth As Integer = 50
-    Private m_OldHeight As Integer = 50
+    Private m_OldWidth As Integer = Math.Max(50, MyBase.Width)
+    Private m_OldHeight As Integer = Math.Max(50, MyBase.Height)
     ''' <summary>
     ''' Children are scaled from the last recorded size, not the previous Size value. Both sizes are
     ''' clamped to at least 50, so the divisor is never zero, and a panel shrunk below 50 scales its

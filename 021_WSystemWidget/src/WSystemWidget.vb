@@ -76,7 +76,7 @@ Public Class WSystemWidget
             If name.StartsWith("*") Then
                 WidgetSharedLibrary.Attribute(Me, name.Remove(0, 1)) = value
             ElseIf m_currentWidget IsNot Nothing Then
-                WidgetSharedLibrary.Attribute(m_currentWidget, name.Remove(0, 1)) = value
+                WidgetSharedLibrary.Attribute(m_currentWidget, name) = value
             End If
         End Set
     End Property
@@ -126,11 +126,11 @@ Public Class WSystemWidget
     ''' no form exists yet.
     ''' </summary>
     Public Function AddToParent(ByVal parent As Object) As Errors Implements IWidget.AddToParent
-        Dim ret As Errors = Errors.PARENT_NOT_SET
+        Dim ret As Errors = Errors.ParentWidgetDoesNotSupportChild
 
         If parent IsNot Nothing Then
             m_MyParent = parent
-            ret = Errors.OK
+            ret = Errors.Success
         End If
 
         Return ret
@@ -280,20 +280,20 @@ Public Class WSystemWidget
             ' Name must be set before Create, because the value here is only the creation
             ' expression.
             If String.IsNullOrEmpty(value) Then
-                WidgetManagement.Report_Error(Errors.UNRECOGNIZED_CREATION_EXPRESSION)
+                WidgetManagement.Report_Error(Errors.CannotLoadObjectFile)
                 Return
             End If
 
             If String.IsNullOrEmpty(m_Name) Then
                 'Widget name must be set before the create can proceed.
-                WidgetManagement.Report_Error(Errors.WIDGET_NAME_MISSING)
+                WidgetManagement.Report_Error(Errors.UndefinedWidget)
                 Return
             End If
 
             ' Duplicate full names are rejected before any native widget is created.
             If m_myWidgets.ContainsKey(m_Name) Then
                 'already exists; return with error
-                WidgetManagement.Report_Error(Errors.NAME_ALREADY_EXISTS)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
                 Return
             End If
 
@@ -453,7 +453,7 @@ Public Class WSystemWidget
 
                     ' PARENT_NOT_SET means the widget did not attach itself, so it is embedded as
                     ' a plain control. CType throws if the parent is not a Control.
-                    If myWidget.AddToParent(parent) = Errors.PARENT_NOT_SET Then
+                    If myWidget.AddToParent(parent) = Errors.ParentWidgetDoesNotSupportChild Then
                         Dim cntParent As Control = CType(parent, Control)
 
                         'Simple control embedding ... just add the parent to the child control's Controls collection
@@ -470,14 +470,15 @@ Public Class WSystemWidget
                             control.BringToFront()
                         End If
                     End If
+                    myWidget.Initialize()
                 Else
-                    WidgetManagement.Report_Error(Errors.OUT_OF_MEMORY)
+                    WidgetManagement.Report_Error(Errors.MemoryOverflow)
                 End If
             Else
-                WidgetManagement.Report_Error(Errors.BAD_PARENT)
+                WidgetManagement.Report_Error(Errors.WidgetMustHaveAParent)
             End If
         Else
-            WidgetManagement.Report_Error(Errors.UNRECOGNIZED_CREATION_EXPRESSION)
+            WidgetManagement.Report_Error(Errors.CannotLoadObjectFile)
         End If
 
         Return myWidget
@@ -530,7 +531,7 @@ Public Class WSystemWidget
             If File.Exists(value) Then
                 ReadFile(value)
             Else
-                WidgetManagement.Report_Error(Errors.NO_BP4_FILE)
+                WidgetManagement.Report_Error(Errors.FileOrPathNotFound)
             End If
         End Set
     End Property
@@ -662,13 +663,13 @@ Public Class WSystemWidget
                 End If
             Loop Until nextValueToRead Is Nothing
         Catch ae As ArgumentException
-            WidgetManagement.Report_Error(Errors.NO_BP4_FILE)
+            WidgetManagement.Report_Error(Errors.FileOrPathNotFound)
         Catch fn As FileNotFoundException
-            WidgetManagement.Report_Error(Errors.NO_BP4_FILE)
+            WidgetManagement.Report_Error(Errors.FileOrPathNotFound)
         Catch io As System.IO.IOException
-            WidgetManagement.Report_Error(Errors.IO_ERROR)
+            WidgetManagement.Report_Error(Errors.IOOperationNotAllowed)
         Catch oom As OutOfMemoryException
-            WidgetManagement.Report_Error(Errors.OUT_OF_MEMORY)
+            WidgetManagement.Report_Error(Errors.MemoryOverflow)
         Catch ex As Exception
         Finally
             ' Clearing the field makes ReadAnotherLine return an empty string once the load has
@@ -800,7 +801,7 @@ Public Class WSystemWidget
             ' trailing numbers, and the widget built so far is returned, possibly Nothing. With
             ' Nothing, ReadFile opens no block, so that widget's attribute lines are skipped until
             ' the next WIDGET line.
-            WidgetManagement.Report_Error(Errors.BAD_FUNCTION_NUMBER)
+            WidgetManagement.Report_Error(Errors.ImproperFileType)
         End Try
 
         Return newWidget

@@ -44,7 +44,7 @@ Public Class WPushButton
 
     End Sub
 
-    Public Sub Initialize()
+    Public Sub Initialize() Implements IWidget.Initialize
         Title = "PushButton"
         If WidgetSharedLibrary.IsLevel0Widget(Me) Then
             ' A button that is a level-0 widget gets 13 columns, an embedded one 10, and both get
@@ -122,7 +122,7 @@ Public Class WPushButton
     End Property
     Public Function AddToParent(ByVal parent As Object) As Errors Implements IWidget.AddToParent
         ' Adding this widget to a parent is always refused.
-        Return Errors.InvalidAttributeOrMethod
+        Return Errors.ParentWidgetDoesNotSupportChild
     End Function
 
     Public Shared ReadOnly Property WidgetName() As String
@@ -249,7 +249,7 @@ Public Class WPushButton
     End Function
 
     ' Properties 
-    Public Property Background() As System.Drawing.Color Implements IWidget.Background
+    Public Property Background() As System.Drawing.Color Implements IGenericAttributes.Background
         Get
             Return MyBase.BackColor
         End Get
@@ -258,7 +258,7 @@ Public Class WPushButton
         End Set
     End Property
 
-    Public Property Border() As Boolean Implements IWidget.Border
+    Public Property Border() As Boolean Implements IGenericAttributes.Border
         Get
             Return m_border
         End Get
@@ -270,7 +270,7 @@ Public Class WPushButton
     End Property
     Private m_border As Boolean = True
 
-    Public Property Focus() As Boolean Implements IWidget.Focus
+    Public Property Focus() As Boolean Implements IGenericAttributes.Focus
         Get
             Return MyBase.Focused
         End Get
@@ -286,7 +286,7 @@ Public Class WPushButton
         End Set
     End Property
 
-    Public Property Height() As Integer Implements IWidget.Height
+    Public Property Height() As Integer Implements IGenericAttributes.Height
         Get
             Return WidgetSharedLibrary.DialogHeight(Me)
         End Get
@@ -295,7 +295,7 @@ Public Class WPushButton
         End Set
     End Property
 
-    Public Property HelpFile() As String Implements IWidget.HelpFile
+    Public Property HelpFile() As String Implements IGenericAttributes.HelpFile
         Get
             Return m_helpFile
         End Get
@@ -304,7 +304,7 @@ Public Class WPushButton
         End Set
     End Property
     Private m_helpFile As String
-    Public Property HelpTopic() As String Implements IWidget.HelpTopic
+    Public Property HelpTopic() As String Implements IGenericAttributes.HelpTopic
         Get
             Return m_helpTopic
         End Get
@@ -314,7 +314,7 @@ Public Class WPushButton
     End Property
     Private m_helpTopic As String
 
-    Public ReadOnly Property InsideHeight() As Integer Implements IWidget.InsideHeight
+    Public ReadOnly Property InsideHeight() As Integer Implements IGenericAttributes.InsideHeight
         Get
             Dim insideHeightValue As Integer = ClientSize.Height
             If WidgetSharedLibrary.IsLevel0Widget(Me) Then
@@ -325,7 +325,7 @@ Public Class WPushButton
         End Get
     End Property
 
-    Public ReadOnly Property InsideWidth() As Integer Implements IWidget.InsideWidth
+    Public ReadOnly Property InsideWidth() As Integer Implements IGenericAttributes.InsideWidth
         Get
             Dim insideWidthValue As Integer = ClientSize.Width
             If WidgetSharedLibrary.IsLevel0Widget(Me) Then
@@ -335,7 +335,7 @@ Public Class WPushButton
         End Get
     End Property
 
-    Public Property RestoreScreen() As Boolean Implements IWidget.RestoreScreen
+    Public Property RestoreScreen() As Boolean Implements IGenericAttributes.RestoreScreen
         Get
             ' This always reads False. Values written to it are discarded.
             Return False
@@ -344,7 +344,7 @@ Public Class WPushButton
         End Set
     End Property
 
-    Public Property StackingOrder() As Integer Implements IWidget.StackingOrder
+    Public Property StackingOrder() As Integer Implements IGenericAttributes.StackingOrder
         Get
             ' The stacking order is the index in the parent's Controls list. With no parent the
             ' getter returns the Integer default of 0, and the setter does nothing.
@@ -359,7 +359,7 @@ Public Class WPushButton
         End Set
     End Property
 
-    Public Property UserData() As String Implements IWidget.UserData
+    Public Property UserData() As String Implements IGenericAttributes.UserData
         Get
             Return m_userData
         End Get
@@ -370,14 +370,14 @@ Public Class WPushButton
     Private m_userData As String  ' holds data from user.  Not used by us.
 
     Private Const m_Version As String = "10.0"
-    Public ReadOnly Property Version() As String Implements IWidget.Version
+    Public ReadOnly Property Version() As String Implements IGenericAttributes.Version
         Get
             ' The version is fixed at "10.0" for every instance.
             Return m_Version
         End Get
     End Property
 
-    Public Property Visible() As Boolean Implements IWidget.Visible
+    Public Property Visible() As Boolean Implements IGenericAttributes.Visible
         Get
             Return WidgetSharedLibrary.Visible(Me)
         End Get
@@ -386,7 +386,7 @@ Public Class WPushButton
         End Set
     End Property
 
-    Public Property Width() As Integer Implements IWidget.Width
+    Public Property Width() As Integer Implements IGenericAttributes.Width
         Get
             Return WidgetSharedLibrary.DialogWidth(Me)
         End Get
@@ -395,7 +395,7 @@ Public Class WPushButton
         End Set
     End Property
 
-    Public Property X() As Integer Implements IWidget.X
+    Public Property X() As Integer Implements IGenericAttributes.X
         Get
             Return WidgetSharedLibrary.DialogX(Me)
         End Get
@@ -404,7 +404,7 @@ Public Class WPushButton
         End Set
     End Property
 
-    Public Property Y() As Integer Implements IWidget.Y
+    Public Property Y() As Integer Implements IGenericAttributes.Y
         Get
             Return WidgetSharedLibrary.DialogY(Me)
         End Get
@@ -419,7 +419,7 @@ Public Class WPushButton
 
     Private m_hFont As IntPtr 'font handle for internal widget use.  Not Used by programmers
 
-    Public Property FONTS() As String Implements IDialogAttributes.FONTS
+    Public Property FONTS() As String
         Get
             Return WidgetManagement.WidgetGetFontSpec(m_hFont)
         End Get
@@ -488,7 +488,7 @@ Public Class WPushButton
         End Set
     End Property
     <System.Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Performance", "CA1811:AvoidUncalledPrivateCode")> _
-    Public Property S_SYS_MENU() As String
+    Public Property S_SYS_MENU() As String Implements IDialogAttributes.S_SYS_MENU
         Get
             ' An empty system menu reads as an empty string.
             If SystemMenu.Length = 0 Then Return String.Empty
@@ -502,7 +502,7 @@ Public Class WPushButton
         End Set
     End Property
     <System.Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Performance", "CA1811:AvoidUncalledPrivateCode")> _
-    Public Property A_SYS_MENU() As String()
+    Public Property A_SYS_MENU() As String() Implements IDialogAttributes.A_SYS_MENU
         Get
             Return SystemMenu
         End Get
@@ -532,7 +532,7 @@ Public Class WPushButton
         End Set
     End Property
 
-    Public Property Columns() As Integer Implements IDialogAttributes.Columns
+    Public Property Columns() As Integer
         Get
             Return WidgetSharedLibrary.DialogColumns(Me)
         End Get
@@ -541,7 +541,7 @@ Public Class WPushButton
         End Set
     End Property
 
-    Public Property Closeable() As Boolean Implements IDialogAttributes.Closeable
+    Public Property Closeable() As Boolean
         Get
             Return WidgetSharedLibrary.Closable(Me)
         End Get
@@ -576,7 +576,7 @@ Public Class WPushButton
             ' Lists longer than 256 entries are rejected whole and nothing changes, so the label
             ' cap matches the States limit.
             If value.Length > c_MaxStates Then
-                WidgetManagement.Report_Error(Errors.InvalidRelatedAttributeValue)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Return
             End If
             ' With no array yet, or a longer incoming list, the caller's array itself becomes
@@ -598,13 +598,13 @@ Public Class WPushButton
                 Next
             End If
 
-            ' Only this setter treats State as one-based. When State is 0, or greater than the
-            ' array length, the first label is shown.
-            If (m_Labels.Length >= State) AndAlso (State > 0) Then
+            ' The label of the zero-based State is shown; when State is past the array's end, the
+            ' first label is shown.
+            If m_State < m_Labels.Length Then
                 'Set the current Label to the current state.
-                Label = m_Labels(State - 1)
+                Text = m_Labels(m_State)
             Else
-                Label = m_Labels(0)
+                Text = m_Labels(0)
             End If
         End Set
     End Property
@@ -615,7 +615,7 @@ Public Class WPushButton
             ' On a level-0 widget this property is not usable, so it reports an error and reads as
             ' False.
             If WidgetSharedLibrary.IsLevel0Widget(Me) Then
-                WidgetManagement.Report_Error(Errors.ErrorNoTranslated)
+                WidgetManagement.Report_Error(Errors.AttributeNotAvailableToLevelZ)
                 ' BPW should report an error message "Error: In WPushButton.PanelDefault, this property is not usable when the pushbutton is a level-0 widget."                
                 Return False
             End If
@@ -629,14 +629,12 @@ Public Class WPushButton
         End Get
         Set(ByVal value As Boolean)
             Dim fm As Form
-            Dim cpnl As Panel
             If WidgetSharedLibrary.IsLevel0Widget(Me) Then
-                WidgetManagement.Report_Error(Errors.ErrorNoTranslated)
+                WidgetManagement.Report_Error(Errors.AttributeNotAvailableToLevelZ)
                 ' BPW should report an error message "Error: In WPushButton.PanelDefault, this property is not usable when the pushbutton is a level-0 widget."
                 Return
             End If
             fm = ImmediateParentForm()
-            cpnl = Parent
             If value Then
                 fm.AcceptButton = Me
             Else
@@ -688,7 +686,7 @@ Public Class WPushButton
             ' This code allows the user to select which state they want to 
             '  the button to display.
             If value < 0 Or value >= States Then
-                WidgetManagement.Report_Error(Errors.InvalidRelatedAttributeValue)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Return
             End If
             m_State = value
@@ -708,7 +706,7 @@ Public Class WPushButton
             Dim newLabels() As String
             ' Error when count < 1 or count > 256
             If value < 1 Or value > c_MaxStates Then
-                WidgetManagement.Report_Error(Errors.InvalidRelatedAttributeValue)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Return
             End If
             m_States = value

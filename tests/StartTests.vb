@@ -1,0 +1,311 @@
+Imports System.IO
+
+''' <summary>
+''' The system widget (021), and Panel (001) and PushButton (022), driven as the host drives them.
+''' </summary>
+Public Class StartTests
+
+    ''' <summary>
+    ''' A system widget attached to the host's client window, as the host example makes it.
+    ''' </summary>
+    Friend Shared Function NewSystem() As WSystemWidget.WSystemWidget
+        Dim s As New WSystemWidget.WSystemWidget()
+        s.AddToParent(WidgetManagement.GetClientWindow())
+        Return s
+    End Function
+
+    ''' <summary>
+    ''' Creates a widget under a fully qualified name, selects it, and returns it.
+    ''' </summary>
+    Friend Shared Function Create(ByVal s As WSystemWidget.WSystemWidget, ByVal name As String, ByVal expression As String) As Control
+        s("*Name") = name
+        s("*Create") = expression
+        s("*Name") = name
+        Application.DoEvents()
+        For Each f As Form In Application.OpenForms
+            Dim found() As Control = f.Controls.Find(name, True)
+            If found.Length > 0 Then Return found(0)
+        Next
+        Return Nothing
+    End Function
+
+    Friend Shared Function Unique(ByVal prefix As String) As String
+        Return prefix & Guid.NewGuid().ToString("N").Substring(0, 8)
+    End Function
+
+    Private Shared Function Events(ByVal action As Action) As List(Of String)
+        Dim seen As New List(Of String)
+        Dim handler As WidgetManagement.EventLoggedEventHandler = Sub(w, n, e) seen.Add(w & " " & e)
+        AddHandler WidgetManagement.EventLogged, handler
+        Try
+            action()
+            Application.DoEvents()
+        Finally
+            RemoveHandler WidgetManagement.EventLogged, handler
+        End Try
+        Return seen
+    End Function
+
+    <Fact>
+    Public Sub CreateOpensAWindowAndChildrenGoUnderTheirParent()
+        Dim s = NewSystem()
+        Dim top As String = Unique("w")
+        Dim panel As Control = Create(s, top, "PANEL")
+        Assert.IsType(Of WidgetControl.ContainedForm)(panel.Parent)
+        Assert.True(panel.Parent.Visible)
+        Dim button As Control = Create(s, top & "/ok", "PUSH BUTTON")
+        Assert.Same(panel, button.Parent)
+        Assert.Equal(2, s("*Widgets"))
+        Assert.Equal(New String() {top, top & "/ok"}, CType(s("*WidgetNames"), String()))
+        panel.FindForm().Close()
+    End Sub
+
+    <Fact>
+    Public Sub CreateReportsEmptyExpressionMissingNameAndDuplicate()
+        Dim s = NewSystem()
+        WidgetManagement.ClearLastError()
+        s("*Create") = "PANEL"
+        Assert.Equal(Errors.UndefinedWidget, WidgetManagement.GetLastError())
+        s("*Name") = Unique("w")
+        s("*Create") = ""
+        Assert.Equal(Errors.CannotLoadObjectFile, WidgetManagement.GetLastError())
+        WidgetManagement.ClearLastError()
+        s("*Create") = "PANEL"
+        Assert.Equal(Errors.Success, WidgetManagement.GetLastError())
+        s("*Create") = "PANEL"
+        Assert.Equal(Errors.InvalidValue, WidgetManagement.GetLastError())
+        s("*Name") = Unique("w")
+        s("*Create") = "NO SUCH WIDGET"
+        Assert.Equal(Errors.CannotLoadObjectFile, WidgetManagement.GetLastError())
+    End Sub
+
+    <Fact>
+    Public Sub LoadBuildsWindowsAndWidgetsFromALayoutFile()
+        Dim file As String = Path.GetTempFileName()
+        IO.File.WriteAllLines(file, {
+            "WIDGET 5:PANEL4:main -1 100 100 300 200 1",
+            "5:Title6:Loaded", "6:Border0", "16:ScrollWidthUnits7",
+            "4::END",
+            "WIDGET 10:PUSHBUTTON2:ok 0 110 140 100 30 0",
+            "6:Labels3 1:A 1:B 1:C", "6:States3", "5:FONTS9:Sans,14.5",
+            "4::END"})
+        Dim s = NewSystem()
+        WidgetManagement.ClearLastError()
+        s("*Load") = file
+        IO.File.Delete(file)
+        Assert.Equal(Errors.Success, WidgetManagement.GetLastError())
+        s("Name") = "main"
+        Assert.Equal("Loaded", s("Title"))
+        Assert.Equal(False, s("Border"))
+        Assert.Equal(7, s("ScrollWidthUnits"))
+        Assert.Equal(300, s("Width"))
+        s("*Name") = "main/ok"
+        Assert.Equal(New String() {"A", "B", "C"}, CType(s("Labels"), String()))
+        Assert.Equal("Sans,14.5", s("FONTS"))
+        Assert.Equal(100, s("Width"))
+        Assert.Equal(30, s("Height"))
+        Assert.Equal(False, s("Visible"))
+        Dim c As Control = Create(s, "main/ok", "PUSHBUTTON")
+        Assert.Equal(New Point(10, 40), c.Parent.PointToClient(WidgetManagement.GetClientWindow().PointToScreen(New Point(110, 140))) - New Size(c.Location))
+        c.FindForm().Close()
+
+        s("*Load") = file
+        Assert.Equal(Errors.FileOrPathNotFound, WidgetManagement.GetLastError())
+    End Sub
+
+    <Fact>
+    Public Sub AttributesGoToTheSelectedWidgetAndStarAddressesTheSystemWidget()
+        Dim s = NewSystem()
+        Dim top As String = Unique("w")
+        Dim panel As Control = Create(s, top, "PANEL")
+        s("Title") = "Forwarded"
+        Assert.Equal("Forwarded", panel.FindForm().Text)
+        Assert.Equal(top, s("*Name"))
+        Assert.Equal(GetType(String), s.AttributeType("Title"))
+        Assert.False(s.HasAttribute("*Title"))
+        panel.FindForm().Close()
+    End Sub
+
+    <Fact>
+    Public Sub QueuedEventsAreFilteredReadAndFlushed()
+        Dim s = NewSystem()
+        Dim top As String = Unique("w")
+        Dim button As Control = Create(s, top & "b", "PANEL")
+        s("*QueueEvents") = True
+        Try
+            Dim flushed = s("*FlushQueuedEvents")
+            s("*EventNamefilter") = "ACTIVATED"
+            Dim b As Control = Create(s, top & "b/ok", "PUSHBUTTON")
+            CType(b, Button).PerformClick()
+            s("*EventNamefilter") = ""
+            Assert.Equal(1L, s("*QueuedEvents"))
+            Assert.Equal(New String() {top & "b/ok", "ACTIVATED"}, CType(s("*QueuedEvent"), String()))
+            s("*EventWidgetfilter") = "nobody"
+            CType(b, Button).PerformClick()
+            Assert.Equal(0L, s("*QueuedEvents"))
+            s("*EventWidgetfilter") = ""
+            CType(b, Button).PerformClick()
+            Assert.Equal(1L, s("*FlushQueuedEvents"))
+        Finally
+            s("*EventNamefilter") = ""
+            s("*EventWidgetfilter") = ""
+            s("*QueueEvents") = False
+            button.FindForm().Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PanelTakesBackgroundBorderAndBitmapAndReportsAMissingFile()
+        Dim s = NewSystem()
+        Dim panel As Control = Create(s, Unique("w"), "PANEL")
+        s("Background") = Color.Red
+        s("Border") = False
+        Assert.Equal(Color.Red, panel.BackColor)
+        Assert.Equal(BorderStyle.None, CType(panel, Panel).BorderStyle)
+        Dim bmp As String = Path.GetTempFileName() & ".bmp"
+        Using b As New Bitmap(4, 4)
+            b.Save(bmp, Imaging.ImageFormat.Bmp)
+        End Using
+        s("BackgroundBitmap") = bmp
+        Assert.NotNull(panel.BackgroundImage)
+        WidgetManagement.ClearLastError()
+        s("BackgroundBitmap") = bmp & ".missing"
+        Assert.Equal(CType(56, Errors), WidgetManagement.GetLastError())
+        Assert.Equal(bmp, s("BackgroundBitmap"))
+        panel.FindForm().Close()
+        IO.File.Delete(bmp)
+    End Sub
+
+    <Fact>
+    Public Sub ScrollablePanelScrollsInUnitsAndRejectsBadValues()
+        Dim s = NewSystem()
+        Dim panel As Control = Create(s, Unique("w"), "PANEL")
+        s("SizeControl") = "SCROLLABLE"
+        s("ScrollWidthUnits") = 10
+        s("ScrollWidth") = 99
+        s("ScrollHeight") = 99
+        Application.DoEvents()
+        s("ScrollXOrigin") = -5
+        Assert.Equal(-5, s("ScrollXOrigin"))
+        WidgetManagement.ClearLastError()
+        s("ScrollXOrigin") = 3
+        Assert.Equal(Errors.ValueOutOfRange, WidgetManagement.GetLastError())
+        s("SizeControl") = "SIDEWAYS"
+        Assert.Equal(Errors.InvalidValue, WidgetManagement.GetLastError())
+        Assert.Equal("SCROLLABLE", s("SizeControl"))
+        panel.FindForm().Close()
+    End Sub
+
+    <Fact>
+    Public Sub ResizeChildrenScalesFromThePanelsOwnSize()
+        Dim s = NewSystem()
+        Dim top As String = Unique("w")
+        Create(s, top, "PANEL")
+        Dim inner As Control = Create(s, top & "/inner", "PANEL")
+        Dim child As Control = Create(s, top & "/inner/c", "PANEL")
+        inner.Size = New Size(200, 100)
+        child.Bounds = New Rectangle(40, 10, 60, 20)
+        s("*Name") = top & "/inner"
+        s("SizeControl") = "RESIZE CHILDREN"
+        Dim seen = Events(Sub() inner.Width = 400)
+        Assert.Equal(New Rectangle(80, 10, 120, 20), child.Bounds)
+        Assert.Contains(top & "/inner RESIZED", seen)
+        seen = Events(Sub() inner.Refresh())
+        Assert.Contains(top & "/inner REPAINT", seen)
+        inner.FindForm().Close()
+    End Sub
+
+    <Fact>
+    Public Sub Level0PanelCarriesTheWindowAttributes()
+        Dim s = NewSystem()
+        Dim panel As Control = Create(s, Unique("w"), "PANEL")
+        Dim f As WidgetForm = CType(panel.FindForm(), WidgetForm)
+        s("Title") = "Level 0"
+        s("Resizable") = False
+        s("Movable") = False
+        s("SystemMenu") = New String() {"Open", "Close"}
+        s("Closeable") = True
+        Assert.Equal("Level 0", f.Text)
+        Assert.Equal(FormBorderStyle.FixedSingle, f.FormBorderStyle)
+        Assert.False(f.Movable)
+        Assert.Equal(2, s("SystemMenuCount"))
+        Assert.True(CBool(s("Closeable")))
+        f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub PushButtonClickLogsActivatedAndStepsThroughItsLabels()
+        Dim s = NewSystem()
+        Dim top As String = Unique("w")
+        Create(s, top, "PANEL")
+        Dim b As Control = Create(s, top & "/ok", "PUSHBUTTON")
+        s("States") = 3
+        s("State") = 1
+        s("Labels") = New String() {"A", "B", "C"}
+        Assert.Equal(New String() {"A", "B", "C"}, CType(s("Labels"), String()))
+        Assert.Equal("B", s("Label"))
+        Dim seen = Events(Sub() CType(b, Button).PerformClick())
+        Assert.Equal({top & "/ok ACTIVATED"}, seen.ToArray())
+        Assert.Equal(2, s("State"))
+        Assert.Equal("C", b.Text)
+        CType(b, Button).PerformClick()
+        Assert.Equal("A", s("Label"))
+        s("Label") = "Go"
+        Assert.Equal("Go", s("Label"))
+        WidgetManagement.ClearLastError()
+        s("State") = 9
+        Assert.Equal(Errors.ValueOutOfRange, WidgetManagement.GetLastError())
+        b.FindForm().Close()
+    End Sub
+
+    <Fact>
+    Public Sub PushButtonPaintsItsPenAndGreysWhenInsensitive()
+        Dim s = NewSystem()
+        Dim top As String = Unique("w")
+        Create(s, top, "PANEL")
+        Dim b As Control = Create(s, top & "/ok", "PUSHBUTTON")
+        b.Size = New Size(120, 40)
+        s("FONTS") = "Sans,20,BOLD"
+        Assert.True(b.Font.Bold)
+        s("Label") = "MMMM"
+        s("Pen") = Color.FromArgb(255, 0, 0)
+        Assert.True(Pixels(b).Contains(Color.FromArgb(255, 0, 0).ToArgb()))
+        s("Sensitive") = False
+        Assert.False(Pixels(b).Contains(Color.FromArgb(255, 0, 0).ToArgb()))
+        Assert.Empty(Events(Sub() CType(b, Button).PerformClick()))
+        s("Border") = False
+        Assert.False(CBool(s("Border")))
+        b.FindForm().Close()
+    End Sub
+
+    Private Shared Function Pixels(ByVal c As Control) As HashSet(Of Integer)
+        Dim all As New HashSet(Of Integer)
+        Using bmp As New Bitmap(c.Width, c.Height)
+            c.DrawToBitmap(bmp, New Rectangle(0, 0, c.Width, c.Height))
+            For x As Integer = 0 To bmp.Width - 1
+                For y As Integer = 0 To bmp.Height - 1
+                    all.Add(bmp.GetPixel(x, y).ToArgb())
+                Next
+            Next
+        End Using
+        Return all
+    End Function
+
+    <Fact>
+    Public Sub PanelDefaultMakesTheWindowsDefaultButtonButNotForALevel0Button()
+        Dim s = NewSystem()
+        Dim top As String = Unique("w")
+        Create(s, top, "PANEL")
+        Dim b As Control = Create(s, top & "/ok", "PUSHBUTTON")
+        s("PanelDefault") = True
+        Assert.Same(b, b.FindForm().AcceptButton)
+        Assert.True(CBool(s("PanelDefault")))
+        b.FindForm().Close()
+        Dim lone As Control = Create(s, Unique("w"), "PUSHBUTTON")
+        WidgetManagement.ClearLastError()
+        s("PanelDefault") = True
+        Assert.Equal(Errors.AttributeNotAvailableToLevelZ, WidgetManagement.GetLastError())
+        lone.FindForm().Close()
+    End Sub
+
+End Class
