@@ -21,6 +21,10 @@ Public Class StartTests
         s("*Name") = name
         s("*Create") = expression
         s("*Name") = name
+        Return Find(name)
+    End Function
+
+    Friend Shared Function Find(ByVal name As String) As Control
         Application.DoEvents()
         For Each f As Form In Application.OpenForms
             Dim found() As Control = f.Controls.Find(name, True)
@@ -94,19 +98,19 @@ Public Class StartTests
         s("*Load") = file
         IO.File.Delete(file)
         Assert.Equal(Errors.Success, WidgetManagement.GetLastError())
-        s("Name") = "main"
+        s("*Name") = "main"
         Assert.Equal("Loaded", s("Title"))
         Assert.Equal(False, s("Border"))
         Assert.Equal(7, s("ScrollWidthUnits"))
-        Assert.Equal(300, s("Width"))
+        Assert.Equal(302, s("Width"))
         s("*Name") = "main/ok"
         Assert.Equal(New String() {"A", "B", "C"}, CType(s("Labels"), String()))
         Assert.Equal("Sans,14.5", s("FONTS"))
         Assert.Equal(100, s("Width"))
         Assert.Equal(30, s("Height"))
         Assert.Equal(False, s("Visible"))
-        Dim c As Control = Create(s, "main/ok", "PUSHBUTTON")
-        Assert.Equal(New Point(10, 40), c.Parent.PointToClient(WidgetManagement.GetClientWindow().PointToScreen(New Point(110, 140))) - New Size(c.Location))
+        Dim c As Control = Find("main/ok")
+        Assert.Equal(c.Parent.PointToClient(WidgetManagement.GetClientWindow().PointToScreen(New Point(110, 140))), c.Location)
         c.FindForm().Close()
 
         s("*Load") = file

@@ -1413,7 +1413,7 @@ Public NotInheritable Class WidgetSharedLibrary
                 ' A relative file name is resolved against the current working directory. When the
                 ' default file is missing, nothing is shown and no message appears.
                 If My.Computer.FileSystem.FileExists(helpFile) Then
-                    Help.ShowHelp(CType(widg, Control).FindForm(), helpFile, navigatortype, HelpTopic)
+                    Help.ShowHelp(CType(widg, Control).FindForm(), helpFile, HelpTopic)
                 Else
                     If isUserDefinedTopic = True Then
                         ' Display error message to user
