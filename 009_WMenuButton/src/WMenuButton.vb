@@ -47,22 +47,22 @@ Public Class WMenuButton
 
     Public Property Attribute(ByVal name As String) As Object Implements IWidget.Attribute
         Get
-            Return WidgetSharedLibrary.GetWidgetAttribute(Me, name)
+            Return WidgetSharedLibrary.Attribute(Me, name)
         End Get
         Set(ByVal value As Object)
-            WidgetSharedLibrary.SetWidgetAttribute(Me, name, value)
+            WidgetSharedLibrary.Attribute(Me, name) = value
         End Set
     End Property
 
     Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements IWidget.AttributeType
         Get
-            Return WidgetSharedLibrary.GetWidgetAttributeType(Me, name)
+            Return WidgetSharedLibrary.AttributeType(Me, name)
         End Get
     End Property
 
     Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements IWidget.HasAttribute
         Get
-            Return WidgetSharedLibrary.HasWidgetAttribute(Me, name)
+            Return WidgetSharedLibrary.HasAttribute(Me, name)
         End Get
     End Property
 
@@ -80,15 +80,15 @@ Public Class WMenuButton
         Dim ms As MenuStrip = TryCast(parent, MenuStrip)
         If ms IsNot Nothing Then
             ms.Items.Add(Me)
-            Return Errors.OK
+            Return Errors.Success
         End If
         Dim tsmi As ToolStripMenuItem = TryCast(parent, ToolStripMenuItem)
         If tsmi IsNot Nothing Then
             tsmi.DropDownItems.Add(Me)
-            Return Errors.OK
+            Return Errors.Success
         End If
         ' Any other parent, including Nothing, leaves the item unattached.
-        Return Errors.CONTAINER_MISMATCH
+        Return Errors.MenuNotAllowedInChildWidget
     End Function
 
     Public ReadOnly Property PropertyNames() As String() Implements IWidget.PropertyNames
@@ -176,7 +176,7 @@ Public Class WMenuButton
     End Function
 #End Region
 
-    Public Property HelpFile() As String Implements IWidget.HelpFile
+    Public Property HelpFile() As String
         Get
             Return m_helpFile
         End Get
@@ -185,7 +185,7 @@ Public Class WMenuButton
         End Set
     End Property
 
-    Public Property HelpTopic() As String Implements IWidget.HelpTopic
+    Public Property HelpTopic() As String
         Get
             Return m_helpTopic
         End Get
@@ -194,7 +194,7 @@ Public Class WMenuButton
         End Set
     End Property
 
-    Public Property UserData() As String Implements IWidget.UserData
+    Public Property UserData() As String
         Get
             Return m_userData
         End Get
@@ -203,7 +203,7 @@ Public Class WMenuButton
         End Set
     End Property
 
-    Public ReadOnly Property Version() As String Implements IWidget.Version
+    Public ReadOnly Property Version() As String
         Get
             Return m_Version
         End Get
