@@ -113,7 +113,7 @@ Partial Public Class WStripChart
     Private m_XAxis As New StripChartAxis
     Private m_YAxis As New StripChartAxis
     Private m_LabelFont As New Font("Consolas", 11, FontStyle.Regular)
-    Private m_appearance As Appearance = Appearance.flat3d
+    Private m_appearance As Appearance = Appearance.Standard
     ''' <summary>
     ''' Field initialisers run in declaration order, so m_XAxis already exists here.
     ''' </summary>
@@ -181,7 +181,7 @@ Partial Public Class WStripChart
     Private m_userScroll As Boolean
     ''' <summary>
     ''' This format is shared by both axes. Every Auto evaluation in NumberFormat, Value and Values
-    ''' overwrites it, and GetTickLabel formats every label with it.
+    ''' overwrites it, and GetTickLabel formats the labels of an Auto axis with it.
     ''' </summary>
     Private chosenFormat As StripChartNumberFormat
 
@@ -228,6 +228,92 @@ Partial Public Class WStripChart
     Private Const ScrolledEvent As Integer = 2
 
 #End Region
+
+    ''' <summary>
+    ''' Lays out the drawing areas: the trace-label legend at the top, the marker panel (one row
+    ''' per marker area) at the bottom, and around the grid the tick bars, the numbering bands and
+    ''' the axis label bands of the axis drawn on each side, then the scroll bar. The axes take
+    ''' their pixel lengths from the grid.
+    ''' </summary>
+    Private Sub CreateRectangles()
+        Const scrollSize As Integer = 20
+        m_fullRect = New Rectangle(0, 0, ClientSize.Width - 1, ClientSize.Height - 1)
+        Dim left As Integer = m_fullRect.Left + m_padding
+        Dim top As Integer = m_fullRect.Top + m_padding
+        Dim right As Integer = m_fullRect.Right - m_padding
+        Dim bottom As Integer = m_fullRect.Bottom - m_padding
+
+        'Trace labels, up to 4 to a row, each row 1.5 font heights
+        m_traceLabels = 0
+        For Each trace As StripChartTrace In m_traces
+            If Not String.IsNullOrEmpty(trace.TraceLabel) Then m_traceLabels += 1
+        Next
+        m_traceLines = CInt(Math.Ceiling(m_traceLabels / 4))
+        m_traceLabelRect = New Rectangle(left, top, right - left, m_traceLines * m_textBoxHeight)
+        If m_traceLines > 0 Then top = m_traceLabelRect.Bottom + m_padding
+
+        'Marker panel: marker 1, marker 2 and the delta or ratio readout stacked in rows
+        Dim markerRows As Integer = 0
+        Select Case m_Marker
+            Case StripChartGraphMarker.One
+                markerRows = 1
+            Case StripChartGraphMarker.Two
+                markerRows = 2
+            Case StripChartGraphMarker.Delta, StripChartGraphMarker.Ratio
+                markerRows = 3
+        End Select
+        Dim rowHeight As Integer = m_textBoxHeight + 2 * m_padding
+        m_markerRect = New Rectangle(left, bottom - markerRows * rowHeight, right - left, markerRows * rowHeight)
+        m_marker1Rect = New Rectangle(left, m_markerRect.Top, right - left, rowHeight)
+        m_marker2Rect = New Rectangle(left, m_marker1Rect.Bottom, right - left, rowHeight)
+        m_marker3Rect = New Rectangle(left, m_marker2Rect.Bottom, right - left, rowHeight)
+        If markerRows > 0 Then bottom = m_markerRect.Top - m_padding
+
+        'The axis laid across the screen is numbered at the bottom, the other on the left
+        Dim acrossAxis As StripChartAxis = If(m_horizontal, m_XAxis, m_YAxis)
+        Dim sideAxis As StripChartAxis = If(m_horizontal, m_YAxis, m_XAxis)
+        Dim halfFont As Integer = CInt(FontHeight / 2) + 1
+        Dim sideTicks As Integer = If(sideAxis.ShowTicks, m_tickHeight, 0)
+        Dim endTicks As Integer = If(acrossAxis.ShowTicks, m_tickHeight, 0)
+        Dim sideNumbers As Integer = If(sideAxis.ShowNumbering, sideAxis.Digits * m_fontWidth, 0)
+        Dim acrossNumbers As Integer = If(acrossAxis.ShowNumbering, acrossAxis.Digits * m_fontWidth, 0)
+        Dim sideLabel As Integer = If(sideAxis.AxisLabel.Length > 0, m_textBoxHeight, 0)
+        Dim acrossLabel As Integer = If(acrossAxis.AxisLabel.Length > 0, m_textBoxHeight, 0)
+        Dim scroll As Integer = If(m_userScroll, scrollSize, 0)
+
+        Dim gridLeft As Integer = left + sideLabel + sideNumbers + sideTicks
+        Dim gridTop As Integer = top + Math.Max(endTicks, If(sideAxis.ShowNumbering, halfFont, 0))
+        Dim gridRight As Integer = right - Math.Max(sideTicks, If(acrossAxis.ShowNumbering, halfFont, 0)) - If(m_horizontal, 0, scroll)
+        Dim gridBottom As Integer = bottom - acrossLabel - acrossNumbers - endTicks - If(m_horizontal, scroll, 0)
+        m_gridRect = New Rectangle(gridLeft, gridTop, gridRight - gridLeft, gridBottom - gridTop)
+
+        m_leftTickBarRect = If(sideAxis.ShowTicks, New Rectangle(gridLeft - m_tickHeight, gridTop, m_tickHeight, m_gridRect.Height), Rectangle.Empty)
+        m_rightTickBarRect = If(sideAxis.ShowTicks, New Rectangle(gridRight, gridTop, m_tickHeight, m_gridRect.Height), Rectangle.Empty)
+        m_topTickBarRect = If(acrossAxis.ShowTicks, New Rectangle(gridLeft, gridTop - m_tickHeight, m_gridRect.Width, m_tickHeight), Rectangle.Empty)
+        m_bottomTickBarRect = If(acrossAxis.ShowTicks, New Rectangle(gridLeft, gridBottom, m_gridRect.Width, m_tickHeight), Rectangle.Empty)
+        'Numbering bands reach half a font height past the grid ends, so end labels fit
+        m_leftAxisRect = If(sideAxis.ShowNumbering, New Rectangle(gridLeft - sideTicks - sideNumbers, gridTop - halfFont, sideNumbers, m_gridRect.Height + 2 * halfFont), Rectangle.Empty)
+        m_bottomAxisRect = If(acrossAxis.ShowNumbering, New Rectangle(gridLeft - halfFont, gridBottom + endTicks, m_gridRect.Width + 2 * halfFont, acrossNumbers), Rectangle.Empty)
+        m_leftLabelRect = If(sideLabel > 0, New Rectangle(left, gridTop, sideLabel, m_gridRect.Height), Rectangle.Empty)
+        m_bottomLabelRect = If(acrossLabel > 0, New Rectangle(gridLeft, gridBottom + endTicks + acrossNumbers, m_gridRect.Width, acrossLabel), Rectangle.Empty)
+        m_bottomScrollRect = If(m_userScroll AndAlso m_horizontal, New Rectangle(gridLeft, bottom - scroll, m_gridRect.Width, scroll), Rectangle.Empty)
+        m_rightScrollRect = If(m_userScroll AndAlso Not m_horizontal, New Rectangle(right - scroll, gridTop, scroll, m_gridRect.Height), Rectangle.Empty)
+
+        m_dataRect = m_gridRect
+        For Each r As Rectangle In New Rectangle() {m_leftTickBarRect, m_rightTickBarRect, m_topTickBarRect, m_bottomTickBarRect, m_leftAxisRect, m_bottomAxisRect}
+            If Not r.IsEmpty Then m_dataRect = Rectangle.Union(m_dataRect, r)
+        Next
+
+        'Axis length: the grid extent along the axis plus a tick height at each end
+        If m_horizontal Then
+            m_XAxis.Size = New Point(0, m_gridRect.Width + 2 * m_XAxis.TickHeight)
+            m_YAxis.Size = New Point(0, m_gridRect.Height + 2 * m_YAxis.TickHeight)
+        Else
+            m_XAxis.Size = New Point(0, m_gridRect.Height + 2 * m_XAxis.TickHeight)
+            m_YAxis.Size = New Point(0, m_gridRect.Width + 2 * m_YAxis.TickHeight)
+        End If
+        Invalidate()
+    End Sub
 
     ''' <summary>
     ''' The traces must exist before m_currentTrace is pointed at the first one.
@@ -382,9 +468,9 @@ Partial Public Class WStripChart
     ''' <returns>Error value</returns>
     ''' <remarks>Base class won't add widget to render tree as we don't want to suppress the creation of the native window</remarks>
     Public Function AddToParent(ByVal parent As Object) As Errors Implements IWidget.AddToParent
-        ' Always reports ERR_ADDTOPARENT, so the caller leaves the widget out of the render tree
-        ' and the native window is still created.
-        Return Errors.ERR_ADDTOPARENT
+        ' Always reports ParentWidgetDoesNotSupportChild, so the caller embeds the widget as a
+        ' plain control.
+        Return Errors.ParentWidgetDoesNotSupportChild
     End Function
 
     Public Shared ReadOnly Property WidgetName() As String
@@ -523,7 +609,7 @@ Partial Public Class WStripChart
 #Region "IDialogAttributes Interface Properties"
 
     <Browsable(True)> _
-   Public Shadows Property Background() As Color Implements IDialogAttributes.Background
+   Public Shadows Property Background() As Color Implements IGenericAttributes.Background
         Get
             Return BackColor
         End Get
@@ -534,7 +620,7 @@ Partial Public Class WStripChart
     End Property
 
     <Browsable(True)> _
-   Public Shadows Property Border() As Boolean Implements IDialogAttributes.Border
+   Public Shadows Property Border() As Boolean Implements IGenericAttributes.Border
         Get
             Return m_border
         End Get
@@ -544,7 +630,7 @@ Partial Public Class WStripChart
     End Property
 
     <Browsable(True)> _
-   Public Shadows Property Focus() As Boolean Implements IDialogAttributes.Focus
+   Public Shadows Property Focus() As Boolean Implements IGenericAttributes.Focus
         Get
             Return Focused
         End Get
@@ -575,7 +661,7 @@ Partial Public Class WStripChart
     End Property
 
     <Browsable(True)> _
-   Public Shadows Property Height() As Integer Implements IDialogAttributes.Height
+   Public Shadows Property Height() As Integer Implements IGenericAttributes.Height
         Get
             Return WidgetSharedLibrary.DialogHeight(Me)
         End Get
@@ -585,7 +671,7 @@ Partial Public Class WStripChart
     End Property
 
     <Browsable(True)> _
-   Public Shadows Property HelpFile() As String Implements IDialogAttributes.HelpFile
+   Public Shadows Property HelpFile() As String Implements IGenericAttributes.HelpFile
         Get
             Return m_helpFile
         End Get
@@ -595,7 +681,7 @@ Partial Public Class WStripChart
     End Property
 
     <Browsable(True)> _
-   Public Shadows Property HelpTopic() As String Implements IDialogAttributes.HelpTopic
+   Public Shadows Property HelpTopic() As String Implements IGenericAttributes.HelpTopic
         Get
             Return m_helpTopic
         End Get
@@ -605,7 +691,7 @@ Partial Public Class WStripChart
     End Property
 
     <Browsable(True)> _
-   Public Shadows ReadOnly Property InsideHeight() As Integer Implements IDialogAttributes.InsideHeight
+   Public Shadows ReadOnly Property InsideHeight() As Integer Implements IGenericAttributes.InsideHeight
         Get
             Dim retval As Integer = ClientSize.Height
             ' A level-0 widget reports its parent form's client area.
@@ -615,7 +701,7 @@ Partial Public Class WStripChart
     End Property
 
     <Browsable(True)> _
-   Public Shadows ReadOnly Property InsideWidth() As Integer Implements IDialogAttributes.InsideWidth
+   Public Shadows ReadOnly Property InsideWidth() As Integer Implements IGenericAttributes.InsideWidth
         Get
             Dim retval As Integer = ClientSize.Width
             If WidgetSharedLibrary.IsLevel0Widget(Me) Then retval = ImmediateParentForm.ClientSize.Width
@@ -624,7 +710,7 @@ Partial Public Class WStripChart
     End Property
 
     <Browsable(True)> _
-   Public Shadows Property RestoreScreen() As Boolean Implements IDialogAttributes.RestoreScreen
+   Public Shadows Property RestoreScreen() As Boolean Implements IGenericAttributes.RestoreScreen
         Get
             Return False
         End Get
@@ -633,7 +719,7 @@ Partial Public Class WStripChart
     End Property
 
     <Browsable(True)> _
-   Public Shadows Property StackingOrder() As Integer Implements IDialogAttributes.StackingOrder
+   Public Shadows Property StackingOrder() As Integer Implements IGenericAttributes.StackingOrder
         Get
             ' Without a parent the getter yields Nothing, which reads as 0, the same as being the
             ' first child.
@@ -648,7 +734,7 @@ Partial Public Class WStripChart
 
 
     <Browsable(True)> _
-   Public Shadows Property UserData() As String Implements IDialogAttributes.UserData
+   Public Shadows Property UserData() As String Implements IGenericAttributes.UserData
         Get
             Return m_userData
         End Get
@@ -658,14 +744,14 @@ Partial Public Class WStripChart
     End Property
 
     <Browsable(True)> _
-   Public Shadows ReadOnly Property Version() As String Implements IDialogAttributes.Version
+   Public Shadows ReadOnly Property Version() As String Implements IGenericAttributes.Version
         Get
             Return m_Version
         End Get
     End Property
 
     <Browsable(True)> _
-   Public Shadows Property Visible() As Boolean Implements IDialogAttributes.Visible
+   Public Shadows Property Visible() As Boolean Implements IGenericAttributes.Visible
         Get
             ' In design mode the stored flag is reported, and the setter only stores it. At run
             ' time, visibility goes through WidgetSharedLibrary.
@@ -681,7 +767,7 @@ Partial Public Class WStripChart
     End Property
 
     <Browsable(True)> _
-   Public Shadows Property Width() As Integer Implements IDialogAttributes.Width
+   Public Shadows Property Width() As Integer Implements IGenericAttributes.Width
         Get
             Return WidgetSharedLibrary.DialogWidth(Me)
         End Get
@@ -690,7 +776,7 @@ Partial Public Class WStripChart
         End Set
     End Property
 
-    <Browsable(False)> Public Overloads Property Size() As Size Implements IDialogAttributes.Size
+    <Browsable(False)> Public Overloads Property Size() As Size
         Get
             ' Width and Height go through the dialog library, so Size follows the same path.
             Return New Size(Width, Height)
@@ -702,7 +788,7 @@ Partial Public Class WStripChart
     End Property
 
     <Browsable(True)> _
-   Public Shadows Property X() As Integer Implements IDialogAttributes.X
+   Public Shadows Property X() As Integer Implements IGenericAttributes.X
         Get
             Return WidgetSharedLibrary.DialogX(Me)
         End Get
@@ -712,7 +798,7 @@ Partial Public Class WStripChart
     End Property
 
     <Browsable(True)> _
-   Public Shadows Property Y() As Integer Implements IDialogAttributes.Y
+   Public Shadows Property Y() As Integer Implements IGenericAttributes.Y
         Get
             Return WidgetSharedLibrary.DialogY(Me)
         End Get
@@ -726,7 +812,7 @@ Partial Public Class WStripChart
 #Region "IDialogAutomationAttributes Interface Properties"
 
     <Browsable(True)> _
-    Property Maximizable() As Boolean Implements IDialogAutomationAttributes.Maximizable
+    Property Maximizable() As Boolean Implements IDialogAttributes.Maximizable
         Get
             Return WidgetSharedLibrary.Maximizable(Me)
         End Get
@@ -736,7 +822,7 @@ Partial Public Class WStripChart
     End Property
 
     <Browsable(True)> _
-    Property Minimizable() As Boolean Implements IDialogAutomationAttributes.Minimizable
+    Property Minimizable() As Boolean Implements IDialogAttributes.Minimizable
         Get
             Return WidgetSharedLibrary.Minimizable(Me)
         End Get
@@ -746,7 +832,7 @@ Partial Public Class WStripChart
     End Property
 
     <Browsable(True)> _
-    Property Movable() As Boolean Implements IDialogAutomationAttributes.Movable
+    Property Movable() As Boolean Implements IDialogAttributes.Movable
         Get
             Return WidgetSharedLibrary.Movable(Me)
         End Get
@@ -756,7 +842,7 @@ Partial Public Class WStripChart
     End Property
 
     <Browsable(True)> _
-    Property Resizable() As Boolean Implements IDialogAutomationAttributes.Resizable
+    Property Resizable() As Boolean Implements IDialogAttributes.Resizable
         Get
             Return WidgetSharedLibrary.Resizable(Me)
         End Get
@@ -769,7 +855,7 @@ Partial Public Class WStripChart
 
 #Region "IDialogAttributes2 Interface Properties"
 
-    Property SystemMenu() As String()
+    Property SystemMenu() As String() Implements IDialogAttributes.SystemMenu
         Get
             Return WidgetSharedLibrary.SystemMenu(Me)
         End Get
@@ -778,7 +864,7 @@ Partial Public Class WStripChart
         End Set
     End Property
 
-    Property S_SYS_MENU() As String
+    Property S_SYS_MENU() As String Implements IDialogAttributes.S_SYS_MENU
         Get
             ' An empty menu reads as an empty string.
             Return If(SystemMenu.Length = 0, String.Empty, SystemMenu(0))
@@ -791,7 +877,7 @@ Partial Public Class WStripChart
         End Set
     End Property
 
-    Property A_SYS_MENU() As String()
+    Property A_SYS_MENU() As String() Implements IDialogAttributes.A_SYS_MENU
         Get
             Return SystemMenu
         End Get
@@ -801,21 +887,21 @@ Partial Public Class WStripChart
     End Property
 
     <Browsable(True)> _
-    ReadOnly Property SystemMenuCount() As Integer
+    ReadOnly Property SystemMenuCount() As Integer Implements IDialogAttributes.SystemMenuCount
         Get
             Return WidgetSharedLibrary.SystemMenuCount(Me)
         End Get
     End Property
 
     <Browsable(True)> _
-    ReadOnly Property SystemMenuEvent() As Integer
+    ReadOnly Property SystemMenuEvent() As Integer Implements IDialogAttributes.SystemMenuEvent
         Get
             Return WidgetSharedLibrary.SystemMenuEvent(Me)
         End Get
     End Property
 
     <Browsable(True)> _
-    Property Title() As String Implements IDialogAutomationAttributes.Title
+    Property Title() As String Implements IDialogAttributes.Title
         Get
             Return WidgetSharedLibrary.DialogTitle(Me)
         End Get
@@ -893,7 +979,7 @@ Partial Public Class WStripChart
         Set(ByVal value As Integer)
             ' Valid values are 0 to TraceCount.
             If value < 0 Or value > m_traces.Count Then
-                WidgetManagement.Report_Error(Errors.ERR_ATTR_VAL_OUT_OF_RANGE)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Exit Property
             End If
             If value = 0 Then
@@ -954,7 +1040,7 @@ Partial Public Class WStripChart
             ' This is 1-based and checked against the current TraceCount. Reducing TraceCount
             ' later does not change it.
             If value < 1 Or value > m_traces.Count Then
-                WidgetManagement.Report_Error(Errors.ERR_ATTR_VAL_OUT_OF_RANGE)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Exit Property
             End If
             m_Marker1Trace = value
@@ -974,7 +1060,7 @@ Partial Public Class WStripChart
         End Get
         Set(ByVal value As Integer)
             If value < 1 Or value > m_traces.Count Then
-                WidgetManagement.Report_Error(Errors.ERR_ATTR_VAL_OUT_OF_RANGE)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Exit Property
             End If
             m_Marker2Trace = value
@@ -1254,7 +1340,7 @@ Partial Public Class WStripChart
         Set(ByVal value As Integer)
             ' The allowed range is 1 to 100.
             If value < 1 Or value > 100 Then
-                WidgetManagement.Report_Error(Errors.ERR_ATTR_VAL_OUT_OF_RANGE)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Exit Property
             End If
 
@@ -1321,7 +1407,7 @@ Partial Public Class WStripChart
         Set(ByVal value As Long)
             ' The range is 0 to 1,000,000. With CurrentTrace 0 the value goes to every trace.
             If value < 0 Or value > 1000000 Then
-                WidgetManagement.Report_Error(Errors.ERR_ATTR_VAL_OUT_OF_RANGE)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Exit Property
             End If
 
@@ -1351,7 +1437,7 @@ Partial Public Class WStripChart
         Set(ByVal Value As Short)
             ' The range is -15 to 15; the sign and magnitude rules are on the trace's PointSymbol.
             If Value < -15 Or Value > 15 Then
-                WidgetManagement.Report_Error(Errors.ERR_ATTR_VAL_OUT_OF_RANGE)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Exit Property
             End If
 
@@ -1448,7 +1534,7 @@ Partial Public Class WStripChart
             ' PointCapacity reads the current trace, or 0 when CurrentTrace is 0. In that case
             ' only 0 passes, and it empties every trace.
             If value < 0 Or value > PointCapacity Then
-                WidgetManagement.Report_Error(Errors.ERR_ATTR_VAL_OUT_OF_RANGE)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Exit Property
             End If
 
@@ -1519,7 +1605,7 @@ Partial Public Class WStripChart
         Set(ByVal value As Integer)
             ' The range is 1 to 18 digits.
             If value < 1 Or value > 18 Then
-                WidgetManagement.Report_Error(Errors.ERR_ATTR_VAL_OUT_OF_RANGE)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Exit Property
             End If
             m_currentAxis.Digits = value
@@ -1535,7 +1621,7 @@ Partial Public Class WStripChart
         Set(ByVal value As Short)
             ' The range is 1 to 5.
             If value < 1 Or value > 5 Then
-                WidgetManagement.Report_Error(Errors.ERR_ATTR_VAL_OUT_OF_RANGE)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Exit Property
             End If
             m_currentAxis.LogTicks = value
@@ -1578,7 +1664,7 @@ Partial Public Class WStripChart
         End Get
         Set(ByVal value As Short)
             If value < 0 Or value > 100 Then
-                WidgetManagement.Report_Error(Errors.ERR_ATTR_VAL_OUT_OF_RANGE)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Exit Property
             End If
             m_currentAxis.MinorTicks = value
@@ -1621,7 +1707,7 @@ Partial Public Class WStripChart
             ' On a log axis the origin must be positive, because GraphPointToScreenPoint takes its
             ' log10.
             If Logarithmic AndAlso value <= 0 Then
-                WidgetManagement.Report_Error(Errors.ERR_LOG_NONPOSITIVE)
+                WidgetManagement.Report_Error(Errors.LogOfNonPositiveNumber)
                 Exit Property
             End If
             m_currentAxis.Origin = value
@@ -1668,7 +1754,7 @@ Partial Public Class WStripChart
         Set(ByVal value As Double)
             ' Zero is rejected, but a negative range passes.
             If value = 0 Then
-                WidgetManagement.Report_Error(Errors.ERR_ATTR_VAL_OUT_OF_RANGE)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Exit Property
             End If
             m_currentAxis.Range = value
@@ -1769,7 +1855,7 @@ Partial Public Class WStripChart
         Set(ByVal value As Integer)
             ' The range is 0 to 10000 percent of the X range.
             If value < 0 Or value > 10000 Then
-                WidgetManagement.Report_Error(Errors.ERR_ATTR_VAL_OUT_OF_RANGE)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Exit Property
             End If
             m_minimumScroll = value
@@ -1788,7 +1874,7 @@ Partial Public Class WStripChart
         End Get
         Set(ByVal value As Single)
             If m_currentAxis.Logarithmic AndAlso value <= 0 Then
-                WidgetManagement.Report_Error(Errors.ERR_LOG_NONPOSITIVE)
+                WidgetManagement.Report_Error(Errors.LogOfNonPositiveNumber)
             End If
             m_pointLocation = value
         End Set
@@ -1803,7 +1889,7 @@ Partial Public Class WStripChart
             ' Only the X axis scrolls, so this is rejected while CurrentAxis is Y. The layout is
             ' rebuilt either way.
             If CurrentAxis = StripChartAxisType.Y Then
-                WidgetManagement.Report_Error(Errors.ERR_ATTR_VAL_OUT_OF_RANGE)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
             Else
                 m_userScroll = value
             End If
@@ -1876,11 +1962,12 @@ Partial Public Class WStripChart
         Set(ByVal value As [Single]())
             'Figure which points to scroll off screen
             If PointLocation > (m_XAxis.Origin + m_XAxis.GetRange()) Then
-                ' This runs only once PointLocation has passed Origin + GetRange(), and
-                ' MinimumScroll is a percentage of that range. With Origin 0, GetRange() returning
-                ' 100, MinimumScroll 5 and PointLocation 103, the origin moves by 103 - 100 to 3,
-                ' putting the new point at Origin + range.
-                If PointLocation > (m_XAxis.Origin + m_XAxis.GetRange() * (m_minimumScroll / 100.0)) Then
+                ' This runs only once PointLocation has passed Origin + GetRange(). The origin moves
+                ' by the overshoot, but at least by MinimumScroll percent of that range. With Origin
+                ' 0, GetRange() returning 100 and MinimumScroll 5, PointLocation 103 moves the origin
+                ' by 5 to 5, and PointLocation 110 moves it by 10, putting the new point at Origin +
+                ' range.
+                If PointLocation - (m_XAxis.Origin + m_XAxis.GetRange()) > m_XAxis.GetRange() * (m_minimumScroll / 100.0) Then
                     m_XAxis.Origin += PointLocation - (m_XAxis.Origin + m_XAxis.GetRange())
                 Else
                     m_XAxis.Origin += m_XAxis.GetRange() * (m_minimumScroll / 100.0)
@@ -2013,7 +2100,7 @@ Partial Public Class WStripChart
                     m_pointSymbol = Value
                     SetPointImage()
                 Else
-                    WidgetManagement.Report_Error(Errors.ERR_ATTR_VAL_INVALID)
+                    WidgetManagement.Report_Error(Errors.InvalidValue)
                 End If
 
             End Set
@@ -2146,10 +2233,11 @@ Partial Public Class WStripChart
             Dim result As New List(Of Integer)(CInt(PointCapacity))
             Dim maxval As Double = origin + range
             For i As Integer = 0 To m_value.Count - 1
-                ' Bounds are exclusive, so a point exactly at origin or origin + range is not
-                ' counted as visible.
+                ' The lower bound is exclusive and the upper one inclusive, so a point exactly at
+                ' origin is not counted as visible, and one at origin + range, where a scroll puts
+                ' the newest point, is.
                 If m_value(i).X > origin Then
-                    If m_value(i).X < maxval Then
+                    If m_value(i).X <= maxval Then
                         'Remainder will be done at paint time
                         result.Add(i)
                     End If
@@ -2160,7 +2248,7 @@ Partial Public Class WStripChart
 
         ''' <summary>
         ''' Returns the first and last in-range indices, packed as the Width and Height of a Size.
-        ''' Both bounds are exclusive. The last index is set only from the second in-range point on,
+        ''' The lower bound is exclusive, the upper one inclusive. The last index is set only from the second in-range point on,
         ''' so no point gives (-1, -1) and a single point gives (first, -1).
         ''' </summary>
         Public Function GetStartEndPoint(ByVal range As Double, ByVal origin As Double) As Size
@@ -2169,7 +2257,7 @@ Partial Public Class WStripChart
             Dim maxval As Double = origin + range
             For i As Integer = 0 To m_value.Count - 1
                 If m_value(i).X > origin Then
-                    If m_value(i).X < maxval Then
+                    If m_value(i).X <= maxval Then
                         If first = -1 Then
                             first = i
                         Else
@@ -2289,8 +2377,8 @@ Partial Public Class WStripChart
         ' axis CurrentAxis selects.
         Dim decimalPlaces As Integer = DecimalPoints(TickSpacing)
 
-        ' Every label uses chosenFormat, whichever axis it belongs to.
-        retval = FormatToString(d, chosenFormat, decimalPlaces)
+        ' An Auto axis uses chosenFormat; any other axis uses its own format.
+        retval = FormatToString(d, If(numFormat = StripChartNumberFormat.Auto, chosenFormat, numFormat), decimalPlaces)
         Return retval
     End Function
 
@@ -2374,10 +2462,10 @@ Partial Public Class WStripChart
     End Function
 
     Private Shared Function DecimalPoints(ByVal x As Double) As Integer
-        ' With invariant culture the "F" format always writes two decimals, so 0.25 gives "0.25"
-        ' and 10 gives "10.00", and both return 2. NaN and infinity are written without a point
-        ' and return 0.
-        Dim s As String = x.ToString("F", System.Globalization.CultureInfo.InvariantCulture)
+        ' Only significant decimals are written, up to ten, so 0.25 gives "0.25" and 2, 0.001
+        ' gives 3 and 10 gives "10" and 0. NaN and infinity are written without a point and
+        ' return 0.
+        Dim s As String = x.ToString("0.##########", System.Globalization.CultureInfo.InvariantCulture)
         If s.IndexOf("."c) <> -1 Then
             Return s.Length - s.IndexOf("."c) - 1
         End If
@@ -2547,7 +2635,7 @@ Partial Public Class WStripChart
             End If
 
             'Draw bottom or right scroll bar
-            If (m_horizontal AndAlso e.ClipRectangle.IntersectsWith(m_bottomScrollRect)) OrElse (m_horizontal AndAlso e.ClipRectangle.IntersectsWith(m_rightScrollRect)) Then
+            If (m_horizontal AndAlso e.ClipRectangle.IntersectsWith(m_bottomScrollRect)) OrElse (Not m_horizontal AndAlso e.ClipRectangle.IntersectsWith(m_rightScrollRect)) Then
                 DrawScrollBar(e.Graphics)
             End If
 
@@ -2792,10 +2880,10 @@ Partial Public Class WStripChart
         g.SetClip(inflateRect(m_gridRect))
 
         'Draw grids over grid area 
-        If m_appearance = Appearance.flat3d Then
+        If m_appearance = Appearance.Standard Then
             'Draw the gradient rectangle
             Using lgb As New LinearGradientBrush(m_gridRect, ControlPaint.LightLight(m_TraceBackground), m_TraceBackground, System.Drawing.Drawing2D.LinearGradientMode.ForwardDiagonal)
-                ' Appearance.flat3d fills a diagonal gradient from a very light tint to
+                ' Appearance.Standard fills a diagonal gradient from a very light tint to
                 ' TraceBackground; other appearances fill flat.
                 g.FillRectangle(lgb, m_gridRect)
             End Using
@@ -2917,7 +3005,7 @@ Partial Public Class WStripChart
         'Trace Labels
         If m_traceLines > 0 Then
 
-            If m_appearance = Appearance.flat3d Then
+            If m_appearance = Appearance.Standard Then
                 'Draw the gradient rectangle
                 Using lgb As New LinearGradientBrush(m_traceLabelRect, ControlPaint.LightLight(m_TraceBackground), m_TraceBackground, System.Drawing.Drawing2D.LinearGradientMode.ForwardDiagonal)
                     g.FillRectangle(lgb, m_traceLabelRect)
@@ -3394,20 +3482,19 @@ Partial Public Class WStripChart
                     'Ignore
                 Case 1
                     'Increment Marker1Trace
-                    If m_Marker1Trace < m_traces.Count - 1 Then
+                    If m_Marker1Trace < m_traces.Count Then
                         m_Marker1Trace += 1
                     Else
                         m_Marker1Trace = 1
                     End If
                     ' The newly chosen trace must hold at least one point, because Values(0) is
-                    ' read without a check. Each Internal setter logs a moved event, so this move
-                    ' logs two.
+                    ' read without a check. The Y setter logs the moved event, once per move.
                     InternalMarker1X = m_traces(m_Marker1Trace - 1).Values(0).X
                     InternalMarker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
                     Invalidate()
                 Case 2
                     'Increment Marker2Trace
-                    If m_Marker2Trace < m_traces.Count - 1 Then
+                    If m_Marker2Trace < m_traces.Count Then
                         m_Marker2Trace += 1
                     Else
                         m_Marker2Trace = 1
@@ -3559,7 +3646,7 @@ Partial Public Class WStripChart
                     If Marker = StripChartGraphMarker.One Then
                         If m_marker1Rect.Contains(e.Location) Then
                             m_selectedMarker = 1
-                            If m_Marker1Trace < (m_traces.Count - 1) Then
+                            If m_Marker1Trace < m_traces.Count Then
                                 m_Marker1Trace += 1
                             Else
                                 m_Marker1Trace = 1
@@ -3571,7 +3658,7 @@ Partial Public Class WStripChart
                     ElseIf Marker = StripChartGraphMarker.Two Then
                         If m_marker1Rect.Contains(e.Location) Then
                             m_selectedMarker = 1
-                            If m_Marker1Trace < (m_traces.Count - 1) Then
+                            If m_Marker1Trace < m_traces.Count Then
                                 m_Marker1Trace += 1
                             Else
                                 m_Marker1Trace = 1
@@ -3581,7 +3668,7 @@ Partial Public Class WStripChart
                             Invalidate()
                         ElseIf m_marker2Rect.Contains(e.Location) Then
                             m_selectedMarker = 2
-                            If m_Marker2Trace < (m_traces.Count - 1) Then
+                            If m_Marker2Trace < m_traces.Count Then
                                 m_Marker2Trace += 1
                             Else
                                 m_Marker2Trace = 1
@@ -3593,7 +3680,7 @@ Partial Public Class WStripChart
                     ElseIf Marker = StripChartGraphMarker.Delta Then
                         If m_marker1Rect.Contains(e.Location) Then
                             m_selectedMarker = 1
-                            If m_Marker1Trace < m_traces.Count - 1 Then
+                            If m_Marker1Trace < m_traces.Count Then
                                 m_Marker1Trace += 1
                             Else
                                 m_Marker1Trace = 1
@@ -3603,7 +3690,7 @@ Partial Public Class WStripChart
                             Invalidate()
                         ElseIf m_marker2Rect.Contains(e.Location) Then
                             m_selectedMarker = 2
-                            If m_Marker2Trace < m_traces.Count - 1 Then
+                            If m_Marker2Trace < m_traces.Count Then
                                 m_Marker2Trace += 1
                             Else
                                 m_Marker2Trace = 1
@@ -3621,7 +3708,7 @@ Partial Public Class WStripChart
                     ElseIf Marker = StripChartGraphMarker.Ratio Then
                         If m_marker1Rect.Contains(e.Location) Then
                             m_selectedMarker = 1
-                            If m_Marker1Trace < m_traces.Count - 1 Then
+                            If m_Marker1Trace < m_traces.Count Then
                                 m_Marker1Trace += 1
                             Else
                                 m_Marker1Trace = 1
@@ -3630,8 +3717,8 @@ Partial Public Class WStripChart
                             m_Marker1X = m_traces(m_Marker1Trace - 1).Values(0).X
                             m_Marker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
                         ElseIf m_marker2Rect.Contains(e.Location) Then
-                            m_selectedMarker = 1
-                            If m_Marker2Trace < m_traces.Count - 1 Then
+                            m_selectedMarker = 2
+                            If m_Marker2Trace < m_traces.Count Then
                                 m_Marker2Trace += 1
                             Else
                                 m_Marker2Trace = 1
@@ -3660,15 +3747,13 @@ Partial Public Class WStripChart
 #End Region
 
     ''' <summary>
-    ''' Each Internal setter stores the value and logs the marker's moved event, so moving both X
-    ''' and Y logs two events.
+    ''' Each Internal setter stores the value. X is always written before Y, so only the Y setter
+    ''' logs the marker's moved event, once per move.
     ''' </summary>
     Private WriteOnly Property InternalMarker1X() As Double
         Set(ByVal Value As Double)
             'Store value
             m_Marker1X = Value
-            'Fire event
-            RaiseHTBEvent(Marker1MovedEvent, "MARKER1_MOVED")
         End Set
     End Property
 
@@ -3685,8 +3770,6 @@ Partial Public Class WStripChart
         Set(ByVal Value As Double)
             'Store value
             m_Marker2X = Value
-            'Fire event
-            RaiseHTBEvent(Marker2MovedEvent, "MARKER2_MOVED")
         End Set
     End Property
 
@@ -3712,7 +3795,7 @@ Partial Public Class WStripChart
     ''' <value>The name of the controls "text" property</value>
     ''' <remarks></remarks>
     <Browsable(False)> _
-    Public Overloads Property Name() As String Implements IGenericAttributes.Name
+    Public Overloads Property Name() As String
         Get
             ' A site name takes precedence and is copied into the base Name when read.
             If (Not Me.Site Is Nothing) AndAlso (Not String.IsNullOrEmpty(MyBase.Site.Name)) Then
