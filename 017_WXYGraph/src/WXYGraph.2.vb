@@ -25,7 +25,7 @@ Partial Public Class WXYGraph
 
     Private m_LabelFont As New System.Drawing.Font("Consolas", 11, FontStyle.Regular)
 
-    Private m_appearance As WidgetControl.Appearance = WidgetControl.Appearance.Appearance3D
+    Private m_appearance As WidgetControl.Appearance = WidgetControl.Appearance.Standard
 
     Private m_currentAxis As XYGraphAxis = m_XAxis
     Private m_traces As New List(Of XYGraphTrace)(4)
@@ -91,6 +91,88 @@ Partial Public Class WXYGraph
     Private Const ScrolledEvent As Integer = 2
 #End Region
 
+    ''' <summary>
+    ''' Lays out the drawing areas: the trace-label legend at the top, the marker panel (one row
+    ''' per marker area) at the bottom, and around the grid the tick bars, the numbering bands and
+    ''' the axis label bands of the axis drawn on each side. The axes take their pixel lengths
+    ''' from the grid.
+    ''' </summary>
+    Private Sub CreateRectangles()
+        m_fullRect = New Rectangle(0, 0, ClientSize.Width - 1, ClientSize.Height - 1)
+        Dim left As Integer = m_fullRect.Left + m_padding
+        Dim top As Integer = m_fullRect.Top + m_padding
+        Dim right As Integer = m_fullRect.Right - m_padding
+        Dim bottom As Integer = m_fullRect.Bottom - m_padding
+
+        'Trace labels, up to 4 to a row, each row 1.5 font heights
+        m_traceLabels = 0
+        For Each trace As XYGraphTrace In m_traces
+            If Not String.IsNullOrEmpty(trace.TraceLabel) Then m_traceLabels += 1
+        Next
+        m_traceLines = CInt(Math.Ceiling(m_traceLabels / 4))
+        m_traceLabelRect = New Rectangle(left, top, right - left, m_traceLines * m_textBoxHeight)
+        If m_traceLines > 0 Then top = m_traceLabelRect.Bottom + m_padding
+
+        'Marker panel: marker 1, marker 2 and the delta or ratio readout stacked in rows
+        Dim markerRows As Integer = 0
+        Select Case m_Marker
+            Case XYGraphGraphMarker.One
+                markerRows = 1
+            Case XYGraphGraphMarker.Two
+                markerRows = 2
+            Case XYGraphGraphMarker.Delta, XYGraphGraphMarker.Ratio
+                markerRows = 3
+        End Select
+        Dim rowHeight As Integer = m_textBoxHeight + 2 * m_padding
+        m_markerRect = New Rectangle(left, bottom - markerRows * rowHeight, right - left, markerRows * rowHeight)
+        m_marker1Rect = New Rectangle(left, m_markerRect.Top, right - left, rowHeight)
+        m_marker2Rect = New Rectangle(left, m_marker1Rect.Bottom, right - left, rowHeight)
+        m_marker3Rect = New Rectangle(left, m_marker2Rect.Bottom, right - left, rowHeight)
+        If markerRows > 0 Then bottom = m_markerRect.Top - m_padding
+
+        'The axis laid across the screen is numbered at the bottom, the other on the left
+        Dim acrossAxis As XYGraphAxis = If(m_horizontal, m_XAxis, m_YAxis)
+        Dim sideAxis As XYGraphAxis = If(m_horizontal, m_YAxis, m_XAxis)
+        Dim halfFont As Integer = CInt(FontHeight / 2) + 1
+        Dim sideTicks As Integer = If(sideAxis.ShowTicks, m_tickHeight, 0)
+        Dim endTicks As Integer = If(acrossAxis.ShowTicks, m_tickHeight, 0)
+        Dim sideNumbers As Integer = If(sideAxis.ShowNumbering, sideAxis.Digits * m_fontWidth, 0)
+        Dim acrossNumbers As Integer = If(acrossAxis.ShowNumbering, acrossAxis.Digits * m_fontWidth, 0)
+        Dim sideLabel As Integer = If(sideAxis.AxisLabel.Length > 0, m_textBoxHeight, 0)
+        Dim acrossLabel As Integer = If(acrossAxis.AxisLabel.Length > 0, m_textBoxHeight, 0)
+
+        Dim gridLeft As Integer = left + sideLabel + sideNumbers + sideTicks
+        Dim gridTop As Integer = top + Math.Max(endTicks, If(sideAxis.ShowNumbering, halfFont, 0))
+        Dim gridRight As Integer = right - Math.Max(sideTicks, If(acrossAxis.ShowNumbering, halfFont, 0))
+        Dim gridBottom As Integer = bottom - acrossLabel - acrossNumbers - endTicks
+        m_gridRect = New Rectangle(gridLeft, gridTop, gridRight - gridLeft, gridBottom - gridTop)
+
+        m_leftTickBarRect = If(sideAxis.ShowTicks, New Rectangle(gridLeft - m_tickHeight, gridTop, m_tickHeight, m_gridRect.Height), Rectangle.Empty)
+        m_rightTickBarRect = If(sideAxis.ShowTicks, New Rectangle(gridRight, gridTop, m_tickHeight, m_gridRect.Height), Rectangle.Empty)
+        m_topTickBarRect = If(acrossAxis.ShowTicks, New Rectangle(gridLeft, gridTop - m_tickHeight, m_gridRect.Width, m_tickHeight), Rectangle.Empty)
+        m_bottomTickBarRect = If(acrossAxis.ShowTicks, New Rectangle(gridLeft, gridBottom, m_gridRect.Width, m_tickHeight), Rectangle.Empty)
+        'Numbering bands reach half a font height past the grid ends, so end labels fit
+        m_leftAxisRect = If(sideAxis.ShowNumbering, New Rectangle(gridLeft - sideTicks - sideNumbers, gridTop - halfFont, sideNumbers, m_gridRect.Height + 2 * halfFont), Rectangle.Empty)
+        m_bottomAxisRect = If(acrossAxis.ShowNumbering, New Rectangle(gridLeft - halfFont, gridBottom + endTicks, m_gridRect.Width + 2 * halfFont, acrossNumbers), Rectangle.Empty)
+        m_leftLabelRect = If(sideLabel > 0, New Rectangle(left, gridTop, sideLabel, m_gridRect.Height), Rectangle.Empty)
+        m_bottomLabelRect = If(acrossLabel > 0, New Rectangle(gridLeft, gridBottom + endTicks + acrossNumbers, m_gridRect.Width, acrossLabel), Rectangle.Empty)
+
+        m_dataRect = m_gridRect
+        For Each r As Rectangle In New Rectangle() {m_leftTickBarRect, m_rightTickBarRect, m_topTickBarRect, m_bottomTickBarRect, m_leftAxisRect, m_bottomAxisRect}
+            If Not r.IsEmpty Then m_dataRect = Rectangle.Union(m_dataRect, r)
+        Next
+
+        'Axis length: the grid extent along the axis plus a tick height at each end
+        If m_horizontal Then
+            m_XAxis.Size = New Point(0, m_gridRect.Width + 2 * m_XAxis.TickHeight)
+            m_YAxis.Size = New Point(0, m_gridRect.Height + 2 * m_YAxis.TickHeight)
+        Else
+            m_XAxis.Size = New Point(0, m_gridRect.Height + 2 * m_XAxis.TickHeight)
+            m_YAxis.Size = New Point(0, m_gridRect.Width + 2 * m_YAxis.TickHeight)
+        End If
+        Invalidate()
+    End Sub
+
 #Region "Dispose"
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         'Implemt traces to dispose.
@@ -117,7 +199,7 @@ Partial Public Class WXYGraph
 #End Region
 
 #Region "Initialize"
-    Public Sub Initialize()
+    Public Sub Initialize() Implements WidgetControl.IWidget.Initialize
         Me.Title = "XYGraph"
     End Sub
 #End Region
@@ -202,7 +284,7 @@ Partial Public Class WXYGraph
     ' Managed Widget Subs
     '********************************************************
     ' Define member of IGenericAttributes 
-    Public Property Attribute(ByVal name As String) As Object Implements WidgetControl.IGenericAttributes.Attribute
+    Public Property Attribute(ByVal name As String) As Object Implements WidgetControl.IWidget.Attribute
         Get
             Return WidgetControl.WidgetSharedLibrary.Attribute(Me, name)
         End Get
@@ -210,12 +292,12 @@ Partial Public Class WXYGraph
             WidgetControl.WidgetSharedLibrary.Attribute(Me, name) = value
         End Set
     End Property
-    Public ReadOnly Property AttributeType(ByVal name As String) As Type Implements WidgetControl.IGenericAttributes.AttributeType
+    Public ReadOnly Property AttributeType(ByVal name As String) As Type Implements WidgetControl.IWidget.AttributeType
         Get
             Return WidgetControl.WidgetSharedLibrary.AttributeType(Me, name)
         End Get
     End Property
-    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements WidgetControl.IGenericAttributes.HasAttribute
+    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements WidgetControl.IWidget.HasAttribute
         Get
             Return WidgetControl.WidgetSharedLibrary.HasAttribute(Me, name)
         End Get
@@ -231,7 +313,6 @@ Partial Public Class WXYGraph
     Private WriteOnly Property InternalMarker1X() As Double
         Set(ByVal value As Double)
             m_Marker1X = value
-            RaiseHTBEvent(Marker1MovedEvent, "MARKER1_MOVED")
         End Set
     End Property
 
@@ -245,7 +326,6 @@ Partial Public Class WXYGraph
     Private WriteOnly Property InternalMarker2X() As Double
         Set(ByVal value As Double)
             m_Marker2X = value
-            RaiseHTBEvent(Marker2MovedEvent, "MARKER2_MOVED")
         End Set
     End Property
 
@@ -328,7 +408,7 @@ Partial Public Class WXYGraph
         Dim decimalPlaces As Integer
         Dim label As String = String.Empty
         decimalPlaces = DecimalPoints(TickSpacing)
-        label = FormatToString(d, chosenFormat, decimalPlaces)
+        label = FormatToString(d, If(numFormat = XYGraphNumberFormat.Auto, chosenFormat, numFormat), decimalPlaces)
         Return label
     End Function
 
@@ -377,7 +457,7 @@ Partial Public Class WXYGraph
     End Function
 
     Private Shared Function DecimalPoints(ByVal number As Double) As Integer
-        Dim text As String = number.ToString("F", System.Globalization.CultureInfo.InvariantCulture)
+        Dim text As String = number.ToString("0.##########", System.Globalization.CultureInfo.InvariantCulture)
         If text.IndexOf("."c) <> -1 Then
             Return text.Length - text.IndexOf("."c) - 1
         End If
@@ -642,7 +722,7 @@ Partial Public Class WXYGraph
         Dim oldClip As RectangleF = g.ClipBounds
         g.SetClip(inflateRect(m_gridRect))
 
-        If m_appearance = WidgetControl.Appearance.Appearance3D Then
+        If m_appearance = WidgetControl.Appearance.Standard Then
             Using gradientBrush As New System.Drawing.Drawing2D.LinearGradientBrush(m_gridRect, ControlPaint.LightLight(m_TraceBackground), m_TraceBackground, System.Drawing.Drawing2D.LinearGradientMode.ForwardDiagonal)
                 g.FillRectangle(gradientBrush, m_gridRect)
             End Using
@@ -724,7 +804,7 @@ Partial Public Class WXYGraph
             Dim labelRect As Rectangle
             Dim perLine As Integer
 
-            If m_appearance = WidgetControl.Appearance.Appearance3D Then
+            If m_appearance = WidgetControl.Appearance.Standard Then
                 Using gradientBrush As New System.Drawing.Drawing2D.LinearGradientBrush(m_traceLabelRect, ControlPaint.LightLight(m_TraceBackground), m_TraceBackground, System.Drawing.Drawing2D.LinearGradientMode.ForwardDiagonal)
                     g.FillRectangle(gradientBrush, m_traceLabelRect)
                 End Using
@@ -1069,7 +1149,7 @@ Partial Public Class WXYGraph
         ElseIf (e.KeyCode = Keys.Return OrElse e.KeyCode = Keys.Space) Or e.KeyCode = Keys.Return Then
             Select Case m_selectedMarker
                 Case 1
-                    If m_Marker1Trace < m_traces.Count - 1 Then
+                    If m_Marker1Trace < m_traces.Count Then
                         m_Marker1Trace += 1
                     Else
                         m_Marker1Trace = 1
@@ -1078,7 +1158,7 @@ Partial Public Class WXYGraph
                     InternalMarker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
                     Invalidate()
                 Case 2
-                    If m_Marker2Trace < m_traces.Count - 1 Then
+                    If m_Marker2Trace < m_traces.Count Then
                         m_Marker2Trace += 1
                     Else
                         m_Marker2Trace = 1
@@ -1182,7 +1262,7 @@ Partial Public Class WXYGraph
                 ElseIf Marker = XYGraphGraphMarker.One Then
                     If m_marker1Rect.Contains(e.Location) Then
                         m_selectedMarker = 1
-                        If m_Marker1Trace < m_traces.Count - 1 Then
+                        If m_Marker1Trace < m_traces.Count Then
                             m_Marker1Trace += 1
                         Else
                             m_Marker1Trace = 1
@@ -1194,7 +1274,7 @@ Partial Public Class WXYGraph
                 ElseIf Marker = XYGraphGraphMarker.Two Then
                     If m_marker1Rect.Contains(e.Location) Then
                         m_selectedMarker = 1
-                        If m_Marker1Trace < m_traces.Count - 1 Then
+                        If m_Marker1Trace < m_traces.Count Then
                             m_Marker1Trace += 1
                         Else
                             m_Marker1Trace = 1
@@ -1204,7 +1284,7 @@ Partial Public Class WXYGraph
                         Invalidate()
                     ElseIf m_marker2Rect.Contains(e.Location) Then
                         m_selectedMarker = 2
-                        If m_Marker2Trace < m_traces.Count - 1 Then
+                        If m_Marker2Trace < m_traces.Count Then
                             m_Marker2Trace += 1
                         Else
                             m_Marker2Trace = 1
@@ -1216,7 +1296,7 @@ Partial Public Class WXYGraph
                 ElseIf Marker = XYGraphGraphMarker.Delta Then
                     If m_marker1Rect.Contains(e.Location) Then
                         m_selectedMarker = 1
-                        If m_Marker1Trace < m_traces.Count - 1 Then
+                        If m_Marker1Trace < m_traces.Count Then
                             m_Marker1Trace += 1
                         Else
                             m_Marker1Trace = 1
@@ -1226,7 +1306,7 @@ Partial Public Class WXYGraph
                         Invalidate()
                     ElseIf m_marker2Rect.Contains(e.Location) Then
                         m_selectedMarker = 2
-                        If m_Marker2Trace < m_traces.Count - 1 Then
+                        If m_Marker2Trace < m_traces.Count Then
                             m_Marker2Trace += 1
                         Else
                             m_Marker2Trace = 1
@@ -1242,7 +1322,7 @@ Partial Public Class WXYGraph
                 ElseIf Marker = XYGraphGraphMarker.Ratio Then
                     If m_marker1Rect.Contains(e.Location) Then
                         m_selectedMarker = 1
-                        If m_Marker1Trace < m_traces.Count - 1 Then
+                        If m_Marker1Trace < m_traces.Count Then
                             m_Marker1Trace += 1
                         Else
                             m_Marker1Trace = 1
@@ -1252,7 +1332,7 @@ Partial Public Class WXYGraph
                         m_Marker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
                     ElseIf m_marker2Rect.Contains(e.Location) Then
                         m_selectedMarker = 2
-                        If m_Marker2Trace < m_traces.Count - 1 Then
+                        If m_Marker2Trace < m_traces.Count Then
                             m_Marker2Trace += 1
                         Else
                             m_Marker2Trace = 1

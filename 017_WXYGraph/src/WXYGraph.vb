@@ -95,9 +95,9 @@ Partial Public Class WXYGraph
     End Property
     'The ADDHWND method is called to tell your user control to set its parent to pWND. This is needed to have modal windows
     'on top of the contained form (if application is contained) under NT.
-    Public Function AddToParent(ByVal parent As Object) As WidgetControl.Errors Implements WidgetControl.IGenericAttributes.AddToParent
+    Public Function AddToParent(ByVal parent As Object) As WidgetControl.Errors Implements WidgetControl.IWidget.AddToParent
         ' Add code to change the parent of the control using the SetParent API.
-        Return WidgetControl.Errors.ERR_NOT_HANDLED_BY_WIDGET
+        Return WidgetControl.Errors.ParentWidgetDoesNotSupportChild
     End Function
 
     '********************************************************
@@ -114,7 +114,7 @@ Partial Public Class WXYGraph
     ''' This returns the array itself, so any change a caller makes to it also changes what
     ''' FilterProperties lets through.
     ''' </summary>
-    Public ReadOnly Property PropertyNames() As String() Implements WidgetControl.IGenericAttributes.PropertyNames
+    Public ReadOnly Property PropertyNames() As String() Implements WidgetControl.IWidget.PropertyNames
         Get
             Return VisibleProperties
         End Get
@@ -271,7 +271,7 @@ Partial Public Class WXYGraph
             m_helpTopic = value
         End Set
     End Property
-    Public ReadOnly Property InsideHeight() As Integer Implements WidgetControl.IGenericAttributes.InsideHeight, WidgetControl.IDialogAttributes.InsideHeight
+    Public ReadOnly Property InsideHeight() As Integer Implements WidgetControl.IGenericAttributes.InsideHeight
         Get
             'Get the position and dimensions of the control manager containing the widget (Note the inside height of the control manager is implied).
             Dim clientHeight As Integer = Me.ClientSize.Height
@@ -285,7 +285,7 @@ Partial Public Class WXYGraph
             Return clientHeight
         End Get
     End Property
-    Public ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IGenericAttributes.InsideWidth, WidgetControl.IDialogAttributes.InsideWidth
+    Public ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IGenericAttributes.InsideWidth
         Get
             'Get the position and dimensions of the control manager containing the widget (Note the inside width of the control manager is implied).
             Dim clientWidth As Integer = Me.ClientSize.Width
@@ -527,7 +527,7 @@ Partial Public Class WXYGraph
             ' 0 is accepted and clears the current trace, which switches the per-trace setters
             ' into broadcast mode.
             If value < 0 Or value > m_traces.Count Then
-                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ERR_NOT_IN_ALLOWED_RANGE)
+                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ValueOutOfRange)
                 Exit Property
             End If
 
@@ -571,7 +571,7 @@ Partial Public Class WXYGraph
         End Get
         Set(ByVal value As Integer)
             If value < 1 Or value > m_traces.Count Then
-                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ERR_NOT_IN_ALLOWED_RANGE)
+                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ValueOutOfRange)
                 Exit Property
             End If
             m_Marker1Trace = value
@@ -588,7 +588,7 @@ Partial Public Class WXYGraph
         End Get
         Set(ByVal value As Integer)
             If value < 1 Or value > m_traces.Count Then
-                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ERR_NOT_IN_ALLOWED_RANGE)
+                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ValueOutOfRange)
                 Exit Property
             End If
             m_Marker2Trace = value
@@ -774,7 +774,7 @@ Partial Public Class WXYGraph
             ' logical pen "GraphTrace" plus their 1-based number, and dropped traces are disposed
             ' before the list is replaced.
             If value < 1 Or value > 100 Then
-                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ERR_NOT_IN_ALLOWED_RANGE)
+                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ValueOutOfRange)
                 Exit Property
             End If
 
@@ -835,7 +835,7 @@ Partial Public Class WXYGraph
             ' This accepts 0 to 1,000,000. The value is a size hint for visible point lists and
             ' the upper limit for ValidPoints.
             If value < 0 Or value > 1000000 Then
-                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ERR_NOT_IN_ALLOWED_RANGE)
+                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ValueOutOfRange)
                 Exit Property
             End If
             If m_currentTrace IsNot Nothing Then
@@ -857,7 +857,7 @@ Partial Public Class WXYGraph
         End Get
         Set(ByVal value As Short)
             If value < -15 Or value > 15 Then
-                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ERR_NOT_IN_ALLOWED_RANGE)
+                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ValueOutOfRange)
                 Exit Property
             End If
             If m_currentTrace IsNot Nothing Then
@@ -942,7 +942,7 @@ Partial Public Class WXYGraph
             ' The limit is the current trace's PointCapacity. With no current trace that reads 0,
             ' so only 0 is accepted when broadcasting to all traces.
             If value < 0 Or value > PointCapacity Then
-                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ERR_NOT_IN_ALLOWED_RANGE)
+                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ValueOutOfRange)
                 Exit Property
             End If
             If m_currentTrace IsNot Nothing Then
@@ -997,7 +997,7 @@ Partial Public Class WXYGraph
             ' This accepts 1 to 18. Digits is not in VisibleProperties, so the property grid does
             ' not show it.
             If value < 1 Or value > 18 Then
-                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ERR_NOT_IN_ALLOWED_RANGE)
+                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ValueOutOfRange)
                 Exit Property
             End If
             m_currentAxis.Digits = value
@@ -1014,7 +1014,7 @@ Partial Public Class WXYGraph
             ' The value selects a major and minor multiplier set in GetMajorLogTicks and
             ' GetMinorLogTicks.
             If value < 1 Or value > 5 Then
-                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ERR_NOT_IN_ALLOWED_RANGE)
+                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ValueOutOfRange)
                 Exit Property
             End If
             m_currentAxis.LogTicks = value
@@ -1056,7 +1056,7 @@ Partial Public Class WXYGraph
         End Get
         Set(ByVal value As Short)
             If value < 0 Or value > 100 Then
-                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ERR_NOT_IN_ALLOWED_RANGE)
+                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ValueOutOfRange)
                 Exit Property
             End If
             m_currentAxis.MinorTicks = value
@@ -1087,7 +1087,7 @@ Partial Public Class WXYGraph
         Set(ByVal value As Double)
             ' A log axis needs a positive origin because the screen mapping applies Log10 to it.
             If Logarithmic AndAlso value <= 0 Then
-                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ERR_INVALID_DATA_INPUT)
+                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.InvalidValue)
                 Exit Property
             End If
             m_currentAxis.Origin = value
@@ -1126,7 +1126,7 @@ Partial Public Class WXYGraph
             ' A zero range is rejected because the ratio divides by its absolute value. A negative
             ' range is accepted.
             If value = 0 Then
-                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ERR_NOT_IN_ALLOWED_RANGE)
+                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ValueOutOfRange)
                 Exit Property
             End If
             m_currentAxis.Range = value
@@ -1194,7 +1194,7 @@ Partial Public Class WXYGraph
         End Get
         Set(ByVal value As Integer)
             If value < 0 Or value > 10000 Then
-                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ERR_NOT_IN_ALLOWED_RANGE)
+                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ValueOutOfRange)
                 Exit Property
             End If
             m_minimumScroll = value
@@ -1777,7 +1777,7 @@ Partial Public Class WXYGraph
                     m_pointSymbol = value
                     SetPointImage()
                 Else
-                    WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ERR_INVALID_ATTRIBUTE_VALUE)
+                    WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.InvalidValue)
                 End If
             End Set
         End Property
