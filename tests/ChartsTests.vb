@@ -6,16 +6,20 @@ Imports System.Reflection
 ''' </summary>
 Public Class ChartsTests
 
-    Private Shared Function Make(ByVal f As Form, ByVal name As String) As IWidget
-        Dim w As IWidget = CType(Activator.CreateInstance(WidgetManagement.GetWidgetType(name)), IWidget)
-        Assert.Equal(Errors.ParentWidgetDoesNotSupportChild, w.AddToParent(f))
-        f.Controls.Add(CType(w, Control))
-        w.Initialize()
-        CType(w, Control).Bounds = New Rectangle(0, 0, 400, 300)
-        f.Show()
+    Private Shared Function Make(ByVal name As String) As IWidget
+        Dim s = StartTests.NewSystem()
+        Dim top As String = StartTests.Unique("c")
+        StartTests.Create(s, top, "PANEL")
+        Dim w As IWidget = CType(StartTests.Create(s, top & "/chart", name), IWidget)
+        s("Width") = 400
+        s("Height") = 300
         Application.DoEvents()
         Return w
     End Function
+
+    Private Shared Sub Close(ByVal w As IWidget)
+        CType(w, Control).FindForm().Close()
+    End Sub
 
     Private Shared Function Field(ByVal o As Object, ByVal name As String) As Object
         Return o.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(o)
@@ -61,179 +65,173 @@ Public Class ChartsTests
 
     <Theory, InlineData("STRIPCHART"), InlineData("XY GRAPH")>
     Public Sub TracesCountPensLabelsSymbolsAndPoints(ByVal name As String)
-        Using f As New Form()
-            Dim w As IWidget = Make(f, name)
-            w("TraceCount") = 2
-            w("CurrentTrace") = 3
-            Assert.Equal(Errors.ValueOutOfRange, WidgetManagement.GetLastError())
-            Assert.Equal(1, w("CurrentTrace"))
-            w("CurrentTrace") = 2
-            w("TracePen") = Color.Red
-            w("PointSymbol") = 3S
-            Assert.NotNull(Field(CType(Field(w, "m_traces"), IList)(1), "m_pointImage"))
-            Assert.Equal(0, CInt(Field(w, "m_traceLines")))
-            w("TraceLabel") = "second"
-            Assert.Equal(1, CInt(Field(w, "m_traceLines")))
-            Assert.True(Rect(w, "m_traceLabelRect").Bottom < Rect(w, "m_gridRect").Top)
-            Feed(w, 2, New Single() {1, 2, 3}, New Single() {4, 5, 6})
-            w("PointCapacity") = 2L
-            Assert.Equal(3, w("ValidPoints"))
-            w("ValidPoints") = 2
-            Assert.Equal(2, w("ValidPoints"))
-            Assert.Equal(Color.Red, w("TracePen"))
-            w("CurrentTrace") = 1
-            Assert.Equal(0, w("ValidPoints"))
-        End Using
+        Dim w As IWidget = Make(name)
+        w("TraceCount") = 2
+        w("CurrentTrace") = 3
+        Assert.Equal(Errors.ValueOutOfRange, WidgetManagement.GetLastError())
+        Assert.Equal(1, w("CurrentTrace"))
+        w("CurrentTrace") = 2
+        w("TracePen") = Color.Red
+        w("PointSymbol") = 3S
+        Assert.NotNull(Field(CType(Field(w, "m_traces"), IList)(1), "m_pointImage"))
+        Assert.Equal(0, CInt(Field(w, "m_traceLines")))
+        w("TraceLabel") = "second"
+        Assert.Equal(1, CInt(Field(w, "m_traceLines")))
+        Assert.True(Rect(w, "m_traceLabelRect").Bottom < Rect(w, "m_gridRect").Top)
+        Feed(w, 2, New Single() {1, 2, 3}, New Single() {4, 5, 6})
+        w("PointCapacity") = 2L
+        Assert.Equal(3, w("ValidPoints"))
+        w("ValidPoints") = 2
+        Assert.Equal(2, w("ValidPoints"))
+        Assert.Equal(Color.Red, w("TracePen"))
+        w("CurrentTrace") = 1
+        Assert.Equal(0, w("ValidPoints"))
+        Close(w)
     End Sub
 
     <Fact>
     Public Sub StripChartValuesAppendAndScrollByAtLeastMinimumScroll()
-        Using f As New Form()
-            Dim w As IWidget = Make(f, "STRIPCHART")
-            Scale(w, 0, 0, 10)
-            w("MinimumScroll") = 20
-            w("PointLocation") = 5.0F
-            w("RVALUES") = New Double() {0.5, 1.5}
-            Assert.Equal(New Integer() {0, 2}, w("IVALUES"))
-            w("PointLocation") = 11.0F
-            w("Values") = New Single() {0.25F}
-            Assert.Equal(2.0, w("Origin"))
-            w("PointLocation") = 20.0F
-            w("IVALUES") = New Integer() {1}
-            Assert.Equal(10.0, w("Origin"))
-            ' The newest sample sits at Origin + Range and is still drawn.
-            Dim trace As Object = CType(Field(w, "m_traces"), IList)(0)
-            Dim ends As Size = CType(trace.GetType().GetMethod("GetStartEndPoint").Invoke(trace, New Object() {10.0, 10.0}), Size)
-            Assert.Equal(New Size(1, 2), ends)
-            w("CurrentTrace") = 2
-            w("Value") = 7.0F
-            Assert.Equal(New Single() {1.0F, 7.0F}, w("Values"))
-        End Using
+        Dim w As IWidget = Make("STRIPCHART")
+        Scale(w, 0, 0, 10)
+        w("MinimumScroll") = 20
+        w("PointLocation") = 5.0F
+        w("RVALUES") = New Double() {0.5, 1.5}
+        Assert.Equal(New Integer() {0, 2}, w("IVALUES"))
+        w("PointLocation") = 11.0F
+        w("Values") = New Single() {0.25F}
+        Assert.Equal(2.0, w("Origin"))
+        w("PointLocation") = 20.0F
+        w("IVALUES") = New Integer() {1}
+        Assert.Equal(10.0, w("Origin"))
+        ' The newest sample sits at Origin + Range and is still drawn.
+        Dim trace As Object = CType(Field(w, "m_traces"), IList)(0)
+        Dim ends As Size = CType(trace.GetType().GetMethod("GetStartEndPoint").Invoke(trace, New Object() {10.0, 10.0}), Size)
+        Assert.Equal(New Size(1, 2), ends)
+        w("CurrentTrace") = 2
+        w("Value") = 7.0F
+        Assert.Equal(New Single() {1.0F, 7.0F}, w("Values"))
+        Close(w)
     End Sub
 
     <Fact>
     Public Sub XYGraphDataArraysSharedXAndAutoScale()
-        Using f As New Form()
-            Dim w As IWidget = Make(f, "XY GRAPH")
-            w("CurrentAxis") = 0
-            w("AutoScale") = True
-            w("IXDATA") = New Integer() {5, 2, 9}
-            Assert.Equal(2.0, w("Origin"))
-            Assert.Equal(7.0, CDbl(w("Range")), 6)
-            w("RYDATA") = New Single() {1.5F, 2.5F, 3.5F}
-            Assert.Equal(New Integer() {2, 2, 4}, w("IYDATA"))
-            Assert.Equal(3, w("ValidPoints"))
-            w("SharedX") = True
-            w("CurrentTrace") = 2
-            w("YData") = New Single() {7, 8, 9}
-            Dim pts As List(Of PointF) = CType(Field(CType(Field(w, "m_traces"), IList)(1), "m_value"), List(Of PointF))
-            Assert.Equal(New PointF(2, 8), pts(1))
-        End Using
+        Dim w As IWidget = Make("XY GRAPH")
+        w("CurrentAxis") = 0
+        w("AutoScale") = True
+        w("IXDATA") = New Integer() {5, 2, 9}
+        Assert.Equal(2.0, w("Origin"))
+        Assert.Equal(7.0, CDbl(w("Range")), 6)
+        w("RYDATA") = New Single() {1.5F, 2.5F, 3.5F}
+        Assert.Equal(New Integer() {2, 2, 4}, w("IYDATA"))
+        Assert.Equal(3, w("ValidPoints"))
+        w("SharedX") = True
+        w("CurrentTrace") = 2
+        w("YData") = New Single() {7, 8, 9}
+        Dim pts As List(Of PointF) = CType(Field(CType(Field(w, "m_traces"), IList)(1), "m_value"), List(Of PointF))
+        Assert.Equal(New PointF(2, 8), pts(1))
+        Close(w)
     End Sub
 
     <Theory, InlineData("STRIPCHART"), InlineData("XY GRAPH")>
     Public Sub AxesScaleTickAndLabel(ByVal name As String)
-        Using f As New Form()
-            Dim w As IWidget = Make(f, name)
-            Dim label As MethodInfo = w.GetType().GetMethod("GetTickLabel")
-            Dim fmt As Type = label.GetParameters()(1).ParameterType
-            Scale(w, 0, 0, 10000)
-            Assert.True(CDbl(w("TickSpacing")) > 100)
-            w("AutoTick") = False
-            w("TickSpacing") = 0.001
-            w("NumberFormat") = [Enum].ToObject(fmt, 1)
-            Assert.Equal("3725.000", label.Invoke(w, New Object() {3725.0, w("NumberFormat"), False}))
-            w("TickSpacing") = 0.5
-            Assert.Equal("01:02:05", label.Invoke(w, New Object() {3725.0, [Enum].ToObject(fmt, 8), False}))
-            Assert.Equal("3.7E+003", label.Invoke(w, New Object() {3725.0, [Enum].ToObject(fmt, 3), False}))
-            w("Logarithmic") = True
-            WidgetManagement.ClearLastError()
-            w("Origin") = 0.0
-            Assert.NotEqual(Errors.Success, WidgetManagement.GetLastError())
-            w("Digits") = 19
-            Assert.Equal(Errors.ValueOutOfRange, WidgetManagement.GetLastError())
-            Assert.True(Rect(w, "m_leftLabelRect").IsEmpty)
-            w("CurrentAxis") = 1
-            w("AxisLabel") = "volts"
-            w("ShowTicks") = False
-            Assert.False(Rect(w, "m_leftLabelRect").IsEmpty)
-            Assert.True(Rect(w, "m_leftTickBarRect").IsEmpty)
-            Dim numbers As Integer = Rect(w, "m_leftAxisRect").Width
-            w("Digits") = 10
-            Assert.Equal(numbers + 4 * CInt(Field(w, "m_fontWidth")), Rect(w, "m_leftAxisRect").Width)
-            w("ShowNumbering") = False
-            Assert.True(Rect(w, "m_leftAxisRect").IsEmpty)
-        End Using
+        Dim w As IWidget = Make(name)
+        Dim label As MethodInfo = w.GetType().GetMethod("GetTickLabel")
+        Dim fmt As Type = label.GetParameters()(1).ParameterType
+        Scale(w, 0, 0, 10000)
+        Assert.True(CDbl(w("TickSpacing")) > 100)
+        w("Range") = 1.0
+        w("AutoTick") = False
+        w("TickSpacing") = 0.001
+        w("NumberFormat") = [Enum].ToObject(fmt, 1)
+        Assert.Equal("3725.000", label.Invoke(w, New Object() {3725.0, w("NumberFormat"), False}))
+        w("TickSpacing") = 0.5
+        Assert.Equal("01:02:05", label.Invoke(w, New Object() {3725.0, [Enum].ToObject(fmt, 8), False}))
+        Assert.Equal("3.7E+003", label.Invoke(w, New Object() {3725.0, [Enum].ToObject(fmt, 3), False}))
+        w("Logarithmic") = True
+        WidgetManagement.ClearLastError()
+        w("Origin") = 0.0
+        Assert.NotEqual(Errors.Success, WidgetManagement.GetLastError())
+        w("Digits") = 19
+        Assert.Equal(Errors.ValueOutOfRange, WidgetManagement.GetLastError())
+        Assert.True(Rect(w, "m_leftLabelRect").IsEmpty)
+        w("CurrentAxis") = 1
+        w("AxisLabel") = "volts"
+        w("ShowTicks") = False
+        Assert.False(Rect(w, "m_leftLabelRect").IsEmpty)
+        Assert.True(Rect(w, "m_leftTickBarRect").IsEmpty)
+        Dim numbers As Integer = Rect(w, "m_leftAxisRect").Width
+        w("Digits") = 10
+        Assert.Equal(numbers + 4 * CInt(Field(w, "m_fontWidth")), Rect(w, "m_leftAxisRect").Width)
+        w("ShowNumbering") = False
+        Assert.True(Rect(w, "m_leftAxisRect").IsEmpty)
+        Close(w)
     End Sub
 
     <Theory, InlineData("STRIPCHART"), InlineData("XY GRAPH")>
     Public Sub LookFillsGridAndOrientationSwapsAxes(ByVal name As String)
-        Using f As New Form()
-            Dim w As IWidget = Make(f, name)
-            w("ShowGrid") = [Enum].ToObject(w.AttributeType("ShowGrid"), 1)
-            w("GridPen") = Color.Blue
-            w("TraceBackground") = Color.Yellow
-            w("Appearance") = WidgetControl.Appearance.Legacy
-            w("Pen") = Color.Green
-            Scale(w, 0, 0, 10)
-            w("AutoTick") = False
-            w("TickSpacing") = 5.0
-            Dim g As Rectangle = Rect(w, "m_gridRect")
-            Dim line As Integer = CInt(5 * g.Width / 10.0 + g.Left)
-            Dim axis As Object = Field(w, "m_XAxis")
-            Dim tick As Integer = CInt(axis.GetType().GetProperty("TickHeight").GetValue(axis, Nothing))
-            Assert.Equal(g.Width + 2 * tick, CType(axis.GetType().GetProperty("Size").GetValue(axis, Nothing), Point).Y)
-            Using b As Bitmap = Render(w)
-                Assert.Equal(Color.Yellow.ToArgb(), b.GetPixel(g.Left + 3, g.Top + 3).ToArgb())
-                Assert.Equal(Color.Blue.ToArgb(), b.GetPixel(line, g.Top + 3).ToArgb())
-            End Using
-            w("Appearance") = WidgetControl.Appearance.Standard
-            Using b As Bitmap = Render(w)
-                Assert.NotEqual(Color.Yellow.ToArgb(), b.GetPixel(g.Left + 3, g.Top + 3).ToArgb())
-            End Using
-            Assert.Equal(Color.Green, CType(Field(w, "m_truePen"), Pen).Color)
-            w("Orientation") = [Enum].ToObject(w.AttributeType("Orientation"), 2)
-            g = Rect(w, "m_gridRect")
-            Assert.Equal(g.Height + 2 * tick, CType(axis.GetType().GetProperty("Size").GetValue(axis, Nothing), Point).Y)
+        Dim w As IWidget = Make(name)
+        w("ShowGrid") = [Enum].ToObject(w.AttributeType("ShowGrid"), 1)
+        w("GridPen") = Color.Blue
+        w("TraceBackground") = Color.Yellow
+        w("Appearance") = WidgetControl.Appearance.Legacy
+        w("Pen") = Color.Green
+        Scale(w, 0, 0, 10)
+        w("AutoTick") = False
+        w("TickSpacing") = 5.0
+        Dim g As Rectangle = Rect(w, "m_gridRect")
+        Dim line As Integer = CInt(5 * g.Width / 10.0 + g.Left)
+        Dim axis As Object = Field(w, "m_XAxis")
+        Dim tick As Integer = CInt(axis.GetType().GetProperty("TickHeight").GetValue(axis, Nothing))
+        Assert.Equal(g.Width + 2 * tick, CType(axis.GetType().GetProperty("Size").GetValue(axis, Nothing), Point).Y)
+        Using b As Bitmap = Render(w)
+            Assert.Equal(Color.Yellow.ToArgb(), b.GetPixel(g.Left + 3, g.Top + 3).ToArgb())
+            Assert.Equal(Color.Blue.ToArgb(), b.GetPixel(line, g.Top + 3).ToArgb())
         End Using
+        w("Appearance") = WidgetControl.Appearance.Standard
+        Using b As Bitmap = Render(w)
+            Assert.NotEqual(Color.Yellow.ToArgb(), b.GetPixel(g.Left + 3, g.Top + 3).ToArgb())
+        End Using
+        Assert.Equal(Color.Green, CType(Field(w, "m_truePen"), Pen).Color)
+        w("Orientation") = [Enum].ToObject(w.AttributeType("Orientation"), 2)
+        g = Rect(w, "m_gridRect")
+        Assert.Equal(g.Height + 2 * tick, CType(axis.GetType().GetProperty("Size").GetValue(axis, Nothing), Point).Y)
+        Close(w)
     End Sub
 
     <Theory, InlineData("STRIPCHART"), InlineData("XY GRAPH")>
     Public Sub MarkersFollowClicksButtonsAndKeys(ByVal name As String)
-        Using f As New Form()
-            Dim w As IWidget = Make(f, name)
-            CType(w, Control).Name = "chart"
-            w("TraceCount") = 2
-            Scale(w, 0, 0, 10)
-            Scale(w, 1, 0, 10)
-            Feed(w, 1, New Single() {2, 5, 8}, New Single() {2, 5, 8})
-            Feed(w, 2, New Single() {3, 6}, New Single() {9, 1})
-            w("Marker1Trace") = 3
-            Assert.Equal(Errors.ValueOutOfRange, WidgetManagement.GetLastError())
-            w("Marker") = [Enum].ToObject(w.AttributeType("Marker"), 1)
-            Assert.Equal(Rect(w, "m_marker1Rect"), Rect(w, "m_markerRect"))
-            w("Marker") = [Enum].ToObject(w.AttributeType("Marker"), 2)
-            ' A click near the point (5, 5) of trace 1 moves marker 1 there.
-            Dim g As Rectangle = Rect(w, "m_gridRect")
-            Dim at As New Point(g.Left + g.Width \ 2 + 2, g.Top + g.Height \ 2 - 2)
-            Invoke(w, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, at.X, at.Y, 0))
-            Assert.Equal(5.0, w("Marker1X"))
-            ' The marker 2 button steps marker 2 to trace 2 and its first point.
-            Dim m2 As Rectangle = Rect(w, "m_marker2Rect")
-            Invoke(w, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, m2.X + 5, m2.Y + 5, 0))
-            Assert.Equal(2, w("Marker2Trace"))
-            Assert.Equal(3.0, w("Marker2X"))
-            WidgetManagement.SysQueueEvents = True
-            Try
-                Dim flushed As Long = WidgetManagement.SysFlushQueuedEvents
-                Invoke(w, "OnKeyDown", New KeyEventArgs(Keys.Right))
-                Assert.Equal(6.0, w("Marker2X"))
-                Assert.Equal(1L, WidgetManagement.SysQueuedEvents)
-                Assert.Equal(New String() {"chart", "MARKER2_MOVED"}, WidgetManagement.SysQueuedEvent())
-            Finally
-                WidgetManagement.SysQueueEvents = False
-            End Try
-        End Using
+        Dim w As IWidget = Make(name)
+        w("TraceCount") = 2
+        Scale(w, 0, 0, 10)
+        Scale(w, 1, 0, 10)
+        Feed(w, 1, New Single() {2, 5, 8}, New Single() {2, 5, 8})
+        Feed(w, 2, New Single() {3, 6}, New Single() {9, 1})
+        w("Marker1Trace") = 3
+        Assert.Equal(Errors.ValueOutOfRange, WidgetManagement.GetLastError())
+        w("Marker") = [Enum].ToObject(w.AttributeType("Marker"), 1)
+        Assert.Equal(Rect(w, "m_marker1Rect"), Rect(w, "m_markerRect"))
+        w("Marker") = [Enum].ToObject(w.AttributeType("Marker"), 2)
+        ' A click near the point (5, 5) of trace 1 moves marker 1 there.
+        Dim g As Rectangle = Rect(w, "m_gridRect")
+        Dim at As New Point(g.Left + g.Width \ 2 + 2, g.Top + g.Height \ 2 - 2)
+        Invoke(w, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, at.X, at.Y, 0))
+        Assert.Equal(5.0, w("Marker1X"))
+        ' The marker 2 button steps marker 2 to trace 2 and its first point.
+        Dim m2 As Rectangle = Rect(w, "m_marker2Rect")
+        Invoke(w, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, m2.X + 5, m2.Y + 5, 0))
+        Assert.Equal(2, w("Marker2Trace"))
+        Assert.Equal(3.0, w("Marker2X"))
+        WidgetManagement.SysQueueEvents = True
+        Try
+            Dim flushed As Long = WidgetManagement.SysFlushQueuedEvents
+            Invoke(w, "OnKeyDown", New KeyEventArgs(Keys.Right))
+            Assert.Equal(6.0, w("Marker2X"))
+            Assert.Equal(1L, WidgetManagement.SysQueuedEvents)
+            Assert.Equal("MARKER2_MOVED", WidgetManagement.SysQueuedEvent()(1))
+        Finally
+            WidgetManagement.SysQueueEvents = False
+        End Try
+        Close(w)
     End Sub
 
 End Class
