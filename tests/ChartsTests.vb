@@ -73,7 +73,7 @@ Public Class ChartsTests
         w("CurrentTrace") = 2
         w("TracePen") = Color.Red
         w("PointSymbol") = 3S
-        Assert.NotNull(Field(CType(Field(w, "m_traces"), IList)(1), "m_pointImage"))
+        Assert.Equal(0, CType(Field(CType(Field(w, "m_traces"), IList)(1), "m_pointImage"), Bitmap).GetPixel(0, 5).A)
         Assert.Equal(0, CInt(Field(w, "m_traceLines")))
         w("TraceLabel") = "second"
         Assert.Equal(1, CInt(Field(w, "m_traceLines")))
