@@ -216,7 +216,8 @@ Public Class ChartsTests
         Dim at As New Point(g.Left + g.Width \ 2 + 2, g.Top + g.Height \ 2 - 2)
         Invoke(w, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, at.X, at.Y, 0))
         Assert.Equal(5.0, w("Marker1X"))
-        ' The marker 2 button steps marker 2 to trace 2 and its first point.
+        ' In Ratio mode the marker 2 button selects marker 2 and steps it to trace 2's first point.
+        w("Marker") = [Enum].ToObject(w.AttributeType("Marker"), 4)
         Dim m2 As Rectangle = Rect(w, "m_marker2Rect")
         Invoke(w, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, m2.X + 5, m2.Y + 5, 0))
         Assert.Equal(2, w("Marker2Trace"))
