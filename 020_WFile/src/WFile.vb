@@ -74,7 +74,7 @@ Public Class WFile
     End Property
 
 #Region "IGenericAttributes implementation"
-    Public Property ID() As Short Implements IGenericAttributes.ID
+    Public Property ID() As Short Implements IWidget.ID
         Get
             Return m_ID
         End Get
@@ -83,7 +83,7 @@ Public Class WFile
         End Set
     End Property
 
-    Public Property SysID() As Short Implements IGenericAttributes.SysID
+    Public Property SysID() As Short Implements IWidget.SysID
         Get
             Return m_SysID
         End Get
@@ -92,7 +92,7 @@ Public Class WFile
         End Set
     End Property
 
-    Default Public Property Attribute(ByVal name As String) As Object Implements IGenericAttributes.Attribute
+    Default Public Property Attribute(ByVal name As String) As Object Implements IBPlusBase.Attribute
         Get
             Return WidgetSharedLibrary.Attribute(Me, name)
         End Get
@@ -101,13 +101,13 @@ Public Class WFile
         End Set
     End Property
 
-    Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements IGenericAttributes.AttributeType
+    Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements IBPlusBase.AttributeType
         Get
             Return WidgetSharedLibrary.AttributeType(Me, name)
         End Get
     End Property
 
-    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements IGenericAttributes.HasAttribute
+    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements IBPlusBase.HasAttribute
         Get
             Return WidgetSharedLibrary.HasAttribute(Me, name)
         End Get
@@ -128,7 +128,7 @@ Public Class WFile
     ''' </summary>
     Public Function AddToParent(ByVal parent As Object) As Errors Implements IWidget.AddToParent
         'Handled when designing the screen
-        Return Errors.ERR_PERFORMED_INTERNALLY
+        Return Errors.ParentWidgetDoesNotSupportChild
     End Function
 
     Public ReadOnly Property PropertyNames() As String() Implements IWidget.PropertyNames
@@ -328,7 +328,7 @@ Public Class WFile
         End Set
     End Property
 
-    Public Shadows Property Height() As Integer Implements IDialogAttributes.Height
+    Public Shadows Property Height() As Integer Implements IGenericAttributes.Height
         Get
             Return WidgetControl.WidgetSharedLibrary.DialogHeight(Me)
         End Get
@@ -337,7 +337,7 @@ Public Class WFile
         End Set
     End Property
 
-    Public Shadows Property HelpFile() As String Implements IDialogAttributes.HelpFile
+    Public Shadows Property HelpFile() As String Implements IGenericAttributes.HelpFile
         Get
             Return m_helpFile
         End Get
@@ -347,7 +347,7 @@ Public Class WFile
     End Property
     Dim m_helpFile As String
 
-    Public Shadows Property HelpTopic() As String Implements IDialogAttributes.HelpTopic
+    Public Shadows Property HelpTopic() As String Implements IGenericAttributes.HelpTopic
         Get
             Return m_helpTopic
         End Get
@@ -357,7 +357,7 @@ Public Class WFile
     End Property
     Dim m_helpTopic As String
 
-    Public ReadOnly Property InsideHeight() As Integer Implements IDialogAttributes.InsideHeight
+    Public ReadOnly Property InsideHeight() As Integer Implements IGenericAttributes.InsideHeight
         Get
             Dim clientHeight = Me.ClientSize.Height
             ' For a level-0 widget, the inside size is the client size of the hosting form, not of
@@ -369,7 +369,7 @@ Public Class WFile
         End Get
     End Property
 
-    Public ReadOnly Property InsideWidth() As Integer Implements IDialogAttributes.InsideWidth
+    Public ReadOnly Property InsideWidth() As Integer Implements IGenericAttributes.InsideWidth
         Get
             Dim clientWidth = Me.ClientSize.Width
             If WidgetControl.WidgetSharedLibrary.IsLevel0Widget(Me) Then
@@ -379,7 +379,7 @@ Public Class WFile
         End Get
     End Property
 
-    Public Property RestoreScreen() As Boolean Implements IDialogAttributes.RestoreScreen
+    Public Property RestoreScreen() As Boolean Implements IGenericAttributes.RestoreScreen
         Get
             Return False
         End Get
@@ -387,7 +387,7 @@ Public Class WFile
         End Set
     End Property
 
-    Public Property StackingOrder() As Integer Implements IDialogAttributes.StackingOrder
+    Public Property StackingOrder() As Integer Implements IGenericAttributes.StackingOrder
         Get
             ' Without a parent, the getter reaches no Return and yields the default 0.
             If Me.Parent IsNot Nothing AndAlso Me.Parent.Controls IsNot Nothing Then
@@ -401,7 +401,7 @@ Public Class WFile
         End Set
     End Property
 
-    Public Property UserData() As String Implements IDialogAttributes.UserData
+    Public Property UserData() As String Implements IGenericAttributes.UserData
         Get
             Return m_userData
         End Get
@@ -411,7 +411,7 @@ Public Class WFile
     End Property
     Dim m_userData As String
 
-    Public ReadOnly Property Version() As String Implements IDialogAttributes.Version
+    Public ReadOnly Property Version() As String Implements IGenericAttributes.Version
         Get
             Return m_Version
         End Get
@@ -419,7 +419,7 @@ Public Class WFile
     End Property
     Const m_Version As String = "10.0"
 
-    Public Shadows Property Visible() As Boolean Implements IDialogAttributes.Visible
+    Public Shadows Property Visible() As Boolean Implements IGenericAttributes.Visible
         Get
             Return MyBase.Visible
         End Get
@@ -428,7 +428,7 @@ Public Class WFile
         End Set
     End Property
 
-    Public Shadows Property Width() As Integer Implements IDialogAttributes.Width
+    Public Shadows Property Width() As Integer Implements IGenericAttributes.Width
         Get
             Return WidgetControl.WidgetSharedLibrary.DialogWidth(Me)
         End Get
@@ -437,7 +437,7 @@ Public Class WFile
         End Set
     End Property
 
-    Public Shadows Property X() As Integer Implements IDialogAttributes.X
+    Public Shadows Property X() As Integer Implements IGenericAttributes.X
         Get
             Return WidgetControl.WidgetSharedLibrary.DialogX(Me)
         End Get
@@ -446,7 +446,7 @@ Public Class WFile
         End Set
     End Property
 
-    Public Shadows Property Y() As Integer Implements IDialogAttributes.Y
+    Public Shadows Property Y() As Integer Implements IGenericAttributes.Y
         Get
             Return WidgetControl.WidgetSharedLibrary.DialogY(Me)
         End Get
@@ -623,7 +623,12 @@ Public Class WFile
                 ' "*.BAS". For a listed mask, the pattern box's SelectedIndexChanged handler does
                 ' the filtering.
                 If value.ToUpper = (DirectCast(m_PatternBox.Items(cntr), PatternItem)).Extension Then
-                    m_PatternBox.SelectedIndex = cntr
+                    ' An index already selected raises no change, so the handler is run here.
+                    If m_PatternBox.SelectedIndex = cntr Then
+                        m_PatternBox_SelectedIndexChanged(m_PatternBox, EventArgs.Empty)
+                    Else
+                        m_PatternBox.SelectedIndex = cntr
+                    End If
                     Return
                 End If
             Next
@@ -892,7 +897,7 @@ Public Class WFile
         'the directory root for the given directory path.
         Dim rootPath As String = pathInfo.Root.FullName
 
-        If Not rootPath.EndsWith("\") Then
+        If Not rootPath.EndsWith(IO.Path.DirectorySeparatorChar) Then
             rootPath &= "\"
         End If
 
@@ -1084,7 +1089,7 @@ Public Class WFile
         m_fileList.Nodes.Clear()
 
         If dirInfo IsNot Nothing Then
-            For Each file In dirInfo.GetFiles(m_TmpPattern)
+            For Each file In GetFiles(dirInfo)
                 ' Icons are stored in the image list under the file extension, such as ".txt".
                 ' Each extension is extracted only once.
                 If Not m_imageList.Images.ContainsKey(file.Extension) Then
@@ -1101,6 +1106,17 @@ Public Class WFile
             Next
         End If
     End Sub
+
+    ''' <summary>
+    ''' The files of dirInfo that m_TmpPattern matches, whatever the case of either, as GetFiles
+    ''' matches on Windows. A file system that tells case apart (Linux) has GetFiles match case, so
+    ''' there the names are matched here: "*" any run of characters, "?" one, "*.*" every file.
+    ''' </summary>
+    Private Function GetFiles(ByVal dirInfo As DirectoryInfo) As FileInfo()
+        If IO.Path.DirectorySeparatorChar = "\"c OrElse m_TmpPattern = "*.*" Then Return dirInfo.GetFiles(m_TmpPattern)
+        Dim mask As New Regex("^" & Regex.Escape(m_TmpPattern).Replace("\*", ".*").Replace("\?", ".") & "$", RegexOptions.IgnoreCase)
+        Return Array.FindAll(dirInfo.GetFiles(), Function(f) mask.IsMatch(f.Name))
+    End Function
 
     Private Sub AddIcon(ByVal fileType As String)
         Try
@@ -1246,6 +1262,7 @@ Public Class WFile
         ' Captured before the children are added, so ExpandAll runs only when the node had no
         ' children on entry.
         Dim expand As Boolean = e.Node.Nodes.Count > 0
+        e.Node.Nodes.Clear()
         ' Build children directory structure
 
         For Each child As DirectoryInfo In currentObj.GetDirectories()
@@ -1512,7 +1529,7 @@ Public Class WFile
         Dim filterStartIndex As Integer
         Dim path As String = String.Empty
 
-        filterStartIndex = fileName.LastIndexOf("\")
+        filterStartIndex = fileName.LastIndexOfAny(New Char() {"\"c, IO.Path.DirectorySeparatorChar})
 
         If filterStartIndex = -1 Then
             path = m_directoryObj.FullName
