@@ -169,9 +169,11 @@ Partial Public Class SingleBar
             End If
         End If
 
+        ' The bars' Orientation is the way the bars are stacked, so each bar grows across it:
+        ' vertically stacked bars grow to the right, side by side bars grow upward.
         WidgetControl.CustomDrawing.DrawBar(e.Graphics, rectBar, HighPen, MiddlePen, LowPen, _
                                      SingleBarWidth, maxNr, minNr, valueNr, originNr, _
-                                     highestNr, lowestNr, m_orientation, bars.LimitsLine, Appearance)
+                                     highestNr, lowestNr, If(m_orientation = WidgetControl.BarOrientation.Vertical, WidgetControl.BarOrientation.Horizontal, WidgetControl.BarOrientation.Vertical), bars.LimitsLine, Appearance)
 
         'text drawing
         If ShowLabels OrElse ShowValues Then

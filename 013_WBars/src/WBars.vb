@@ -45,6 +45,8 @@ Partial Public Class WBars
             "SystemMenuEvent", "Title", "UserData", "Value", "Values", "ValueBackground", "ValuePen", "ValueWidth", _
             "Version", "Visible", "Width", "X", "Y", "Location", "Size"}
         Me.BarCount = 1
+        ' Docks the bars and the limits strip for the starting orientation.
+        ChangeOrientation()
     End Sub
 
     ''' <summary>
