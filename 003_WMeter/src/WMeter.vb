@@ -718,11 +718,12 @@ Imports System.ComponentModel
 
 			'We now setup the sweepAngle and the arc limits.
 			Dim rateOfChange As Double
-			' rateOfChange is degrees per unit of Maximum.n − Minimum.n. For a 180-degree sweep
-			' over 0 to 100 it is 1.8. When the maximum does not exceed the minimum it is 0, and
-			' every position collapses onto the start.
-			If Me.Maximum.n > Me.Minimum.n Then
-				rateOfChange = CDbl(Me.SweepAngle / (Me.Maximum.n - Me.Minimum.n))
+			' rateOfChange is degrees per unit of the scale (maxLimit − minLimit, which are the
+			' logarithms on a logarithmic scale). For a 180-degree sweep over 0 to 100 it is 1.8.
+			' When the maximum does not exceed the minimum it is 0, and every position collapses
+			' onto the start.
+			If maxLimit > minLimit Then
+				rateOfChange = CDbl(Me.SweepAngle / (maxLimit - minLimit))
 			Else
 				rateOfChange = 0.0
 			End If
