@@ -82,9 +82,14 @@ Friend NotInheritable Class Gauges
         Return seen
     End Function
 
+    ''' <summary>
+    ''' A private field, or the property VB makes of a WithEvents field.
+    ''' </summary>
     Friend Shared Function Field(ByVal o As Object, ByVal name As String) As Object
-        Dim t As Type = If(TypeOf o Is Type, CType(o, Type), o.GetType())
-        Return t.GetField(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.Static).GetValue(If(TypeOf o Is Type, Nothing, o))
+        Dim f As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
+        Dim fi As FieldInfo = o.GetType().GetField(name, f)
+        If fi IsNot Nothing Then Return fi.GetValue(o)
+        Return o.GetType().GetProperty(name, f).GetValue(o, Nothing)
     End Function
 
 End Class
@@ -262,6 +267,286 @@ Public Class MeterTests
         Assert.Contains("NeedlePen", names)
         Assert.DoesNotContain("SysID", names)
         Gauges.Close(m)
+    End Sub
+
+End Class
+
+''' <summary>
+''' The bar (004_WBar), 100 by 200: the bar area is the client area less a one-pixel frame.
+''' </summary>
+Public Class BarTests
+
+    ''' <summary>
+    ''' A solid bar at 50 on 0..100 with limits at 30 and 70, in its own red, yellow and green.
+    ''' </summary>
+    Private Shared Function Bar() As IWidget
+        Dim w As IWidget = Gauges.Make("BAR", 100, 200)
+        w("Minimum") = 0.0
+        w("LowLimit") = 30.0
+        w("HighLimit") = 70.0
+        w("Value") = 50.0
+        Return w
+    End Function
+
+    <Fact>
+    Public Sub TheValueFillsTheScaleInThePenOfItsBand()
+        Dim w As IWidget = Bar()
+        Dim b As Bitmap = Gauges.Render(w)
+        Assert.InRange(Gauges.Count(b, Color.Yellow, 150), 20, 25)
+        Assert.Equal(0, Gauges.Count(b, Color.Yellow, 90))
+        w("Value") = 90.0
+        b = Gauges.Render(w)
+        Assert.True(Gauges.Count(b, Color.Red, 30) > 0 AndAlso Gauges.Count(b, Color.Yellow) = 0)
+        w("Value") = 10.0
+        Assert.True(Gauges.Count(Gauges.Render(w), Color.LimeGreen, 190) > 0)
+        Gauges.Close(w)
+    End Sub
+
+    <Fact>
+    Public Sub BarWidthOrientationAndOriginShapeTheBar()
+        Dim w As IWidget = Bar()
+        w("BarWidth") = 40
+        Assert.InRange(Gauges.Count(Gauges.Render(w), Color.Yellow, 150), 36, 40)
+        WidgetManagement.ClearLastError()
+        w("BarWidth") = -1
+        Assert.Equal(Errors.ValueOutOfRange, WidgetManagement.GetLastError())
+        w("Origin") = 80.0
+        Dim b As Bitmap = Gauges.Render(w)
+        Assert.True(Gauges.Count(b, Color.Yellow, 70) > 0 AndAlso Gauges.Count(b, Color.Yellow, 150) = 0)
+        w("Origin") = 0.0
+        w("Orientation") = BarOrientation.Horizontal
+        b = Gauges.Render(w)
+        Assert.InRange(Gauges.Count(b, Color.Yellow, 100), 45, 50)
+        Assert.Equal(0, Gauges.Count(b, Color.Yellow, 50))
+        Gauges.Close(w)
+    End Sub
+
+    <Fact>
+    Public Sub LimitsLineAppearanceBorderAndLogarithmicChangeTheLook()
+        Dim w As IWidget = Bar()
+        Dim plain As Bitmap = Gauges.Render(w)
+        Assert.Equal(0, Gauges.Count(plain, Color.LimeGreen))
+        w("LimitsLine") = True
+        Assert.True(Gauges.Count(Gauges.Render(w), Color.LimeGreen) >= 98)
+        w("LimitsLine") = False
+        w("Appearance") = WidgetControl.Appearance.Standard
+        Assert.True(Gauges.Count(Gauges.Render(w), Color.Yellow) < Gauges.Count(plain, Color.Yellow) \ 2)
+        w("Appearance") = WidgetControl.Appearance.Legacy
+        w("Border") = False
+        Assert.NotEqual(0, Gauges.Diff(plain, Gauges.Render(w)))
+        w("Maximum") = 1000.0
+        w("Value") = 100.0
+        w("Logarithmic") = True
+        Dim b As Bitmap = Gauges.Render(w)
+        Assert.True(Gauges.Count(b, Color.Red, 80) > 0 AndAlso Gauges.Count(b, Color.Red, 50) = 0)
+        WidgetManagement.ClearLastError()
+        w("Value") = 0.0
+        Assert.Equal(Errors.LogOfNonPositiveNumber, WidgetManagement.GetLastError())
+        Assert.Equal(100.0, w("Value"))
+        Gauges.Close(w)
+    End Sub
+
+    <Fact>
+    Public Sub AlarmRangesRaiseAnAlarmEventWhenTheValueEntersThem()
+        Dim w As IWidget = Bar()
+        w("AlarmRanges") = "HIGH"
+        w("AlarmType") = WBar.WBar.BarAlarmType.Event
+        Assert.Empty(Gauges.Events(Sub() w("Value") = 50.0))
+        Assert.Equal(New String() {CType(w, Control).Name & " ALARM"}, Gauges.Events(Sub() w("Value") = 75.0).ToArray())
+        Gauges.Close(w)
+    End Sub
+
+End Class
+
+''' <summary>
+''' The bars (013_WBars), 300 by 300. Stacked vertically (the start), each bar grows to the right.
+''' </summary>
+Public Class BarsTests
+
+    ''' <summary>
+    ''' n solid bars on 0..100, bar width 20, limits at 20 and 90, without label or value panels.
+    ''' </summary>
+    Private Shared Function Bars(ByVal n As Integer) As IWidget
+        Dim w As IWidget = Gauges.Make("BARS", 300, 300)
+        w("BarCount") = n
+        w("RMAXIMUM") = 100.0
+        w("RMINIMUM") = 0.0
+        w("BarWidth") = 20
+        w("ShowLabels") = False
+        w("ShowValues") = False
+        w("Appearance") = WidgetControl.Appearance.Legacy
+        For i As Integer = 1 To n
+            w("CurrentBar") = i
+            w("LowLimit") = 20.0
+            w("HighLimit") = 90.0
+            w("LowPen") = Color.Lime
+            w("MiddlePen") = Color.Yellow
+            w("HighPen") = Color.Red
+        Next
+        w("CurrentBar") = 1
+        Return w
+    End Function
+
+    Private Shared Function Bar(ByVal w As IWidget, ByVal i As Integer) As Control
+        Return CType(CType(Gauges.Field(w, "m_bars"), IList)(i - 1), Control)
+    End Function
+
+    ''' <summary>
+    ''' The share of bar i's width that its colour covers along the bar's middle row.
+    ''' </summary>
+    Private Shared Function Length(ByVal w As IWidget, ByVal i As Integer, Optional ByVal c As String = "Yellow") As Double
+        Dim b As Control = Bar(w, i)
+        Return Gauges.Count(Gauges.Render(b), Color.FromName(c), b.Height \ 2) / b.Width
+    End Function
+
+    <Fact>
+    Public Sub BarCountBarsShareMaximumAndMinimumInEachForm()
+        Dim w As IWidget = Bars(3)
+        Assert.Equal(3, CType(w, Control).Controls.Find("BarsContainer", False)(0).Controls.Count)
+        w("RVALUES") = New Double() {50, 50, 50}
+        w("IMAXIMUM") = 200
+        Assert.Equal("200", CType(Gauges.Field(w, "m_Limits"), WBars.BarLimits).Max.s)
+        For i As Integer = 1 To 3
+            Assert.InRange(Length(w, i), 0.22, 0.27)
+        Next
+        w("SMAXIMUM") = "100"
+        w("RMINIMUM") = 25.0
+        Assert.InRange(Length(w, 2), 0.3, 0.36)
+        WidgetManagement.ClearLastError()
+        w("BarCount") = 0
+        Assert.Equal(Errors.ValueOutOfRange, WidgetManagement.GetLastError())
+        Assert.Equal(3, w("BarCount"))
+        Gauges.Close(w)
+    End Sub
+
+    <Fact>
+    Public Sub CurrentBarChoosesWhichBarTakesValueLabelLimitsAndPens()
+        Dim w As IWidget = Bars(3)
+        w("RVALUES") = New Double() {80, 80, 80}
+        w("CurrentBar") = 2
+        w("HighLimit") = 50.0
+        w("HighPen") = Color.Blue
+        w("BarLabel") = "two"
+        w("RVALUE") = 60.0
+        Assert.InRange(Length(w, 2, "Blue"), 0.57, 0.62)
+        Assert.InRange(Length(w, 1), 0.77, 0.82)
+        Assert.Equal(New Double() {80, 60, 80}, CType(w("RVALUES"), Double()))
+        w("CurrentBar") = 1
+        Assert.Null(w("BarLabel"))
+        w("CurrentBar") = 2
+        Assert.Equal("two", w("BarLabel"))
+        Gauges.Close(w)
+    End Sub
+
+    <Fact>
+    Public Sub ValuesSetEveryBarAtOnceInEachForm()
+        Dim w As IWidget = Bars(3)
+        w("RVALUES") = New Double() {10, 20, 30, 40}
+        Assert.Equal(New Double() {10, 20, 30}, CType(w("RVALUES"), Double()))
+        w("SVALUES") = New String() {"50", "60"}
+        Assert.Equal(New String() {"50", "60", "30"}, CType(w("SVALUES"), String()))
+        w("IVALUES") = New Integer() {70}
+        Assert.Equal(New Integer() {70, 60, 30}, CType(w("IVALUES"), Integer()))
+        Assert.Equal(60.0, CType(w("Values"), NumberOrString())(1).n)
+        Assert.InRange(Length(w, 3), 0.27, 0.33)
+        Gauges.Close(w)
+    End Sub
+
+    <Fact>
+    Public Sub OrientationBarWidthSeparationAutoPositionAndScrollableLayTheBarsOut()
+        Dim w As IWidget = Bars(3)
+        w("BarSeparation") = 10
+        Assert.Equal(30, Bar(w, 2).Height)
+        w("RVALUES") = New Double() {50, 50, 50}
+        w("Orientation") = BarOrientation.Horizontal
+        Assert.Equal(DockStyle.Left, Bar(w, 1).Dock)
+        Assert.Equal(DockStyle.Left, CType(Gauges.Field(w, "m_Limits"), Control).Dock)
+        w("BarWidth") = 16
+        Dim b As Control = Bar(w, 1)
+        Assert.InRange(Gauges.Count(Gauges.Render(b), Color.Yellow, b.Height - 5), 14, 16)
+        w("AutoPosition") = True
+        Dim container As ScrollableControl = CType(b.Parent, ScrollableControl)
+        Assert.InRange(b.Width, (container.ClientSize.Width - 2) \ 3 - 1, (container.ClientSize.Width - 2) \ 3 + 1)
+        w("Scrollable") = True
+        Assert.True(container.AutoScroll)
+        Assert.False(CBool(w("AutoPosition")))
+        Gauges.Close(w)
+    End Sub
+
+    <Fact>
+    Public Sub FirstBarScrollsToAnyBarFromTheFirstToTheLast()
+        Dim w As IWidget = Bars(10)
+        w("BarSeparation") = 40
+        w("Scrollable") = True
+        Dim container As ScrollableControl = CType(Bar(w, 1).Parent, ScrollableControl)
+        w("FirstBar") = 10
+        Application.DoEvents()
+        Assert.True(container.AutoScrollPosition.Y < 0)
+        w("FirstBar") = 1
+        Application.DoEvents()
+        Assert.Equal(0, container.AutoScrollPosition.Y)
+        Gauges.Close(w)
+    End Sub
+
+    <Fact>
+    Public Sub LabelValueAndLimitPanelsShowWithTheirPensAndBackgrounds()
+        Dim w As IWidget = Bars(2)
+        w("LabelBackground") = Color.Cyan
+        w("ValueBackground") = Color.Orange
+        w("BarLabel") = "one"
+        Dim b As Bitmap = Gauges.Render(Bar(w, 1))
+        Assert.Equal(0, Gauges.Count(b, Color.Cyan) + Gauges.Count(b, Color.Orange))
+        w("ShowLabels") = True
+        w("ShowValues") = True
+        b = Gauges.Render(Bar(w, 1))
+        Assert.True(Gauges.Count(b, Color.Cyan) > 0 AndAlso Gauges.Count(b, Color.Orange) > 0)
+        w("LabelPen") = Color.Red
+        w("ValuePen") = Color.Blue
+        Assert.NotEqual(0, Gauges.Diff(b, Gauges.Render(Bar(w, 1))))
+        Dim limits As Control = CType(Gauges.Field(w, "m_Limits"), Control)
+        w("LimitsBackground") = Color.Pink
+        Assert.True(Gauges.Count(Gauges.Render(limits), Color.Pink) > 0)
+        w("ShowLimits") = False
+        Assert.False(limits.Visible)
+        Gauges.Close(w)
+    End Sub
+
+    <Fact>
+    Public Sub LogarithmicReachesEveryBarAndAutoScaleWidensThePaintedScale()
+        Dim w As IWidget = Bars(2)
+        w("RVALUES") = New Double() {100, 10}
+        w("Logarithmic") = True
+        w("BarCount") = 3
+        Assert.InRange(Length(w, 2, "Lime"), 0.47, 0.53)
+        Assert.True(CBool(Gauges.Field(Bar(w, 3), "m_Logarithmic")))
+        w("CurrentBar") = 3
+        WidgetManagement.ClearLastError()
+        w("RVALUE") = 0.0
+        Assert.Equal(Errors.LogOfNonPositiveNumber, WidgetManagement.GetLastError())
+        Gauges.Close(w)
+        w = Bars(3)
+        w("AutoScale") = True
+        w("RVALUES") = New Double() {150, 50, 50}
+        Assert.Equal("150", CType(Gauges.Field(w, "m_Limits"), WBars.BarLimits).Max.s)
+        Assert.InRange(Length(w, 2), 0.3, 0.36)
+        Gauges.Close(w)
+    End Sub
+
+    <Fact>
+    Public Sub AlarmRangesRaiseAnAlarmEventForTheirBar()
+        Dim w As IWidget = Bars(3)
+        w("CurrentBar") = 2
+        w("HighLimit") = 70.0
+        w("AlarmRanges") = "HIGH"
+        w("AlarmType") = WBars.WBars.BarsAlarmType.Event
+        Assert.Empty(Gauges.Events(Sub() w("RVALUE") = 50.0))
+        Assert.Equal(New String() {CType(w, Control).Name & " ALARM"}, Gauges.Events(Sub() w("RVALUE") = 80.0).ToArray())
+        w("CurrentBar") = 1
+        Assert.Empty(Gauges.Events(Sub() w("RVALUE") = 95.0))
+        WidgetManagement.ClearLastError()
+        w("AlarmRanges") = "HIGH, sideways"
+        Assert.Equal(Errors.InvalidValue, WidgetManagement.GetLastError())
+        Gauges.Close(w)
     End Sub
 
 End Class

@@ -34,6 +34,10 @@ Partial Public Class WBars
     ''' </summary>
     Public Sub New()
         InitializeComponent()
+        ' The scale SingleBar starts with, 0 to 100; the limits strip sizes itself to these texts,
+        ' so it needs them before its first paint.
+        Me.m_maximum = New NumberOrString(100)
+        Me.m_minimum = New NumberOrString(0)
         InitializeLimits()
         Me.VisibleProperties = New String() {"Appearance", "AlarmRanges", "AlarmType", "AutoPosition", "AutoScale", _
             "Background", "BarBackground", "BarCount", "BarLabel", "BarSeparation", "BarWidth", "Border", "Closeable", _
