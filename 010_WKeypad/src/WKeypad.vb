@@ -52,7 +52,7 @@ Partial Public Class WKeypad
     '--------------------------------------------------------------------------------
     Private VisibleProperties As String()
 
-    Property Attribute(ByVal name As String) As Object Implements IGenericAttributes.Attribute
+    Property Attribute(ByVal name As String) As Object Implements IWidget.Attribute
         Get
             Return WidgetSharedLibrary.Attribute(Me, name)
         End Get
@@ -61,13 +61,13 @@ Partial Public Class WKeypad
         End Set
     End Property
 
-    ReadOnly Property AttributeType(ByVal name As String) As Type Implements IGenericAttributes.AttributeType
+    ReadOnly Property AttributeType(ByVal name As String) As Type Implements IWidget.AttributeType
         Get
             Return WidgetSharedLibrary.AttributeType(Me, name)
         End Get
     End Property
 
-    ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements IGenericAttributes.HasAttribute
+    ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements IWidget.HasAttribute
         Get
             Return WidgetSharedLibrary.HasAttribute(Me, name)
         End Get
@@ -80,7 +80,7 @@ Partial Public Class WKeypad
     End Property
 
     Public Function AddToParent(ByVal parent As Object) As Errors Implements IWidget.AddToParent
-        Return Errors.NOT_IMPLEMENTED
+        Return Errors.ParentWidgetDoesNotSupportChild
     End Function
 
     ' The names of the properties shown in the property sheet.
@@ -171,7 +171,7 @@ Partial Public Class WKeypad
 
 
     ' The background color of the control.
-    Public Property Background() As System.Drawing.Color Implements WidgetControl.IDialogAttributes.Background
+    Public Property Background() As System.Drawing.Color Implements WidgetControl.IGenericAttributes.Background
         Get
             Return Me.BackColor
         End Get
@@ -182,7 +182,7 @@ Partial Public Class WKeypad
 
     ' Reads whether the control has a single border. Setting it gives the containing form
     ' application focus.
-    Public Property Border() As Boolean Implements WidgetControl.IDialogAttributes.Border
+    Public Property Border() As Boolean Implements WidgetControl.IGenericAttributes.Border
         Get
             Return Me.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         End Get
@@ -197,7 +197,7 @@ Partial Public Class WKeypad
     End Property
 
     ' True if the control currently has the focus.
-    Public Property Focus() As Boolean Implements WidgetControl.IDialogAttributes.Focus
+    Public Property Focus() As Boolean Implements WidgetControl.IGenericAttributes.Focus
         Get
             Return MyBase.Focused
         End Get
@@ -213,7 +213,7 @@ Partial Public Class WKeypad
     End Property
 
     ' The control's full height.
-    Public Property Height() As Integer Implements WidgetControl.IDialogAttributes.Height
+    Public Property Height() As Integer Implements WidgetControl.IGenericAttributes.Height
         Get
             Return WidgetSharedLibrary.DialogHeight(Me)
         End Get
@@ -224,7 +224,7 @@ Partial Public Class WKeypad
 
     ' The name of the Windows help file (including its path) that is to be associated with the control.
     Private m_helpFile As String
-    Public Property HelpFile() As String Implements WidgetControl.IDialogAttributes.HelpFile
+    Public Property HelpFile() As String Implements WidgetControl.IGenericAttributes.HelpFile
         Get
             Return m_helpFile
         End Get
@@ -235,7 +235,7 @@ Partial Public Class WKeypad
 
     ' The help file keyword associated with the control.
     Private m_helpTopic As String
-    Public Property HelpTopic() As String Implements WidgetControl.IDialogAttributes.HelpTopic
+    Public Property HelpTopic() As String Implements WidgetControl.IGenericAttributes.HelpTopic
         Get
             Return Me.m_helpTopic
         End Get
@@ -245,7 +245,7 @@ Partial Public Class WKeypad
     End Property
 
     ' The inside height of the control's client area.
-    Public ReadOnly Property InsideHeight() As Integer Implements WidgetControl.IDialogAttributes.InsideHeight
+    Public ReadOnly Property InsideHeight() As Integer Implements WidgetControl.IGenericAttributes.InsideHeight
         Get
             ' For a level 0 widget, return height of the parent form
             InsideHeight = Me.ClientSize.Height
@@ -256,7 +256,7 @@ Partial Public Class WKeypad
     End Property
 
     ' The inside width of the control's client area.
-    Public ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IDialogAttributes.InsideWidth
+    Public ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IGenericAttributes.InsideWidth
         Get
             ' For a level 0 widget, return width of the parent form
             InsideWidth = Me.ClientSize.Width
@@ -267,7 +267,7 @@ Partial Public Class WKeypad
     End Property
 
     ' Restoring the background on moves is not supported.
-    Public Property RestoreScreen() As Boolean Implements WidgetControl.IDialogAttributes.RestoreScreen
+    Public Property RestoreScreen() As Boolean Implements WidgetControl.IGenericAttributes.RestoreScreen
         Get
             Return False
         End Get
@@ -276,7 +276,7 @@ Partial Public Class WKeypad
     End Property
 
     ' The control's position in the z-order of its parent's controls.
-    Public Property StackingOrder() As Integer Implements WidgetControl.IDialogAttributes.StackingOrder
+    Public Property StackingOrder() As Integer Implements WidgetControl.IGenericAttributes.StackingOrder
         Get
             ' Without a parent, the getter falls through and returns 0, the Integer default, which
             ' is also the front-most index.
@@ -291,7 +291,7 @@ Partial Public Class WKeypad
 
     ' This property allows the user to save and restore data in the control.
     Private m_userData As String
-    Public Property UserData() As String Implements WidgetControl.IDialogAttributes.UserData
+    Public Property UserData() As String Implements WidgetControl.IGenericAttributes.UserData
         Get
             Return Me.m_userData
         End Get
@@ -302,14 +302,14 @@ Partial Public Class WKeypad
 
     ' The version string of the control.
     Private Const m_Version As String = "10.0"
-    Public ReadOnly Property Version() As String Implements WidgetControl.IDialogAttributes.Version
+    Public ReadOnly Property Version() As String Implements WidgetControl.IGenericAttributes.Version
         Get
             Return m_Version
         End Get
     End Property
 
     ' When True, the control is currently visible; otherwise the window is not displayed.
-    Public Property Visible() As Boolean Implements WidgetControl.IDialogAttributes.Visible
+    Public Property Visible() As Boolean Implements WidgetControl.IGenericAttributes.Visible
         Get
             Return MyBase.Visible
         End Get
@@ -319,7 +319,7 @@ Partial Public Class WKeypad
     End Property
 
     ' The control's full width.
-    Public Property Width() As Integer Implements WidgetControl.IDialogAttributes.Width
+    Public Property Width() As Integer Implements WidgetControl.IGenericAttributes.Width
         Get
             Return WidgetSharedLibrary.DialogWidth(Me)
         End Get
@@ -329,7 +329,7 @@ Partial Public Class WKeypad
     End Property
 
     ' The horizontal location of the upper-left corner of the control.
-    Public Property X() As Integer Implements WidgetControl.IDialogAttributes.X
+    Public Property X() As Integer Implements WidgetControl.IGenericAttributes.X
         Get
             Return WidgetSharedLibrary.DialogX(Me)
         End Get
@@ -339,7 +339,7 @@ Partial Public Class WKeypad
     End Property
 
     ' The vertical location of the upper-left corner of the control.
-    Public Property Y() As Integer Implements WidgetControl.IDialogAttributes.Y
+    Public Property Y() As Integer Implements WidgetControl.IGenericAttributes.Y
         Get
             Return WidgetSharedLibrary.DialogY(Me)
         End Get
@@ -399,7 +399,7 @@ Partial Public Class WKeypad
     End Property
 
     ' Gets the first system menu item; setting it replaces the menu with a single item
-    Public Property S_SYS_MENU() As String
+    Public Property S_SYS_MENU() As String Implements WidgetControl.IDialogAttributes.S_SYS_MENU
         Get
             If SystemMenu.Length = 0 Then Return String.Empty
             Return SystemMenu(0)
@@ -412,7 +412,7 @@ Partial Public Class WKeypad
     End Property
 
     ' Gets/sets the system menu items as an array
-    Public Property A_SYS_MENU() As String()
+    Public Property A_SYS_MENU() As String() Implements WidgetControl.IDialogAttributes.A_SYS_MENU
         Get
             Return SystemMenu
         End Get
@@ -644,7 +644,7 @@ Partial Public Class WKeypad
                 ' When the name is not recognized and SysID is above 0, Value is taken as an index
                 ' into m_FORMAT. GetFormat returns an empty string for a bad index or an unset
                 ' table, and SetNumberFormat rejects the empty string, so that path also ends in
-                ' ERR_INVALID_DATA.
+                ' InvalidValue.
                 If SysID > 0 Then
                     'legacy method
                     Dim sVal As String = String.Empty
@@ -656,11 +656,11 @@ Partial Public Class WKeypad
                     bSetOk = SetNumberFormat(sVal)
                     If Not bSetOk Then
                         'new method
-                        WidgetManagement.Report_Error(Errors.ERR_INVALID_DATA)
+                        WidgetManagement.Report_Error(Errors.InvalidValue)
                         Exit Property
                     End If
                 Else
-                    WidgetManagement.Report_Error(Errors.ERR_INVALID_DATA)
+                    WidgetManagement.Report_Error(Errors.InvalidValue)
                     Exit Property
                 End If
             End If
@@ -746,7 +746,7 @@ Partial Public Class WKeypad
         Set(ByVal Value As Integer)
             If Value < 0 Or Value > m_RealFormatLenMax Then
                 'ERROR!
-                WidgetManagement.Report_Error(Errors.ERR_INVALID_DATA)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
             End If
 
             m_FormatLength = Value
@@ -876,7 +876,7 @@ Partial Public Class WKeypad
             If Me.IsNumInMaxRange(Value) Then
                 m_Maximum = Value
             Else
-                WidgetManagement.Report_Error(Errors.ERR_INVALID_DATA)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
             End If
         End Set
     End Property
@@ -912,7 +912,7 @@ Partial Public Class WKeypad
         Set(ByVal Value As Integer)
             If Value < 0 Or Value > m_RealFormatLenMax Then
                 'ERROR!
-                WidgetManagement.Report_Error(Errors.ERR_INVALID_DATA)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
             End If
 
             m_MaximumLength = Value
@@ -933,7 +933,7 @@ Partial Public Class WKeypad
             If Me.IsNumInMinRange(Value) Then
                 m_Minimum = Value
             Else
-                WidgetManagement.Report_Error(Errors.ERR_INVALID_DATA)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
             End If
         End Set
     End Property
@@ -1001,7 +1001,7 @@ Partial Public Class WKeypad
                         m_RegExString = m_RegExRealFixed
                         m_numType = WKeypad.numTypes.RealFixed
                     Case Else
-                        WidgetManagement.Report_Error(Errors.ERR_INVALID_DATA)
+                        WidgetManagement.Report_Error(Errors.InvalidValue)
                 End Select
                 If Not (m_Initializing) Then
                     SetText(Val)
@@ -1019,7 +1019,7 @@ Partial Public Class WKeypad
             ' Only 0 to 16 is accepted; outside that range the old value stays.
             If Value < 0 Or Value > 16 Then
                 'ERROR!
-                WidgetManagement.Report_Error(Errors.ERR_INVALID_DATA)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
                 Exit Property
             End If
             m_RealResolution = Value
@@ -1086,7 +1086,7 @@ Partial Public Class WKeypad
             ' confused with an older one. On failure, Value is left unchanged.
             WidgetManagement.ClearLastError()
             Dim num As New Number(CType(value, Object))
-            If WidgetManagement.GetLastError <> Errors.NO_ERROR_SET Then
+            If WidgetManagement.GetLastError <> Errors.Success Then
                 Exit Property
             End If
             ' Out-of-range values are reported and not stored; in-range ones go through Value,
@@ -1094,7 +1094,7 @@ Partial Public Class WKeypad
             If Me.IsNumInMinMaxRange(num.d) Then
                 Me.Value = num
             Else
-                WidgetManagement.Report_Error(Errors.ERR_INVALID_DATA)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
             End If
 
         End Set
@@ -1111,13 +1111,13 @@ Partial Public Class WKeypad
         Set(ByVal value As String)
             WidgetManagement.ClearLastError()
             Dim Num As New Number(CType(value, Object))
-            If WidgetManagement.GetLastError <> Errors.NO_ERROR_SET Then
+            If WidgetManagement.GetLastError <> Errors.Success Then
                 Exit Property
             End If
             If Me.IsNumInMinMaxRange(Num.d) Then
                 Me.Value = Num
             Else
-                WidgetManagement.Report_Error(Errors.ERR_INVALID_DATA)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
             End If
         End Set
     End Property
@@ -1204,7 +1204,7 @@ Partial Public Class WKeypad
                 ' shows as "1A".
                 m_ValueText.Text = String.Format(Format, Convert.ToString(iNum, 16)).ToUpper.Replace(" "c, "0"c)
             Case Else
-                WidgetManagement.Report_Error(Errors.ERR_INVALID_DATA)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
         End Select
 
     End Sub

@@ -90,7 +90,7 @@ Public Class WNumber
 
     'Add to parent interface
     Public Function AddToParent(ByVal parent As Object) As Errors Implements IWidget.AddToParent
-        Return Errors.NotImplemented
+        Return Errors.ParentWidgetDoesNotSupportChild
     End Function
 
     Public ReadOnly Property PropertyNames() As String() Implements IWidget.PropertyNames
@@ -454,7 +454,7 @@ Public Class WNumber
         End Set
     End Property
 
-    Public Property S_SYS_MENU() As String
+    Public Property S_SYS_MENU() As String Implements IDialogAttributes.S_SYS_MENU
         Get
             If Me.SystemMenu.Length = 0 Then
                 Return String.Empty
@@ -470,7 +470,7 @@ Public Class WNumber
         End Set
     End Property
 
-    Public Property A_SYS_MENU() As String()
+    Public Property A_SYS_MENU() As String() Implements IDialogAttributes.A_SYS_MENU
         Get
             Return Me.SystemMenu()
         End Get
@@ -595,11 +595,11 @@ Public Class WNumber
 
                     res = SetNumberFormat(formatvalue)
                     If res = False Then
-                        Report_Error(Errors.InvalidPropertyValue)
+                        Report_Error(Errors.InvalidValue)
                         Exit Property
                     End If
                 Else
-                    Report_Error(Errors.InvalidPropertyValue)
+                    Report_Error(Errors.InvalidValue)
                     Exit Property
                 End If
             End If
@@ -670,7 +670,7 @@ Public Class WNumber
         End Get
         Set(ByVal Value As Integer)
             If Value < 0 Or Value > m_RealFormatLenMax Then
-                Report_Error(Errors.InvalidPropertyValue)
+                Report_Error(Errors.InvalidValue)
             End If
             m_FormatLength = Value
             Dim oldNbr As Double = ConvertCurrentTextToDouble()
@@ -720,7 +720,7 @@ Public Class WNumber
             If res = True Then
                 m_Maximum = Value
             Else
-                Report_Error(Errors.InvalidPropertyValue)
+                Report_Error(Errors.InvalidValue)
             End If
         End Set
     End Property
@@ -752,7 +752,7 @@ Public Class WNumber
         End Get
         Set(ByVal Value As Integer)
             If Value < 0 Or Value > m_RealFormatLenMax Then
-                Report_Error(Errors.InvalidPropertyValue)
+                Report_Error(Errors.InvalidValue)
             End If
             m_MaximumLength = Value
             MyBase.MaxLength = Value
@@ -768,7 +768,7 @@ Public Class WNumber
             If res = True Then
                 m_Minimum = Value
             Else
-                Report_Error(Errors.InvalidPropertyValue)
+                Report_Error(Errors.InvalidValue)
             End If
         End Set
     End Property
@@ -832,7 +832,7 @@ Public Class WNumber
                         m_RegExString = m_RegExRealFixed
                         m_numType = numTypes.RealFixed
                     Case Else
-                        Report_Error(Errors.InvalidPropertyValue)
+                        Report_Error(Errors.InvalidValue)
                 End Select
 
                 SetText(oldNbr)
@@ -846,7 +846,7 @@ Public Class WNumber
         End Get
         Set(ByVal Value As Integer)
             If Value < 0 Or Value > 16 Then
-                Report_Error(Errors.InvalidPropertyValue)
+                Report_Error(Errors.InvalidValue)
             Else
                 m_RealResolution = Value
                 If m_numType <= numTypes.RealFixed Then
@@ -895,12 +895,12 @@ Public Class WNumber
         Set(ByVal Value As Double)
             WidgetControl.WidgetManagement.ClearLastError()
             Dim ObjectToConvert As New Number(Value)
-            If WidgetControl.WidgetManagement.GetLastError() <> Errors.None Then
+            If WidgetControl.WidgetManagement.GetLastError() <> Errors.Success Then
                 Exit Property
             End If
             'Check if it is in range, scientific notation can have many digits.
             If Not (IsNumInMinMaxRange(ObjectToConvert.d)) Then
-                Report_Error(Errors.InvalidPropertyValue)
+                Report_Error(Errors.InvalidValue)
                 Exit Property
             End If
             Me.Value() = ObjectToConvert
@@ -917,12 +917,12 @@ Public Class WNumber
         Set(ByVal Value As String)
             WidgetControl.WidgetManagement.ClearLastError()
             Dim ObjectToConvert As New Number(Value)
-            If WidgetControl.WidgetManagement.GetLastError() <> Errors.None Then
+            If WidgetControl.WidgetManagement.GetLastError() <> Errors.Success Then
                 Exit Property
             End If
             'Check if it is in range, scientific notation can have many digits.
             If Not (IsNumInMinMaxRange(ObjectToConvert.d)) Then
-                Report_Error(Errors.InvalidPropertyValue)
+                Report_Error(Errors.InvalidValue)
                 Exit Property
             End If
             Me.Value() = ObjectToConvert
@@ -1002,7 +1002,7 @@ Public Class WNumber
                 End Try
                 Me.Text = String.Format(formatstr, Convert.ToString(tNum, 16)).ToUpper().Replace(" "C, "0"C)
             Case Else
-                Report_Error(Errors.InvalidPropertyValue)
+                Report_Error(Errors.InvalidValue)
         End Select
     End Sub
 
@@ -1066,7 +1066,7 @@ Public Class WNumber
                 End Try
                 Me.Text = String.Format(formatstr, Convert.ToString(tNum, 16)).ToUpper().Replace(" "C, "0"C)
             Case Else
-                Report_Error(Errors.InvalidPropertyValue)
+                Report_Error(Errors.InvalidValue)
         End Select
     End Sub
 
