@@ -15,6 +15,39 @@ Partial Public Class WKeypad
     '   (when you set up a like property - the items don't destroy the users choice)
     Private m_Initializing As Boolean
 
+    Public Sub New()
+        MyBase.New()
+        InitializeComponent()
+        m_PassEvents = True
+        VisibleProperties = New String() {"Background", "Border", "CheckForDone", "Closeable", "Columns", _
+            "ErrorState", "Focus", "FONTS", "Format", "FormatLength", "Height", "HelpFile", "HelpTopic", _
+            "Increment", "InsideHeight", "InsideWidth", "KeyBackground", "KeyPen", "LastGoodValue", _
+            "Maximizable", "Maximum", "MaximumLength", "Minimizable", "Minimum", "Modified", "Movable", _
+            "NVALUE", "Pen", "RealNotation", "RealResolution", "Resizable", "RestoreScreen", "ShowEdit", _
+            "StackingOrder", "SVALUE", "SystemMenu", "SystemMenuCount", "SystemMenuEvent", "TextLength", _
+            "Title", "UserData", "Value", "Version", "Visible", "Width", "X", "Y"}
+        ' A fresh control is RealScientific (numTypes 0), so it validates with that pattern.
+        m_RegExString = m_RegExRealScientific
+        ' SetText fills {0} with FormatLength (the width) and {1} with RealResolution. A custom
+        ' exponent format is used for the real notations because the standard "E" one writes
+        ' "E+003", which the real patterns refuse; it cannot take RealResolution as a digit count.
+        ' Integers are zero-filled by "D" (SetText does not turn their padding into zeros).
+        m_FormatRealScientific = "{{0,{0}:0.################E0}}"
+        m_DefaultRealScientific = m_FormatRealScientific
+        m_FormatRealEngineering = m_FormatRealScientific
+        m_FormatRealFixed = "{{0,{0}:F{1}}}"
+        m_FormatShortInteger = "{{0:D{0}}}"
+        m_FormatInteger = "{{0:D{0}}}"
+        m_FormatBinary = "{{0,{0}}}"
+        m_FormatOctal = "{{0,{0}}}"
+        m_FormatHexadecimal = "{{0,{0}}}"
+    End Sub
+
+    Public Sub New(ByVal DoEvents As Boolean)
+        Me.New()
+        m_PassEvents = DoEvents
+    End Sub
+
 
     Public Sub Initialize() Implements IWidget.Initialize
         ' The title defaults to the class name, "WKeypad".
@@ -180,18 +213,16 @@ Partial Public Class WKeypad
         End Set
     End Property
 
-    ' Reads whether the control has a single border. Setting it gives the containing form
-    ' application focus.
+    ' Whether the control has a single border.
     Public Property Border() As Boolean Implements WidgetControl.IGenericAttributes.Border
         Get
             Return Me.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         End Get
         Set(ByVal Value As Boolean)
-            Dim cf As ContainedForm = TryCast(Me.ImmediateParentForm, ContainedForm)
-            If cf IsNot Nothing Then
-                cf.ApplicationFocus = Value
-            ElseIf Value Then
-                Me.ImmediateParentForm.Focus()
+            If Value Then
+                Me.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+            Else
+                Me.BorderStyle = System.Windows.Forms.BorderStyle.None
             End If
         End Set
     End Property
@@ -973,7 +1004,7 @@ Partial Public Class WKeypad
 
     Public Property Pen() As Color
         Get
-            Return Me.ForeColor
+            Return m_ValueText.ForeColor
         End Get
         Set(ByVal Value As Color)
             m_ValueText.ForeColor = Value
@@ -1522,7 +1553,7 @@ Partial Public Class WKeypad
         End Select
     End Sub
 
-    Private Sub WKeypad_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub WKeypad_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Configure the keys for the current numeric type
         Me.ConfigureButtonPanel(m_numType)
         'Focus on the m_ValueText text box
@@ -1640,7 +1671,7 @@ Partial Public Class WKeypad
         End If
     End Sub
 
-    Private Sub WKeypad_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub WKeypad_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseClick
         If e.Button = Windows.Forms.MouseButtons.Right AndAlso WidgetManagement.ShowContextHelpOnRightClick() Then
             Call WidgetSharedLibrary.ShowContextHelp(Me, WidgetName)
         End If
@@ -1695,7 +1726,7 @@ Partial Public Class WKeypad
         End If
     End Sub
 
-    Private Sub WKeypad_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub WKeypad_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.LostFocus
         If CheckForDone Then
             Select Case ValidateNumber()
                 Case ValidateReturnTypes.ValidNumber
@@ -1710,7 +1741,7 @@ Partial Public Class WKeypad
         End If
     End Sub
 
-    Private Sub WKeypad_Enter(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub WKeypad_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Enter
         ' Selecting everything means the first key pressed replaces the old entry.
         m_ValueText.SelectAll()
         m_ValueText.Focus()

@@ -850,7 +850,7 @@ Public Class DKeypad
             Dim n As WidgetControl.Number
             ' While the keypad holds invalid input, reads fall back to its last good value. The
             ' caller always gets a new Number typed as Double.
-            If Me.m_WKeypad.ErrorState = WKeypad.WKeypad.ValidateReturnTypes.INVALID Then
+            If Me.m_WKeypad.ErrorState = WKeypad.WKeypad.ValidateReturnTypes.InvalidNumber Then
                 n = Me.m_WKeypad.LastGoodValue
             Else
                 n = Me.m_WKeypad.Value

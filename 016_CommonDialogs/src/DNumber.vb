@@ -854,7 +854,7 @@ Public Class DNumber
 
             ' While the entry is in the Null error state, the last good value is reported instead.
             ' The result always carries the string form typed as Double.
-            If m_TextBox.ErrorState = WNumber.WNumber.ValidateReturnTypes.Null Then
+            If m_TextBox.ErrorState = WNumber.WNumber.ValidateReturnTypes.InvalidNumber Then
                 tNum = m_TextBox.LastGoodValue
             Else
                 tNum = m_TextBox.Value

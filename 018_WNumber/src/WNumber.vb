@@ -33,6 +33,47 @@ Public Class WNumber
     End Enum
 
 #Region "Widget interface"
+    Public Sub New()
+        MyBase.New()
+        m_PassEvents = True
+        VisibleProperties = New String() {"Background", "Border", "CheckForDone", "Closeable", "Columns", _
+            "ErrorState", "Focus", "FONTS", "Format", "FormatLength", "Height", "HelpFile", "HelpTopic", _
+            "Increment", "InsideHeight", "InsideWidth", "LastGoodValue", "Maximizable", "Maximum", _
+            "MaximumLength", "Minimizable", "Minimum", "Modified", "Movable", "NVALUE", "Pen", _
+            "RealNotation", "RealResolution", "Resizable", "RestoreScreen", "StackingOrder", "SVALUE", _
+            "SystemMenu", "SystemMenuCount", "SystemMenuEvent", "TextLength", "Title", "UserData", _
+            "Value", "Version", "Visible", "Width", "X", "Y"}
+        ' The real patterns need a digit before and after any point and take only "E" or "E-" in
+        ' the exponent; hex takes uppercase A-F only, as the keypress filter writes them.
+        m_RegExRealScientific = "(^-?(\d+)(\.\d+)?(E-?\d+)?$)|(^$)"
+        m_RegExRealEngineering = "(^-?(\d+)(\.\d+)?(E-?\d+)?$)|(^$)"
+        m_RegExRealFixed = "(^-?\d+(\.\d+)?$)|(^$)"
+        m_RegExInteger = "(^-?(\d+)?$)|(^$)"
+        m_RegExBinary = "(^(0|1)*$)|(^$)"
+        m_RegExHexadecimal = "(^[\dABCDEF]+$)|(^$)"
+        m_RegExOctal = "(^[01234567]*$)|(^$)"
+        ' A fresh control is RealScientific (numTypes 0), so it validates with that pattern.
+        m_RegExString = m_RegExRealScientific
+        ' SetText fills {0} with FormatLength (the width) and {1} with RealResolution. A custom
+        ' exponent format is used for the real notations because the standard "E" one writes
+        ' "E+003", which the real patterns refuse; it cannot take RealResolution as a digit count.
+        ' Integers are zero-filled by "D" (SetText does not turn their padding into zeros).
+        m_FormatRealScientific = "{{0,{0}:0.################E0}}"
+        m_DefaultRealScientific = m_FormatRealScientific
+        m_FormatRealEngineering = m_FormatRealScientific
+        m_FormatRealFixed = "{{0,{0}:F{1}}}"
+        m_FormatShortInteger = "{{0:D{0}}}"
+        m_FormatInteger = "{{0:D{0}}}"
+        m_FormatBinary = "{{0,{0}}}"
+        m_FormatOctal = "{{0,{0}}}"
+        m_FormatHexadecimal = "{{0,{0}}}"
+    End Sub
+
+    Public Sub New(ByVal DoEvents As Boolean)
+        Me.New()
+        m_PassEvents = DoEvents
+    End Sub
+
     Public Sub Initialize() Implements IWidget.Initialize
         Me.Title = "Number"
     End Sub
@@ -1182,7 +1223,7 @@ Public Class WNumber
         Return False
     End Function
 
-    Private Sub m_DockChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub m_DockChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.DockChanged
         If Me.Dock = DockStyle.Fill Then
             Me.Height = MyBase.Height + WidgetControl.WidgetSharedLibrary.GetTitlebarHeight(Me.Parent)
         End If
