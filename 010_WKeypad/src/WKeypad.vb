@@ -1569,22 +1569,45 @@ Partial Public Class WKeypad
     Private Sub CharKey_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles KeyC.Click, KeyB.Click, KeyA.Click, Key9.Click, Key8.Click, Key7.Click, Key6.Click, Key5.Click, Key4.Click, Key3.Click, Key2.Click, Key1.Click, Key0.Click, KeyF.Click, KeyE.Click, KeyD.Click, KeyMinus.Click
         Dim key As String = CType(sender, Button).Text
         m_ValueText.Focus()
-        System.Windows.Forms.SendKeys.Send(key)
+        Me.SendKey(key)
     End Sub
 
     Private Sub KeyDecimal_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles KeyDecimal.Click
         m_ValueText.Focus()
-        System.Windows.Forms.SendKeys.Send(".")
+        Me.SendKey(".")
     End Sub
 
     Private Sub KeyLeft_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles KeyLeft.Click
         m_ValueText.Focus()
-        System.Windows.Forms.SendKeys.Send("{LEFT}")
+        Me.SendKey("{LEFT}")
     End Sub
 
     Private Sub KeyRight_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles KeyRight.Click
         m_ValueText.Focus()
-        System.Windows.Forms.SendKeys.Send("{RIGHT}")
+        Me.SendKey("{RIGHT}")
+    End Sub
+
+    ''' <summary>
+    ''' SendKeys types into the focused control of the active form. Under X without a window manager
+    ''' no form is ever activated, so SendKeys has no target and the keys are lost; the key is then
+    ''' applied to the text box here, through the same KeyPress filter and MaxLength.
+    ''' </summary>
+    Private Sub SendKey(ByVal key As String)
+        If System.Windows.Forms.Form.ActiveForm IsNot Nothing Then
+            System.Windows.Forms.SendKeys.Send(key)
+        ElseIf key = "{LEFT}" Then
+            m_ValueText.Select(Math.Max(0, m_ValueText.SelectionStart - 1), 0)
+        ElseIf key = "{RIGHT}" Then
+            m_ValueText.Select(Math.Min(m_ValueText.TextLength, m_ValueText.SelectionStart + 1), 0)
+        ElseIf key = "{INS}" Then
+            Me.ToggleInsertMode()
+        Else
+            Dim e As New KeyPressEventArgs(key(0))
+            m_ValueText_KeyPress(m_ValueText, e)
+            If Not e.Handled AndAlso m_ValueText.TextLength - m_ValueText.SelectionLength < m_ValueText.MaxLength Then
+                m_ValueText.SelectedText = e.KeyChar
+            End If
+        End If
     End Sub
 
     Private Sub KeyClear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles KeyClear.Click
@@ -1612,7 +1635,7 @@ Partial Public Class WKeypad
         m_ValueText.Focus()
         ' {INS} reaches m_ValueText_KeyDown, so the on-screen key and the keyboard Insert key
         ' toggle insert mode through the same path.
-        System.Windows.Forms.SendKeys.Send("{INS}")
+        Me.SendKey("{INS}")
     End Sub
 
     Private Sub KeyEnter_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles KeyEnter.Click
@@ -1705,8 +1728,9 @@ Partial Public Class WKeypad
     End Sub
 
     Private Sub m_ValueText_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_ValueText.Leave
-        ' Focus moved to one of the keypad's own keys
-        If IsWKeypadFocused() Then
+        ' Focus moved to one of the keypad's own keys. Mono raises Leave before the key is Focused,
+        ' but after the keypad's ActiveControl has moved to it.
+        If IsWKeypadFocused() OrElse Me.ActiveControl IsNot m_ValueText Then
             Exit Sub
         End If
 
