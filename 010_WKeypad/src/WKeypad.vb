@@ -1751,7 +1751,8 @@ Partial Public Class WKeypad
     End Sub
 
     Private Sub WKeypad_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.LostFocus
-        If CheckForDone Then
+        ' Focus handed on to the keypad's own text box or keys is not leaving the keypad.
+        If CheckForDone AndAlso Not Me.ContainsFocus Then
             Select Case ValidateNumber()
                 Case ValidateReturnTypes.ValidNumber
                     If m_PassEvents Then
