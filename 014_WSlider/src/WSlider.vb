@@ -36,7 +36,7 @@ Public Class WSlider
         m_repeatTimer.Enabled = False
     End Sub
 
-    Public Sub Initialize()
+    Public Sub Initialize() Implements WidgetControl.IWidget.Initialize
         Title = "Slider"
         ' Sets the width to 7 font-width columns.
         Columns = 7
@@ -111,7 +111,7 @@ Public Class WSlider
     ''' Returning 562 returns "Attempt to add widget to nonexistent dialog"
     ''' </remarks>
     Public Function AddToParent(ByVal parent As Object) As WidgetControl.Errors Implements WidgetControl.IWidget.AddToParent
-        Return WidgetControl.Errors.BPW_ERROR_562  'Returning this return code adds the control to the default dialog
+        Return WidgetControl.Errors.ParentWidgetDoesNotSupportChild  'Returning this return code adds the control to the default dialog
     End Function
     ''' <summary>
     ''' Read only name of the widget.  WidgetClass should = Widgetname except that WidgetName is Shared and WidgetClass is not.
@@ -123,7 +123,7 @@ Public Class WSlider
         End Get
     End Property
 
-    Public ReadOnly Property PropertyNames() As String() Implements WidgetControl.IGenericAttributes.PropertyNames
+    Public ReadOnly Property PropertyNames() As String() Implements WidgetControl.IWidget.PropertyNames
         Get
             Return VisibleProperties
         End Get
@@ -254,49 +254,49 @@ Public Class WSlider
     ''' Passing True for noCustomTypeDesc makes TypeDescriptor ignore this control's own type
     ''' description, so these calls do not loop back into these methods.
     ''' </summary>
-    Public Function GetAttributes() As System.ComponentModel.AttributeCollection Implements IGenericAttributes.GetAttributes
+    Public Function GetAttributes() As System.ComponentModel.AttributeCollection Implements System.ComponentModel.ICustomTypeDescriptor.GetAttributes
         Return ComponentModel.TypeDescriptor.GetAttributes(Me, True)
     End Function
-    Public Function GetClassName() As String Implements IGenericAttributes.GetClassName
+    Public Function GetClassName() As String Implements System.ComponentModel.ICustomTypeDescriptor.GetClassName
         Return ComponentModel.TypeDescriptor.GetClassName(Me, True)
     End Function
-    Public Function GetComponentName() As String Implements IGenericAttributes.GetComponentName
+    Public Function GetComponentName() As String Implements System.ComponentModel.ICustomTypeDescriptor.GetComponentName
         Return ComponentModel.TypeDescriptor.GetComponentName(Me, True)
 
     End Function
-    Public Function GetConverter() As System.ComponentModel.TypeConverter Implements IGenericAttributes.GetConverter
+    Public Function GetConverter() As System.ComponentModel.TypeConverter Implements System.ComponentModel.ICustomTypeDescriptor.GetConverter
         Return ComponentModel.TypeDescriptor.GetConverter(Me, True)
 
     End Function
-    Public Function GetDefaultEvent() As System.ComponentModel.EventDescriptor Implements IGenericAttributes.GetDefaultEvent
+    Public Function GetDefaultEvent() As System.ComponentModel.EventDescriptor Implements System.ComponentModel.ICustomTypeDescriptor.GetDefaultEvent
         Return ComponentModel.TypeDescriptor.GetDefaultEvent(Me, True)
 
     End Function
-    Public Function GetDefaultProperty() As System.ComponentModel.PropertyDescriptor Implements IGenericAttributes.GetDefaultProperty
+    Public Function GetDefaultProperty() As System.ComponentModel.PropertyDescriptor Implements System.ComponentModel.ICustomTypeDescriptor.GetDefaultProperty
         Return ComponentModel.TypeDescriptor.GetDefaultProperty(Me, True)
 
     End Function
-    Public Function GetEditor(ByVal editorBaseType As System.Type) As Object Implements IGenericAttributes.GetEditor
+    Public Function GetEditor(ByVal editorBaseType As System.Type) As Object Implements System.ComponentModel.ICustomTypeDescriptor.GetEditor
         Return ComponentModel.TypeDescriptor.GetEditor(Me, editorBaseType, True)
 
     End Function
-    Public Overloads Function GetEvents(ByVal attributes() As System.Attribute) As System.ComponentModel.EventDescriptorCollection Implements IGenericAttributes.GetEvents
+    Public Overloads Function GetEvents(ByVal attributes() As System.Attribute) As System.ComponentModel.EventDescriptorCollection Implements System.ComponentModel.ICustomTypeDescriptor.GetEvents
         Return ComponentModel.TypeDescriptor.GetEvents(Me, attributes, True)
     End Function
-    Public Overloads Function GetEvents() As System.ComponentModel.EventDescriptorCollection Implements IGenericAttributes.GetEvents
+    Public Overloads Function GetEvents() As System.ComponentModel.EventDescriptorCollection Implements System.ComponentModel.ICustomTypeDescriptor.GetEvents
         Return ComponentModel.TypeDescriptor.GetEvents(Me, True)
     End Function
-    Public Overloads Function GetProperties(ByVal attributes() As System.Attribute) As System.ComponentModel.PropertyDescriptorCollection Implements IGenericAttributes.GetProperties
+    Public Overloads Function GetProperties(ByVal attributes() As System.Attribute) As System.ComponentModel.PropertyDescriptorCollection Implements System.ComponentModel.ICustomTypeDescriptor.GetProperties
         Return FilterProperties(ComponentModel.TypeDescriptor.GetProperties(Me, attributes, True))
     End Function
-    Public Overloads Function GetProperties() As System.ComponentModel.PropertyDescriptorCollection Implements IGenericAttributes.GetProperties
+    Public Overloads Function GetProperties() As System.ComponentModel.PropertyDescriptorCollection Implements System.ComponentModel.ICustomTypeDescriptor.GetProperties
         Return FilterProperties(ComponentModel.TypeDescriptor.GetProperties(Me, True))
     End Function
-    Public Function GetPropertyOwner(ByVal pd As System.ComponentModel.PropertyDescriptor) As Object Implements IGenericAttributes.GetPropertyOwner
+    Public Function GetPropertyOwner(ByVal pd As System.ComponentModel.PropertyDescriptor) As Object Implements System.ComponentModel.ICustomTypeDescriptor.GetPropertyOwner
         Return Me
     End Function
 
-    Public Property Background() As System.Drawing.Color Implements IDialogAttributes.Background
+    Public Property Background() As System.Drawing.Color Implements IGenericAttributes.Background
         Get
             Return Me.BackColor
         End Get
@@ -305,7 +305,7 @@ Public Class WSlider
         End Set
     End Property
 
-    Public Property Border() As Boolean Implements IDialogAttributes.Border
+    Public Property Border() As Boolean Implements IGenericAttributes.Border
         Get
             Return m_border
         End Get
@@ -319,7 +319,7 @@ Public Class WSlider
     ''' Inside a ContainedForm the request goes to ApplicationFocus. On any other form only True has
     ''' an effect, and it focuses the form rather than the slider.
     ''' </summary>
-    Public Property Focus() As Boolean Implements IDialogAttributes.Focus
+    Public Property Focus() As Boolean Implements IGenericAttributes.Focus
         Get
             Return Me.Focused
         End Get
@@ -335,7 +335,7 @@ Public Class WSlider
         End Set
     End Property
 
-    Public Property Height() As Integer Implements IDialogAttributes.Height
+    Public Property Height() As Integer Implements IGenericAttributes.Height
         Get
             Return WidgetControl.WidgetSharedLibrary.DialogHeight(Me)
         End Get
@@ -344,7 +344,7 @@ Public Class WSlider
         End Set
     End Property
 
-    Public Property HelpFile() As String Implements IDialogAttributes.HelpFile
+    Public Property HelpFile() As String Implements IGenericAttributes.HelpFile
         Get
             Return m_helpFile
         End Get
@@ -353,7 +353,7 @@ Public Class WSlider
         End Set
     End Property
 
-    Public Property HelpTopic() As String Implements IDialogAttributes.HelpTopic
+    Public Property HelpTopic() As String Implements IGenericAttributes.HelpTopic
         Get
             Return m_helpTopic
         End Get
@@ -362,7 +362,7 @@ Public Class WSlider
         End Set
     End Property
 
-    Public ReadOnly Property InsideHeight() As Integer Implements IDialogAttributes.InsideHeight
+    Public ReadOnly Property InsideHeight() As Integer Implements IGenericAttributes.InsideHeight
         Get
             Dim iheight As Integer = Me.ClientSize.Height
             ' A level-0 widget reports its form's client area instead of its own.
@@ -374,7 +374,7 @@ Public Class WSlider
 
     End Property
 
-    Public ReadOnly Property InsideWidth() As Integer Implements IDialogAttributes.InsideWidth
+    Public ReadOnly Property InsideWidth() As Integer Implements IGenericAttributes.InsideWidth
         Get
             Dim iWidth As Integer = Me.ClientSize.Width
             If WidgetControl.WidgetSharedLibrary.IsLevel0Widget(Me) Then
@@ -386,7 +386,7 @@ Public Class WSlider
     ''' <summary>
     ''' Always reports False and ignores assignments.
     ''' </summary>
-    Public Property RestoreScreen() As Boolean Implements IDialogAttributes.RestoreScreen
+    Public Property RestoreScreen() As Boolean Implements IGenericAttributes.RestoreScreen
         Get
             Return False
         End Get
@@ -399,7 +399,7 @@ Public Class WSlider
     ''' Index in the parent's Controls. Index 0 is the front of the z-order, and 0 is also returned
     ''' when there is no parent.
     ''' </summary>
-    Public Property StackingOrder() As Integer Implements IDialogAttributes.StackingOrder
+    Public Property StackingOrder() As Integer Implements IGenericAttributes.StackingOrder
         Get
             Dim I As Integer
             If Me.Parent IsNot Nothing AndAlso Me.Parent.Controls IsNot Nothing Then
@@ -414,7 +414,7 @@ Public Class WSlider
         End Set
     End Property
 
-    Public Property UserData() As String Implements IDialogAttributes.UserData
+    Public Property UserData() As String Implements IGenericAttributes.UserData
         Get
             Return m_userData
         End Get
@@ -423,13 +423,13 @@ Public Class WSlider
         End Set
     End Property
 
-    Public ReadOnly Property Version() As String Implements IDialogAttributes.Version
+    Public ReadOnly Property Version() As String Implements IGenericAttributes.Version
         Get
             Return m_Version
         End Get
     End Property
 
-    Public Property Visible() As Boolean Implements IDialogAttributes.Visible
+    Public Property Visible() As Boolean Implements IGenericAttributes.Visible
         Get
             Return MyBase.Visible
         End Get
@@ -438,7 +438,7 @@ Public Class WSlider
         End Set
     End Property
 
-    Public Property Width() As Integer Implements IDialogAttributes.Width
+    Public Property Width() As Integer Implements IGenericAttributes.Width
         Get
             Return WidgetControl.WidgetSharedLibrary.DialogWidth(Me)
         End Get
@@ -447,7 +447,7 @@ Public Class WSlider
         End Set
     End Property
 
-    Public Property X() As Integer Implements IDialogAttributes.X
+    Public Property X() As Integer Implements IGenericAttributes.X
         Get
             Return WidgetControl.WidgetSharedLibrary.DialogX(Me)
         End Get
@@ -456,7 +456,7 @@ Public Class WSlider
         End Set
     End Property
 
-    Public Property Y() As Integer Implements IDialogAttributes.Y
+    Public Property Y() As Integer Implements IGenericAttributes.Y
         Get
             Return WidgetControl.WidgetSharedLibrary.DialogY(Me)
         End Get
@@ -608,7 +608,7 @@ Public Class WSlider
             If value >= 0 AndAlso value < 16 Then
                 m_decimalDigits = value
             Else
-                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.BPW_ERROR_565)
+                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ValueOutOfRange)
             End If
         End Set
     End Property
@@ -706,6 +706,7 @@ Public Class WSlider
                 Case SliderOrientation.Vertical
                     m_horizontal = False
             End Select
+            UpdateRects()
             Me.Invalidate()
         End Set
     End Property
@@ -727,7 +728,7 @@ Public Class WSlider
             ' Otherwise Value is pulled up directly, without a CHANGED event. Crossing Maximum
             ' only sets m_Reversed and does not swap the limits.
             If Logarithmic AndAlso value <= 0 Then
-                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.BPW_ERROR_28)
+                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.LogOfNonPositiveNumber)
                 Exit Property
             End If
 
@@ -750,7 +751,7 @@ Public Class WSlider
             ' Maximum follows the same rules as the Minimum setter: Value is pulled down directly,
             ' and crossing the limits sets m_Reversed.
             If Logarithmic AndAlso value <= 0 Then
-                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.BPW_ERROR_28)
+                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.LogOfNonPositiveNumber)
                 Exit Property
             End If
 
@@ -778,7 +779,7 @@ Public Class WSlider
             ' In logarithmic mode a non-positive value is reported as error 28 and the old value
             ' is kept.
             If Logarithmic AndAlso value <= 0 Then
-                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.BPW_ERROR_28)
+                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.LogOfNonPositiveNumber)
                 Exit Property
             End If
             ' The clamp to Minimum runs before the clamp to Maximum. If the limits have crossed,
@@ -927,6 +928,56 @@ Public Class WSlider
         UpdateDecrementRect()
         UpdateTrackPressRect()
         UpdateTrackRect()
+    End Sub
+
+    ''' <summary>
+    ''' With ShowLimits on, the buttons sit just inside the limit boxes, which are 4 px in from
+    ''' each end and two font heights long.
+    ''' </summary>
+    Private Function ButtonOffset() As Integer
+        If m_showLimits Then Return 4 + Me.FontHeight * 2
+        Return 0
+    End Function
+
+    ''' <summary>
+    ''' The increment button is at the right end, or at the top when vertical.
+    ''' </summary>
+    Private Sub UpdateIncrementRect()
+        If m_horizontal Then
+            m_incrementRect = New Rectangle(Me.ClientRectangle.Width - ButtonOffset() - IncrementButtonSize, 4, IncrementButtonSize, Me.ClientRectangle.Height - 8)
+        Else
+            m_incrementRect = New Rectangle(4, ButtonOffset(), Me.ClientRectangle.Width - 8, IncrementButtonSize)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The decrement button is at the left end, or at the bottom when vertical.
+    ''' </summary>
+    Private Sub UpdateDecrementRect()
+        If m_horizontal Then
+            m_decrementRect = New Rectangle(ButtonOffset(), 4, IncrementButtonSize, Me.ClientRectangle.Height - 8)
+        Else
+            m_decrementRect = New Rectangle(4, Me.ClientRectangle.Height - ButtonOffset() - IncrementButtonSize, Me.ClientRectangle.Width - 8, IncrementButtonSize)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The track lies between the two buttons, as Ratio and the drag mapping assume.
+    ''' </summary>
+    Private Sub UpdateTrackRect()
+        If m_horizontal Then
+            m_trackRect = New Rectangle(m_decrementRect.Right, 4, Me.ClientRectangle.Width - m_decrementRect.Right * 2, Me.ClientRectangle.Height - 8)
+        Else
+            m_trackRect = New Rectangle(4, m_incrementRect.Bottom, Me.ClientRectangle.Width - 8, Me.ClientRectangle.Height - m_incrementRect.Bottom * 2)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' A press anywhere on the track pages or, with DirectMove, jumps.
+    ''' </summary>
+    Private Sub UpdateTrackPressRect()
+        UpdateTrackRect()
+        m_trackPressRect = m_trackRect
     End Sub
 
 
@@ -1163,8 +1214,12 @@ Public Class WSlider
             If m_horizontal Then
                 ' See if we're past the thumb.
                 If DirectMove Then
-                    ' Jump directly to the clicked position.
-                    Value = m_minimum + (e.X - m_decrementRect.Right - Me.FontHeight) / Ratio()
+                    ' Jump directly to the clicked position, with the mapping MouseMove uses.
+                    If m_logarithmic Then
+                        Value = 10 ^ ((e.X - Me.FontHeight - m_trackRect.X) * (Math.Log10(m_maximum) - Math.Log10(m_minimum)) / (m_trackRect.Width - Me.FontHeight * 2) + Math.Log10(m_minimum))
+                    Else
+                        Value = m_minimum + (e.X - m_decrementRect.Right - Me.FontHeight) / Ratio()
+                    End If
                 ElseIf e.X < ThumbRect.X Then
                     ' We're left of the thumb. Move left.
                     Value = Value - m_majorIncrement
@@ -1178,7 +1233,11 @@ Public Class WSlider
                 ' Vertical.
                 ' See if we're past the thumb.
                 If DirectMove Then
-                    Value = m_minimum + (m_decrementRect.Top - e.Y - Me.FontHeight) / Ratio()
+                    If m_logarithmic Then
+                        Value = 10 ^ ((m_trackRect.Bottom - e.Y - Me.FontHeight) * (Math.Log10(m_maximum) - Math.Log10(m_minimum)) / (m_trackRect.Height - Me.FontHeight * 2) + Math.Log10(m_minimum))
+                    Else
+                        Value = m_minimum + (m_decrementRect.Top - e.Y - Me.FontHeight) / Ratio()
+                    End If
                 ElseIf e.Y < ThumbRect.Y Then
                     ' We're above the thumb. Move up.
                     Value = Value + m_majorIncrement

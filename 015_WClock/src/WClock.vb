@@ -39,7 +39,7 @@ Partial Public Class WClock
     Private m_helpTopic As String
     Private m_userData As String
     Const m_Version As String = "10.0"
-    Private m_appearance As WidgetControl.Appearance = WidgetControl.Appearance.Formatted
+    Private m_appearance As WidgetControl.Appearance = WidgetControl.Appearance.Standard
     Private m_alarmTime As String = String.Empty
     Private m_hFont As IntPtr
     Private m_militaryTime As Boolean = False
@@ -83,7 +83,7 @@ Partial Public Class WClock
     End Sub
 
 
-    Public Sub Initialize()
+    Public Sub Initialize() Implements IWidget.Initialize
         Me.Title = "Clock"
     End Sub
 
@@ -112,7 +112,7 @@ Partial Public Class WClock
         End Set
     End Property
 
-    Public Property Attribute(ByVal name As String) As Object Implements IGenericAttributes.Attribute
+    Public Property Attribute(ByVal name As String) As Object Implements IWidget.Attribute
         Get
             Return WidgetSharedLibrary.Attribute(Me, name)
         End Get
@@ -121,27 +121,27 @@ Partial Public Class WClock
         End Set
     End Property
 
-    Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements IGenericAttributes.AttributeType
+    Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements IWidget.AttributeType
         Get
             Return WidgetSharedLibrary.AttributeType(Me, name)
         End Get
     End Property
 
-    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements IGenericAttributes.HasAttribute
+    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements IWidget.HasAttribute
         Get
             Return WidgetSharedLibrary.HasAttribute(Me, name)
         End Get
     End Property
 
-    Public ReadOnly Property PropertyNames() As String() Implements IGenericAttributes.PropertyNames
+    Public ReadOnly Property PropertyNames() As String() Implements IWidget.PropertyNames
         Get
             Return VisibleProperties
         End Get
     End Property
 
     Public Function AddToParent(ByVal parent As Object) As Errors Implements IWidget.AddToParent
-        ' This always returns WidgetNotCreated; the control is not attached through this call.
-        Return Errors.WidgetNotCreated
+        ' This always returns ParentWidgetDoesNotSupportChild, so the host embeds the control.
+        Return Errors.ParentWidgetDoesNotSupportChild
     End Function
 
     ''' <summary>
@@ -251,7 +251,7 @@ Partial Public Class WClock
 #End Region
 
 
-    Public Shadows Property Background() As System.Drawing.Color Implements WidgetControl.IDialogAttributes.Background
+    Public Shadows Property Background() As System.Drawing.Color Implements WidgetControl.IGenericAttributes.Background
         Get
             Return MyBase.BackColor
         End Get
@@ -267,7 +267,7 @@ Partial Public Class WClock
     ''' When set to true, the UserControl resembles a Dialog widget.
     ''' </summary>
     <Category("Behavior")> _
-   Public Shadows Property Border() As Boolean Implements IDialogAttributes.Border
+   Public Shadows Property Border() As Boolean Implements IGenericAttributes.Border
         Get
             Return m_border
         End Get
@@ -281,7 +281,7 @@ Partial Public Class WClock
     ''' If setting to True, ensure the parent form gets focus.
     ''' Getting this property just returns Me.Focused.
     ''' </summary>
-    Public Property Focus() As Boolean Implements IDialogAttributes.Focus
+    Public Property Focus() As Boolean Implements IGenericAttributes.Focus
         Get
             Return Me.Focused
         End Get
@@ -306,7 +306,7 @@ Partial Public Class WClock
     ''' <summary>
     ''' The height of the UserControl.
     ''' </summary>
-    Public Shadows Property Height() As Integer Implements IDialogAttributes.Height
+    Public Shadows Property Height() As Integer Implements IGenericAttributes.Height
         Get
             Return WidgetSharedLibrary.DialogHeight(Me)
         End Get
@@ -322,7 +322,7 @@ Partial Public Class WClock
     ''' </summary>
     ''' <remarks>HTML Help correlation pages allow you to link HTML help pages with a widget's
     ''' context-sensitive ID numbers.</remarks>
-    Public Property HelpFile() As String Implements IDialogAttributes.HelpFile
+    Public Property HelpFile() As String Implements IGenericAttributes.HelpFile
         Get
             Return m_helpFile
         End Get
@@ -334,7 +334,7 @@ Partial Public Class WClock
     ''' <summary>
     ''' Returns a reference to the widget's current context ID.
     ''' </summary>
-    Public Property HelpTopic() As String Implements IDialogAttributes.HelpTopic
+    Public Property HelpTopic() As String Implements IGenericAttributes.HelpTopic
         Get
             Return m_helpTopic
         End Get
@@ -347,7 +347,7 @@ Partial Public Class WClock
     ''' <summary>
     ''' Returns the interior height of the widget's container.
     ''' </summary>
-    Public ReadOnly Property InsideHeight() As Integer Implements IDialogAttributes.InsideHeight
+    Public ReadOnly Property InsideHeight() As Integer Implements IGenericAttributes.InsideHeight
         Get
             Dim insideH As Integer = Me.ClientSize.Height
             ' A level-0 widget reports its parent form's client size instead of its own.
@@ -360,7 +360,7 @@ Partial Public Class WClock
     ''' <summary>
     ''' Returns the interior width of the widget's container.
     ''' </summary>
-    Public ReadOnly Property InsideWidth() As Integer Implements IDialogAttributes.InsideWidth
+    Public ReadOnly Property InsideWidth() As Integer Implements IGenericAttributes.InsideWidth
         Get
             Dim insideW As Integer = Me.ClientSize.Width
             If WidgetSharedLibrary.IsLevel0Widget(Me) Then insideW = Me.ImmediateParentForm.ClientSize.Width
@@ -372,7 +372,7 @@ Partial Public Class WClock
     ''' <summary>
     ''' Does not apply to user controls.
     ''' </summary>
-    Public Shadows Property RestoreScreen() As Boolean Implements IDialogAttributes.RestoreScreen
+    Public Shadows Property RestoreScreen() As Boolean Implements IGenericAttributes.RestoreScreen
         Get
             Return False
         End Get
@@ -385,7 +385,7 @@ Partial Public Class WClock
     ''' <summary>
     ''' Provides access to the form’s internal copy of the z-order.
     ''' </summary>
-    Public Property StackingOrder() As Integer
+    Public Property StackingOrder() As Integer Implements IGenericAttributes.StackingOrder
         Get
             ' Without a parent this falls through and returns 0, the Integer default.
             If Not Me.Parent Is Nothing AndAlso Not Me.Parent.Controls Is Nothing Then
@@ -403,7 +403,7 @@ Partial Public Class WClock
     ''' <summary>
     ''' Pass additional information to widgets through this property.
     ''' </summary>
-    Public Property UserData() As String Implements IDialogAttributes.UserData
+    Public Property UserData() As String Implements IGenericAttributes.UserData
         Get
             Return m_userData
         End Get
@@ -412,14 +412,14 @@ Partial Public Class WClock
         End Set
     End Property
 
-    Public ReadOnly Property Version() As String Implements IDialogAttributes.Version
+    Public ReadOnly Property Version() As String Implements IGenericAttributes.Version
         Get
             Return m_Version
         End Get
     End Property
 
 
-    Public Shadows Property Visible() As Boolean Implements IDialogAttributes.Visible
+    Public Shadows Property Visible() As Boolean Implements IGenericAttributes.Visible
         Get
             Return MyBase.Visible
         End Get
@@ -431,7 +431,7 @@ Partial Public Class WClock
     ''' <summary>
     ''' The width of the UserControl
     ''' </summary>
-    Public Shadows Property Width() As Integer Implements IDialogAttributes.Width
+    Public Shadows Property Width() As Integer Implements IGenericAttributes.Width
         Get
             Return WidgetSharedLibrary.DialogWidth(Me)
         End Get
@@ -444,7 +444,7 @@ Partial Public Class WClock
     ''' <summary>
     ''' The X position of the dialog.
     ''' </summary>
-    Public Shadows Property X() As Integer Implements IDialogAttributes.X
+    Public Shadows Property X() As Integer Implements IGenericAttributes.X
         Get
             Return WidgetSharedLibrary.DialogX(Me)
         End Get
@@ -456,7 +456,7 @@ Partial Public Class WClock
     ''' <summary>
     ''' The Y position of the dialog.
     ''' </summary>
-    Public Shadows Property Y() As Integer Implements IDialogAttributes.Y
+    Public Shadows Property Y() As Integer Implements IGenericAttributes.Y
         Get
             Return WidgetSharedLibrary.DialogY(Me)
         End Get
@@ -656,8 +656,8 @@ Partial Public Class WClock
             UpdateTimerTime()
             If TimerState = ClockTimerState.Running Then
                 ' UpdateTimerTime has already advanced the count on this tick, so this compares
-                ' the new value. Counting down ends at zero or below; counting up ends at
-                ' TimerValue or above. For example, with TimerValue 5000 and TimerUpdate 1000, a
+                ' the new value. Counting down ends at zero; counting up ends at
+                ' TimerValue. For example, with TimerValue 5000 and TimerUpdate 1000, a
                 ' down count reaches 0 on the fifth running tick.
                 If m_timerCurVal <= 0 OrElse m_timerCurVal >= m_timerValue Then
                     WidgetManagement.BPW_log_event(Me, EVENT_TIMER, "TIMER") 'Web logging
@@ -719,8 +719,11 @@ Partial Public Class WClock
                     ' Each tick moves the count by the configured interval, not by measured
                     ' elapsed time, so a late or delayed tick is not made up.
                     m_timerCurVal -= m_timerUpdate
+                    ' The count stops at its end value rather than stepping past it.
+                    If m_timerCurVal < 0 Then m_timerCurVal = 0
                 Else
                     m_timerCurVal += m_timerUpdate
+                    If m_timerCurVal > m_timerValue Then m_timerCurVal = m_timerValue
                 End If
 
                 d = d.AddMilliseconds(m_timerCurVal)
@@ -935,8 +938,8 @@ Partial Public Class WClock
 #Region "PRIVATE PROPERTIES Section"
 
     ''' <summary>
-    ''' When Formatted, the clock face is filled and shaded;
-    ''' when Plain, only the outline, ticks and hands are drawn.
+    ''' When Standard, the clock face is filled and shaded;
+    ''' when Legacy, only the outline, ticks and hands are drawn.
     ''' </summary>
     <System.ComponentModel.Category("Appearance")> _
    Public Property Appearance() As WidgetControl.Appearance
@@ -945,11 +948,11 @@ Partial Public Class WClock
         End Get
         Set(ByVal Value As WidgetControl.Appearance)
             m_appearance = Value
-            If m_appearance = WidgetControl.Appearance.Formatted Then
-                ' Formatted turns on the filled, shaded face and a separately coloured seconds
-                ' hand; Plain turns them off. Any other value leaves the setting unchanged.
+            If m_appearance = WidgetControl.Appearance.Standard Then
+                ' Standard turns on the filled, shaded face and a separately coloured seconds
+                ' hand; Legacy turns them off. Any other value leaves the setting unchanged.
                 Me.UseUpdatedGraphics = True
-            ElseIf m_appearance = WidgetControl.Appearance.Plain Then
+            ElseIf m_appearance = WidgetControl.Appearance.Legacy Then
                 Me.UseUpdatedGraphics = False
             End If
         End Set
@@ -971,7 +974,7 @@ Partial Public Class WClock
                 Try
                     Dim d As DateTime = DateTime.Parse(value)
                 Catch ex As Exception
-                    WidgetManagement.Report_Error(Errors.PropertyInvalid)
+                    WidgetManagement.Report_Error(Errors.InvalidValue)
                     Exit Property
                 End Try
                 m_alarmTime = value
@@ -982,7 +985,7 @@ Partial Public Class WClock
     ''' <summary>
     ''' Hides the close button in the upper right corner.
     ''' </summary>
-    Public Property Closeable() As Boolean Implements IDialogAttributes.Closable
+    Public Property Closeable() As Boolean
         Get
             Return WidgetSharedLibrary.Closable(Me)
         End Get
@@ -995,7 +998,7 @@ Partial Public Class WClock
     ''' Sets or returns the font properties that can be used to format
     ''' the text displayed on a widget.
     ''' </summary>
-    Public Property FONTS() As String Implements IDialogAttributes.FONTS
+    Public Property FONTS() As String
         Get
             Return WidgetManagement.WidgetGetFontSpec(m_hFont)
         End Get
@@ -1023,7 +1026,7 @@ Partial Public Class WClock
     ''' <summary>
     ''' Sets or returns the Foreground color of a widget.
     ''' </summary>
-    Public Property Pen() As Color Implements IDialogAttributes.Pen
+    Public Property Pen() As Color
         Get
             Return MyBase.ForeColor
         End Get
@@ -1097,7 +1100,7 @@ Partial Public Class WClock
             ' Accepted range is 1 to 32767 ms; anything else is reported and the previous interval
             ' is kept.
             If Value <= 0 Or Value > 32767 Then
-                WidgetManagement.Report_Error(Errors.PropertyInvalid)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
                 Exit Property
             End If
             m_timerUpdate = Value

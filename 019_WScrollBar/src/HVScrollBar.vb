@@ -9,7 +9,7 @@ Public Class HVScrollBar
     Private m_maximum As Double = 100.0
     Private m_minimum As Double = 0.0
     Private m_smallChange As Double = 1.0
-    Private m_ratio As Double
+    Private m_ratio As Double = 1.0
 
     Public Sub New()
 
@@ -22,23 +22,24 @@ Public Class HVScrollBar
     Private Sub CreateScrollBar()
         If m_orientation = Orientation.Horizontal Then
             ' Check if scrollbar holds HScrollBar object
-            If Not m_scrollbar Is Nothing AndAlso Not m_scrollbar.GetType Is GetType(HScrollBar) Then
+            If Not m_scrollbar Is Nothing AndAlso Not TypeOf m_scrollbar Is HScrollBar Then
+                Dim oldValue As Double = Me.Value
                 Me.Controls.Remove(Me.m_scrollbar)
 
                 Dim scrollbarNew As ScrollBar
 
                 ' The replacement bar copies only LargeChange, SmallChange and Value, so it starts
-                ' with DirectMove False.
+                ' with DirectMove False. Value is carried in Value units.
                 scrollbarNew = New HorizontalScrollBar
                 scrollbarNew.Maximum = Me.ClientRectangle.Width
                 scrollbarNew.Minimum = 0
-                Me.Ratio = 2
                 scrollbarNew.LargeChange = Me.m_scrollbar.LargeChange
                 scrollbarNew.SmallChange = Me.m_scrollbar.SmallChange
-                scrollbarNew.Value = Me.m_scrollbar.Value
 
                 Me.m_scrollbar = Nothing
                 Me.m_scrollbar = scrollbarNew
+                Me.Ratio = 2
+                Me.KeepValue(oldValue)
             
 
             ElseIf m_scrollbar Is Nothing Then
@@ -48,7 +49,8 @@ Public Class HVScrollBar
 
             End If
         Else
-            If Not m_scrollbar Is Nothing AndAlso Not m_scrollbar.GetType Is GetType(VScrollBar) Then
+            If Not m_scrollbar Is Nothing AndAlso Not TypeOf m_scrollbar Is VScrollBar Then
+                Dim oldValue As Double = Me.Value
                 Me.Controls.Remove(Me.m_scrollbar)
 
                 Dim scrollbarNew As ScrollBar
@@ -56,13 +58,13 @@ Public Class HVScrollBar
                 scrollbarNew = New VerticalScrollBar
                 scrollbarNew.Maximum = Me.ClientRectangle.Height
                 scrollbarNew.Minimum = 0
-                Me.Ratio = 2
                 scrollbarNew.LargeChange = Me.m_scrollbar.LargeChange
                 scrollbarNew.SmallChange = Me.m_scrollbar.SmallChange
-                scrollbarNew.Value = Me.m_scrollbar.Value
 
                 Me.m_scrollbar = Nothing
                 Me.m_scrollbar = scrollbarNew
+                Me.Ratio = 2
+                Me.KeepValue(oldValue)
 
 
             ElseIf m_scrollbar Is Nothing Then
@@ -132,10 +134,12 @@ Public Class HVScrollBar
         End Get
 
         Set(ByVal MaximumSet As Double)
+            Dim oldValue As Double = Me.Value
             Me.m_maximum = MaximumSet
             ' Changing the range recomputes the ratio so that Value keeps mapping onto the full
             ' pixel length.
             Me.Ratio = 2
+            Me.KeepValue(oldValue)
 
         End Set
 
@@ -149,8 +153,10 @@ Public Class HVScrollBar
         End Get
 
         Set(ByVal MinimumSet As Double)
+            Dim oldValue As Double = Me.Value
             Me.m_minimum = MinimumSet
             Me.Ratio = 2
+            Me.KeepValue(oldValue)
 
         End Set
 
@@ -183,14 +189,14 @@ Public Class HVScrollBar
     Public Property Value() As Double
         Get
 
-            ' The inner value is divided back by the ratio and m_minimum is not added, so an inner
-            ' 50 at ratio 2 reads as 25.
-            Return Me.m_scrollbar.Value / Me.Ratio()
+            ' The inner value is divided back by the ratio and offset by m_minimum, so an inner
+            ' 50 at ratio 2 reads as Minimum + 25.
+            Return Me.m_minimum + Me.m_scrollbar.Value / Me.Ratio()
 
         End Get
 
         Set(ByVal ValueSet As Double)
-            Me.m_scrollbar.Value = CInt(ValueSet * Me.Ratio())
+            Me.m_scrollbar.Value = CInt((ValueSet - Me.m_minimum) * Me.Ratio())
 
         End Set
 
@@ -318,6 +324,7 @@ Public Class HVScrollBar
     ''' recomputed after it changes, or Value maps to the old length.
     ''' </summary>
     Private Sub HVScrollBar_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Resize
+        Dim oldValue As Double = Me.Value
         If Me.m_orientation = Orientation.Horizontal AndAlso Not Me.m_scrollbar Is Nothing Then
             Me.m_scrollbar.Maximum = Me.ClientRectangle.Width
             Me.m_scrollbar.Minimum = 0
@@ -326,6 +333,16 @@ Public Class HVScrollBar
             Me.m_scrollbar.Minimum = 0
         End If
         Me.Ratio = 2
+        Me.KeepValue(oldValue)
+    End Sub
+
+    ''' <summary>
+    ''' After the ratio changes, maps Value onto the inner bar's pixels again, so it keeps its
+    ''' meaning in Value units. It is held inside the inner range.
+    ''' </summary>
+    Private Sub KeepValue(ByVal oldValue As Double)
+        Dim pixels As Double = (oldValue - Me.m_minimum) * Me.Ratio()
+        Me.m_scrollbar.Value = CInt(Math.Max(Me.m_scrollbar.Minimum, Math.Min(Me.m_scrollbar.Maximum, pixels)))
     End Sub
 
 

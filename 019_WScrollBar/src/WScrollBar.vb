@@ -17,7 +17,7 @@ Public Class WScrollBar
     Me.Width = 20
   End Sub
 
-  Public Sub Initialize()
+  Public Sub Initialize() Implements WidgetControl.IWidget.Initialize
     'One does this to establish default values for properties that cannot
     'be made defaults via the specified default values in the widget defn.
     'Title defaults to zero-length, which results in the default title
@@ -183,13 +183,13 @@ Public Class WScrollBar
   ''' to the specifed parent.
   ''' </summary>
   ''' <param name="parent"></param> 
-  ''' <returns>Error #ErrorApplyParent (562)</returns>
+  ''' <returns>Error #ParentWidgetDoesNotSupportChild (562)</returns>
   ''' <remarks></remarks>
   Public Function AddToParent(ByVal parent As Object) As WidgetControl.Errors _
     Implements WidgetControl.IWidget.AddToParent
 
     ' Every parent is refused with the same error, whatever object, or Nothing, is passed.
-    Return WidgetControl.Errors.ErrorApplyParent
+    Return WidgetControl.Errors.ParentWidgetDoesNotSupportChild
   End Function
 
 #End Region
@@ -419,7 +419,7 @@ Public Class WScrollBar
   ''' </summary>
   <Sys.ComponentModel.CategoryAttribute("Behavior")> _
   Public Property Background() As Sys.Drawing.Color _
-      Implements WidgetControl.IWidget.Background
+      Implements WidgetControl.IGenericAttributes.Background
     Get
       ' Background bypasses the shared library and reads and writes the base BackColor directly.
       Return MyBase.BackColor
@@ -433,7 +433,7 @@ Public Class WScrollBar
   ''' Cleaned up implementation of determining Focus state.
   ''' </summary>
   <Sys.ComponentModel.Browsable(False)> _
-  Public Property Focus() As Boolean Implements WidgetControl.IWidget.Focus
+  Public Property Focus() As Boolean Implements WidgetControl.IGenericAttributes.Focus
     Get
       Return Me.Focused
     End Get
@@ -468,7 +468,7 @@ Public Class WScrollBar
   '''  The height of the widget
   ''' </summary>
   Public Property Height() As Integer _
-      Implements WidgetControl.IWidget.Height
+      Implements WidgetControl.IGenericAttributes.Height
     Get
       Return WidgetControl.WidgetSharedLibrary.DialogHeight(Me)
     End Get
@@ -483,7 +483,7 @@ Public Class WScrollBar
   ''' <value>The file name of the windows 4.0 .CHM help file to be launched by this widget.
   ''' </value>
   <Sys.ComponentModel.CategoryAttribute("Application Specific")> _
-  Public Property HelpFile() As String Implements WidgetControl.IWidget.HelpFile
+  Public Property HelpFile() As String Implements WidgetControl.IGenericAttributes.HelpFile
     Get
       Return Me.m_helpFile
     End Get
@@ -499,7 +499,7 @@ Public Class WScrollBar
   ''' <value>The topic in the windows 4.0 .CHM help file to be shown by this widget.
   ''' </value>
   <Sys.ComponentModel.CategoryAttribute("Application Specific")> _
-  Public Property HelpTopic() As String Implements WidgetControl.IWidget.HelpTopic
+  Public Property HelpTopic() As String Implements WidgetControl.IGenericAttributes.HelpTopic
     Get
       Return Me.m_helpTopic
     End Get
@@ -513,7 +513,7 @@ Public Class WScrollBar
   '''  The vertical space BPW has to display widgets within the physical form.
   ''' </summary>
   Public ReadOnly Property InsideHeight() As Integer _
-      Implements WidgetControl.IWidget.InsideHeight
+      Implements WidgetControl.IGenericAttributes.InsideHeight
     Get
       Dim value As Integer = Me.ClientSize.Height
       ' A level-0 widget reports the client area of its form instead of its own. It must
@@ -530,7 +530,7 @@ Public Class WScrollBar
   '''  The Horizontal space BPW has to display widgets within the physical form.
   ''' </summary>
   Public ReadOnly Property InsideWidth() As Integer _
-      Implements WidgetControl.IWidget.InsideWidth
+      Implements WidgetControl.IGenericAttributes.InsideWidth
     Get
       Dim value As Integer = Me.ClientSize.Width
       ' Same rule as InsideHeight: a level-0 widget uses the form's client width.
@@ -542,7 +542,7 @@ Public Class WScrollBar
     End Get
   End Property
 
-  Public Property RestoreScreen() As Boolean Implements WidgetControl.IWidget.RestoreScreen
+  Public Property RestoreScreen() As Boolean Implements WidgetControl.IGenericAttributes.RestoreScreen
     Get
       Return False
     End Get
@@ -556,7 +556,7 @@ Public Class WScrollBar
   '''  upon the array order.
   ''' </summary>
   <Sys.ComponentModel.Browsable(False)> _
-  Public Property StackingOrder() As Integer Implements WidgetControl.IWidget.StackingOrder
+  Public Property StackingOrder() As Integer Implements WidgetControl.IGenericAttributes.StackingOrder
     Get
       ' The index is this control's position in the parent's Controls collection, and index 0 is
       ' the front of the z-order. With no parent the getter ends without a Return, so it yields
@@ -581,7 +581,7 @@ Public Class WScrollBar
   '''  be used for any other purpose.
   ''' </summary>
   <Sys.ComponentModel.CategoryAttribute("Behavior")> _
-  Public Property UserData() As String Implements WidgetControl.IWidget.UserData
+  Public Property UserData() As String Implements WidgetControl.IGenericAttributes.UserData
     Get
       Return Me.m_userData
     End Get
@@ -597,7 +597,7 @@ Public Class WScrollBar
   '''  normally the first digit should reflect blueprint screens.  Then the rest is the Author's own
   '''  revision number.
   ''' </summary>
-  Public ReadOnly Property Version() As String Implements WidgetControl.IWidget.Version
+  Public ReadOnly Property Version() As String Implements WidgetControl.IGenericAttributes.Version
     Get
       Return Me.m_Version
     End Get
@@ -611,7 +611,7 @@ Public Class WScrollBar
   ''' </summary>
   <Sys.ComponentModel.CategoryAttribute("Behavior")> _
   Public Property Visible() As Boolean _
-      Implements WidgetControl.IWidget.Visible
+      Implements WidgetControl.IGenericAttributes.Visible
     Get
       ' Reads come straight from the base control, while writes go through the shared library. A
       ' value read back therefore reflects whatever the library finally did to the control.
@@ -626,7 +626,7 @@ Public Class WScrollBar
   ''' Indicates the Width of the widget.
   ''' </summary>
   Public Property Width() As Integer _
-      Implements WidgetControl.IWidget.Width
+      Implements WidgetControl.IGenericAttributes.Width
     Get
       Return WidgetControl.WidgetSharedLibrary.DialogWidth(Me)
     End Get
@@ -639,7 +639,7 @@ Public Class WScrollBar
   ''' Returns/Sets the horizontal position relative to the left of the containing form of the widget in twips.
   ''' </summary>
   Public Property X() As Integer _
-      Implements WidgetControl.IWidget.X
+      Implements WidgetControl.IGenericAttributes.X
     Get
       Return WidgetControl.WidgetSharedLibrary.DialogX(Me)
     End Get
@@ -652,7 +652,7 @@ Public Class WScrollBar
   ''' Returns/Sets the vertical position of a widget
   ''' </summary>
   Public Property Y() As Integer _
-      Implements WidgetControl.IWidget.Y
+      Implements WidgetControl.IGenericAttributes.Y
     Get
       Return WidgetControl.WidgetSharedLibrary.DialogY(Me)
     End Get
@@ -671,7 +671,7 @@ Public Class WScrollBar
   ''' </summary>
   ''' <remarks>This is NOT a property in WidgetControl.IDialogAttributes.</remarks>
   <Sys.ComponentModel.CategoryAttribute("Appearance")> _
-  Public Property Border() As Boolean
+  Public Property Border() As Boolean Implements WidgetControl.IGenericAttributes.Border
     Get
       Return Me.m_border
     End Get
