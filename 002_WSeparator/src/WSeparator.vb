@@ -63,7 +63,7 @@ Public Class WSeparator
            End Set
        End Property
 
-       Public Property Attribute(name As String) As Object Implements IGenericAttributes.Attribute
+       Public Property Attribute(name As String) As Object Implements IWidget.Attribute
            Get
                Return WidgetSharedLibrary.Attribute(Me,name)
            End Get
@@ -72,13 +72,13 @@ Public Class WSeparator
            End Set
        End Property
 
-       Public ReadOnly Property AttributeType(name As String) As Type Implements IGenericAttributes.AttributeType
+       Public ReadOnly Property AttributeType(name As String) As Type Implements IWidget.AttributeType
            Get
                Return WidgetSharedLibrary.AttributeType(Me,name)
            End Get
        End Property
 
-       Public ReadOnly Property HasAttribute(name As String) As Boolean Implements IGenericAttributes.HasAttribute
+       Public ReadOnly Property HasAttribute(name As String) As Boolean Implements IWidget.HasAttribute
            Get
                Return WidgetSharedLibrary.HasAttribute(Me,name)
            End Get
@@ -92,7 +92,7 @@ Public Class WSeparator
 
        Public Function AddToParent(ByVal parent As Object) As Errors Implements IWidget.AddToParent
 
-           Return Errors.DOTNET_ERROR
+           Return Errors.ParentWidgetDoesNotSupportChild
        End Function
 
        Public Shared ReadOnly Property WidgetName() As String
@@ -184,7 +184,7 @@ Public Class WSeparator
        End Function
        #End Region
 
-       Public Property Background() As Color Implements IWidget.Background
+       Public Property Background() As Color Implements IGenericAttributes.Background
            Get
                Return MyBase.BackColor
            End Get
@@ -193,16 +193,17 @@ Public Class WSeparator
            End Set
        End Property
 
-       Public Property Border() As Boolean Implements IWidget.Border
+       Public Property Border() As Boolean Implements IGenericAttributes.Border
            Get
                Return m_border
            End Get
            Set(ByVal value As Boolean)
                m_border = value
+               Me.Invalidate()
            End Set
        End Property
 
-       Public Property Focus() As Boolean Implements IWidget.Focus
+       Public Property Focus() As Boolean Implements IGenericAttributes.Focus
            Get
                Return MyBase.Focused
            End Get
@@ -219,7 +220,7 @@ Public Class WSeparator
            End Set
        End Property
 
-       Public Property Height() As Integer Implements IWidget.Height
+       Public Property Height() As Integer Implements IGenericAttributes.Height
            Get
                Return WidgetSharedLibrary.DialogHeight(Me)
            End Get
@@ -228,7 +229,7 @@ Public Class WSeparator
            End Set
        End Property
 
-       Public Property HelpFile() As String Implements IWidget.HelpFile
+       Public Property HelpFile() As String Implements IGenericAttributes.HelpFile
            Get
                Return m_helpFile
            End Get
@@ -238,7 +239,7 @@ Public Class WSeparator
        End Property
        Private m_helpFile As String
 
-       Public Property HelpTopic() As String Implements IWidget.HelpTopic
+       Public Property HelpTopic() As String Implements IGenericAttributes.HelpTopic
            Get
                Return m_helpTopic
            End Get
@@ -248,7 +249,7 @@ Public Class WSeparator
        End Property
        Private m_helpTopic As String
 
-       Public ReadOnly Property InsideHeight() As Integer Implements IWidget.InsideHeight
+       Public ReadOnly Property InsideHeight() As Integer Implements IGenericAttributes.InsideHeight
            Get
                Dim returnHeight As Integer = Me.ClientSize.Height
                ' A level-0 widget reports the client height of its form instead of its own. This
@@ -258,7 +259,7 @@ Public Class WSeparator
            End Get
        End Property
 
-       Public ReadOnly Property InsideWidth() As Integer Implements IWidget.InsideWidth
+       Public ReadOnly Property InsideWidth() As Integer Implements IGenericAttributes.InsideWidth
            Get
                Dim returnWidth As Integer = Me.ClientSize.Width
                If WidgetSharedLibrary.IsLevel0Widget(Me) Then returnWidth = Me.ImmediateParentForm.ClientSize.Width
@@ -266,7 +267,7 @@ Public Class WSeparator
            End Get
        End Property
 
-       Public Property RestoreScreen() As Boolean Implements IWidget.RestoreScreen
+       Public Property RestoreScreen() As Boolean Implements IGenericAttributes.RestoreScreen
            Get
                ' This always reports False, and the setter discards its value.
                Return False
@@ -275,7 +276,7 @@ Public Class WSeparator
            End Set
        End Property
 
-       Public Property StackingOrder() As Integer Implements IWidget.StackingOrder
+       Public Property StackingOrder() As Integer Implements IGenericAttributes.StackingOrder
            Get
                If Me.Parent IsNot Nothing AndAlso Me.Parent.Controls IsNot Nothing Then
                    ' With no parent the getter ends without a Return and yields the Integer
@@ -293,7 +294,7 @@ Public Class WSeparator
            End Set
        End Property
 
-       Public Property UserData() As String Implements IWidget.UserData
+       Public Property UserData() As String Implements IGenericAttributes.UserData
            Get
                Return m_userData
            End Get
@@ -304,13 +305,13 @@ Public Class WSeparator
        Private m_userData As String
 
        Private Const m_Version As String = "10.0"
-       Public ReadOnly Property Version() As String Implements IWidget.Version
+       Public ReadOnly Property Version() As String Implements IGenericAttributes.Version
            Get
                Return m_Version
            End Get
        End Property
 
-       Public Property Visible() As Boolean Implements IWidget.Visible
+       Public Property Visible() As Boolean Implements IGenericAttributes.Visible
            Get
                ' This reads the base property, which is False whenever any parent is hidden, even
                ' after True was set.
@@ -321,7 +322,7 @@ Public Class WSeparator
            End Set
        End Property
 
-       Public Property Width() As Integer Implements IWidget.Width
+       Public Property Width() As Integer Implements IGenericAttributes.Width
            Get
                Return WidgetSharedLibrary.DialogWidth(Me)
            End Get
@@ -330,7 +331,7 @@ Public Class WSeparator
            End Set
        End Property
 
-       Public Property X() As Integer Implements IWidget.X
+       Public Property X() As Integer Implements IGenericAttributes.X
            Get
                Return WidgetSharedLibrary.DialogX(Me)
            End Get
@@ -339,7 +340,7 @@ Public Class WSeparator
            End Set
        End Property
 
-       Public Property Y() As Integer Implements IWidget.Y
+       Public Property Y() As Integer Implements IGenericAttributes.Y
            Get
                Return WidgetSharedLibrary.DialogY(Me)
            End Get
@@ -372,6 +373,7 @@ Public Class WSeparator
            End Get
            Set(ByVal value As SeparatorOrientation)
                m_orientation = value
+               Me.Invalidate()
            End Set
        End Property
 
@@ -383,6 +385,7 @@ Public Class WSeparator
            End Get
            Set(ByVal value As Color)
                m_pen = Value
+               Me.Invalidate()
            End Set
        End Property
 

@@ -12,7 +12,7 @@ Public Class WLabel
     ''' New does not call this, so the creator must call Initialize to get these defaults. AutoSize
     ''' is off so the text does not resize the label away from the Columns and Rows set below.
     ''' </summary>
-    Public Sub Initialize()
+    Public Sub Initialize() Implements IWidget.Initialize
         Dim lbl As Label
 
         lbl = Me
@@ -124,7 +124,7 @@ Public Class WLabel
     End Property
 
     Function AddToParent(ByVal parent As Object) As WidgetControl.Errors Implements WidgetControl.IWidget.AddToParent
-        Return WidgetControl.Errors.SYNTAX
+        Return WidgetControl.Errors.ParentWidgetDoesNotSupportChild
     End Function
 
     ''' <summary>
@@ -271,7 +271,7 @@ Public Class WLabel
 
     '========================   IDialogAttributes  ===========================
 
-    Property Height() As Integer Implements WidgetControl.IDialogAttributes.Height
+    Property Height() As Integer Implements WidgetControl.IGenericAttributes.Height
         Get
             Return WidgetSharedLibrary.DialogHeight(Me)
         End Get
@@ -281,7 +281,7 @@ Public Class WLabel
     End Property
 
     Private m_helpFile As String
-    Property HelpFile() As String Implements WidgetControl.IDialogAttributes.HelpFile
+    Property HelpFile() As String Implements WidgetControl.IGenericAttributes.HelpFile
         Get
             Return Me.m_helpFile
         End Get
@@ -291,7 +291,7 @@ Public Class WLabel
     End Property
 
     Private m_helpTopic As String
-    Property HelpTopic() As String Implements WidgetControl.IDialogAttributes.HelpTopic
+    Property HelpTopic() As String Implements WidgetControl.IGenericAttributes.HelpTopic
         Get
             Return Me.m_helpTopic
         End Get
@@ -300,7 +300,7 @@ Public Class WLabel
         End Set
     End Property
 
-    ReadOnly Property InsideHeight() As Integer Implements WidgetControl.IDialogAttributes.InsideHeight
+    ReadOnly Property InsideHeight() As Integer Implements WidgetControl.IGenericAttributes.InsideHeight
         Get
             Dim height As Integer
 
@@ -315,7 +315,7 @@ Public Class WLabel
         End Get
     End Property
 
-    ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IDialogAttributes.InsideWidth
+    ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IGenericAttributes.InsideWidth
         Get
             Dim width As Integer
 
@@ -328,7 +328,7 @@ Public Class WLabel
         End Get
     End Property
 
-    Property RestoreScreen() As Boolean Implements WidgetControl.IDialogAttributes.RestoreScreen
+    Property RestoreScreen() As Boolean Implements WidgetControl.IGenericAttributes.RestoreScreen
         Get
             Return False
         End Get
@@ -336,7 +336,7 @@ Public Class WLabel
         End Set
     End Property
 
-    Property StackingOrder() As Integer Implements WidgetControl.IDialogAttributes.StackingOrder
+    Property StackingOrder() As Integer Implements WidgetControl.IGenericAttributes.StackingOrder
         Get
             ' Parent must be set. Index 0 is the front of the z-order, so a higher value sits
             ' further back.
@@ -348,7 +348,7 @@ Public Class WLabel
     End Property
 
     Private m_userData As String
-    Property UserData() As String Implements WidgetControl.IDialogAttributes.UserData
+    Property UserData() As String Implements WidgetControl.IGenericAttributes.UserData
         Get
             Return Me.m_userData
         End Get
@@ -361,13 +361,13 @@ Public Class WLabel
     ''' This is fixed and cannot be changed by scripts.
     ''' </summary>
     Private Const m_Version As String = "10.0"
-    ReadOnly Property Version() As String Implements WidgetControl.IDialogAttributes.Version
+    ReadOnly Property Version() As String Implements WidgetControl.IGenericAttributes.Version
         Get
             Return m_Version
         End Get
     End Property
 
-    Property Visible() As Boolean Implements WidgetControl.IDialogAttributes.Visible
+    Property Visible() As Boolean Implements WidgetControl.IGenericAttributes.Visible
         Get
             ' The base getter returns False while any parent is hidden, even after True was
             ' assigned.
@@ -378,7 +378,7 @@ Public Class WLabel
         End Set
     End Property
 
-    Property Width() As Integer Implements WidgetControl.IDialogAttributes.Width
+    Property Width() As Integer Implements WidgetControl.IGenericAttributes.Width
         Get
             Return WidgetSharedLibrary.DialogWidth(Me)
         End Get
@@ -387,7 +387,7 @@ Public Class WLabel
         End Set
     End Property
 
-    Property X() As Integer Implements WidgetControl.IDialogAttributes.X
+    Property X() As Integer Implements WidgetControl.IGenericAttributes.X
         Get
             Return WidgetSharedLibrary.DialogX(Me)
         End Get
@@ -396,7 +396,7 @@ Public Class WLabel
         End Set
     End Property
 
-    Property Y() As Integer Implements WidgetControl.IDialogAttributes.Y
+    Property Y() As Integer Implements WidgetControl.IGenericAttributes.Y
         Get
             Return WidgetSharedLibrary.DialogY(Me)
         End Get
@@ -409,7 +409,7 @@ Public Class WLabel
 
     Property Maximizable() As Boolean Implements WidgetControl.IDialogAttributes.Maximizable
         Get
-            Return WidgetSharedLibrary.Minimizable(Me)
+            Return WidgetSharedLibrary.Maximizable(Me)
         End Get
         Set(ByVal value As Boolean)
             WidgetSharedLibrary.Maximizable(Me) = value
@@ -507,7 +507,7 @@ Public Class WLabel
 
     '=========================  IDialogAttributes  ===============================
 
-    Property Closeable() As Boolean Implements WidgetControl.IDialogAttributes.Closeable
+    Property Closeable() As Boolean
         Get
             Return WidgetSharedLibrary.Closable(Me)
         End Get
@@ -516,7 +516,7 @@ Public Class WLabel
         End Set
     End Property
 
-    Property Columns() As Integer Implements WidgetControl.IDialogAttributes.Columns
+    Property Columns() As Integer
         Get
             Return WidgetSharedLibrary.DialogColumns(Me)
         End Get
@@ -526,7 +526,7 @@ Public Class WLabel
     End Property
 
     Private m_hFont As IntPtr
-    Property FONTS() As String Implements WidgetControl.IDialogAttributes.FONTS
+    Property FONTS() As String
         Get
             Dim s As String
 
@@ -552,7 +552,7 @@ Public Class WLabel
     ''' <summary>
     ''' This is overridden only so the base Font can carry the IDialogAttributes implementation.
     ''' </summary>
-    Public Overrides Property Font() As System.Drawing.Font Implements WidgetControl.IDialogAttributes.Font
+    Public Overrides Property Font() As System.Drawing.Font
         Get
             Return MyBase.Font
         End Get
@@ -561,7 +561,7 @@ Public Class WLabel
         End Set
     End Property
 
-    Property Justification() As String Implements WidgetControl.IDialogAttributes.Justification
+    Property Justification() As String
         Get
             ' This fallback covers any TextAlign value outside the nine listed.
             Dim sJust As String = "MIDDLE,CENTER"
@@ -635,7 +635,7 @@ Public Class WLabel
         End Set
     End Property
 
-    Property Pen() As System.Drawing.Color Implements WidgetControl.IDialogAttributes.Pen
+    Property Pen() As System.Drawing.Color
         Get
             Return Me.ForeColor
         End Get
@@ -644,7 +644,7 @@ Public Class WLabel
         End Set
     End Property
 
-    Property Rows() As Integer Implements WidgetControl.IDialogAttributes.Rows
+    Property Rows() As Integer
         Get
             Return WidgetSharedLibrary.DialogRows(Me)
         End Get
@@ -653,7 +653,7 @@ Public Class WLabel
         End Set
     End Property
 
-    Property Value() As String Implements WidgetControl.IDialogAttributes.Value
+    Property Value() As String
         Get
             ' Value, SVALUE, RVALUE and IVALUE all read and write Text.
             Return Me.Text
@@ -664,7 +664,7 @@ Public Class WLabel
     End Property
 
     'ONLY VALID FOR NON-EDIT CONTROLS   
-    Property RVALUE() As Double Implements WidgetControl.IDialogAttributes.RVALUE
+    Property RVALUE() As Double
         Get
             Dim str As String, v As Double = 0
 
@@ -685,7 +685,7 @@ Public Class WLabel
         End Set
     End Property
 
-    Property IVALUE() As Integer Implements WidgetControl.IDialogAttributes.IVALUE
+    Property IVALUE() As Integer
         Get
             Dim str As String, v As Double = 0, vi As Integer = 0
 
@@ -705,7 +705,7 @@ Public Class WLabel
         End Set
     End Property
 
-    Property SVALUE() As String Implements WidgetControl.IDialogAttributes.SVALUE
+    Property SVALUE() As String
         Get
             Return Me.Value
         End Get
@@ -715,7 +715,7 @@ Public Class WLabel
     End Property
 
     Private m_cvalue As Complex_Number
-    Property CVALUE() As Complex_Number Implements WidgetControl.IDialogAttributes.CVALUE
+    Property CVALUE() As Complex_Number
         Get
             ' This returns the last value stored here, not a parse of Text. Setting Value, Text or
             ' the other value forms does not update it, so the two can disagree.
@@ -732,7 +732,7 @@ Public Class WLabel
         End Set
     End Property
 
-    Property WordWrap() As Boolean Implements WidgetControl.IDialogAttributes.WordWrap
+    Property WordWrap() As Boolean
         Get
             ' WordWrap is the inverse of AutoEllipsis, so the default from Initialize is no
             ' wrapping.

@@ -48,7 +48,7 @@ Public Class WRadioButton
     ''' <summary>
     ''' Sets dialog-level defaults through the shared library. The constructor does not call it.
     ''' </summary>
-    Public Sub Initialize()
+    Public Sub Initialize() Implements IWidget.Initialize
         Title = "Radio"
         Columns = 10
     End Sub
@@ -56,7 +56,7 @@ Public Class WRadioButton
     ''' <summary>
     ''' Generic by-name access. Name lookup and typing are handled by the shared library.
     ''' </summary>
-    Public Property Attribute(ByVal name As String) As Object Implements IGenericAttributes.Attribute
+    Public Property Attribute(ByVal name As String) As Object Implements IWidget.Attribute
         Get
             Return WidgetSharedLibrary.Attribute(Me, name)
         End Get
@@ -64,12 +64,12 @@ Public Class WRadioButton
             WidgetSharedLibrary.Attribute(Me, name) = value
         End Set
     End Property
-    Public ReadOnly Property AttributeType(ByVal name As String) As Type Implements IGenericAttributes.AttributeType
+    Public ReadOnly Property AttributeType(ByVal name As String) As Type Implements IWidget.AttributeType
         Get
             Return WidgetSharedLibrary.AttributeType(Me, name)
         End Get
     End Property
-    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements IGenericAttributes.HasAttribute
+    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements IWidget.HasAttribute
         Get
             Return WidgetSharedLibrary.HasAttribute(Me, name)
         End Get
@@ -80,10 +80,10 @@ Public Class WRadioButton
         End Get
     End Property
     ''' <summary>
-    ''' This widget cannot hold children, so adding one to it always fails with this code.
+    ''' This widget does not attach itself, so the host embeds it in the parent as a plain control.
     ''' </summary>
     Public Function AddToParent(ByVal parent As Object) As Errors Implements IWidget.AddToParent
-        Return Errors.GUI_DIALOG_ADD_NON_CONTAINER
+        Return Errors.ParentWidgetDoesNotSupportChild
     End Function
     Public Shared ReadOnly Property WidgetName() As String
         Get
@@ -94,7 +94,7 @@ Public Class WRadioButton
     ''' Returns the same array FilterProperties reads, so changes made through it change which
     ''' properties the designer shows.
     ''' </summary>
-    Public ReadOnly Property PropertyNames() As String()
+    Public ReadOnly Property PropertyNames() As String() Implements IWidget.PropertyNames
         Get
             Return VisibleProperties
         End Get
@@ -235,7 +235,7 @@ Public Class WRadioButton
     '****************
     '** Background **
     '****************
-    Public Property Background() As Color Implements IWidget.Background
+    Public Property Background() As Color Implements IGenericAttributes.Background
         Get
             Return MyBase.BackColor
         End Get
@@ -248,7 +248,7 @@ Public Class WRadioButton
     '** Border **
     '************
     Private m_border As Boolean
-    Public Property Border() As Boolean Implements IWidget.Border
+    Public Property Border() As Boolean Implements IGenericAttributes.Border
         Get
             Return m_border
         End Get
@@ -271,7 +271,7 @@ Public Class WRadioButton
     ''' acts, focusing the whole form, and False is ignored. This path requires the control to be on
     ''' a form.
     ''' </summary>
-    Public Property Focus() As Boolean Implements IWidget.Focus
+    Public Property Focus() As Boolean Implements IGenericAttributes.Focus
         Get
             Return MyBase.Focused
         End Get
@@ -310,7 +310,7 @@ Public Class WRadioButton
     '*************
     '** Height **
     '*************
-    Public Property Height As Integer
+    Public Property Height As Integer Implements IGenericAttributes.Height
         Get
             ' Height, Width, X and Y hide the Control members of the same names and go through the
             ' shared library's dialog geometry. Location and Size still use the base layout.
@@ -325,7 +325,7 @@ Public Class WRadioButton
     '** HelpFile    **
     '*****************
     Private m_helpFile As String
-    Public Property [HelpFile]() As String Implements IWidget.HelpFile
+    Public Property [HelpFile]() As String Implements IGenericAttributes.HelpFile
         Get
             Return m_helpFile
         End Get
@@ -339,7 +339,7 @@ Public Class WRadioButton
     '*****************
 
     Private m_helpTopic As String
-    Public Property [HelpTopic]() As String Implements IWidget.HelpTopic
+    Public Property [HelpTopic]() As String Implements IGenericAttributes.HelpTopic
         Get
             Return m_helpTopic
         End Get
@@ -351,7 +351,7 @@ Public Class WRadioButton
     '*********************
     '** InsideHeight    **
     '*********************
-    Public ReadOnly Property InsideHeight() As Integer Implements IWidget.InsideHeight
+    Public ReadOnly Property InsideHeight() As Integer Implements IGenericAttributes.InsideHeight
         Get
             Dim ret As Integer = ClientSize.Height
             ' For a level-0 widget the inside size is the owning form's client area, which needs
@@ -366,7 +366,7 @@ Public Class WRadioButton
     '*********************
     '** InsideWidth    **
     '*********************
-    Public ReadOnly Property InsideWidth() As Integer Implements IWidget.InsideWidth
+    Public ReadOnly Property InsideWidth() As Integer Implements IGenericAttributes.InsideWidth
         Get
             Dim ret As Integer = ClientSize.Width
             If WidgetSharedLibrary.IsLevel0Widget(Me) Then
@@ -403,7 +403,7 @@ Public Class WRadioButton
     '*********************
     '** RestoreScreen   **
     '*********************
-    Public Property RestoreScreen As Boolean Implements IWidget.RestoreScreen
+    Public Property RestoreScreen As Boolean Implements IGenericAttributes.RestoreScreen
         Get
             ' Always reports False, and assignments are ignored.
             Return False
@@ -428,7 +428,7 @@ Public Class WRadioButton
     '*************************
     '** StackingOrder       **
     '*************************
-    Public Property [StackingOrder]() As Integer Implements IWidget.StackingOrder
+    Public Property [StackingOrder]() As Integer Implements IGenericAttributes.StackingOrder
         Get
             ' Index in Parent.Controls, where 0 is front-most. The same order defines radio
             ' groups, so changing it can move this button into another group. Requires Parent to
@@ -444,7 +444,7 @@ Public Class WRadioButton
     '** UserData    **
     '*****************
     Private m_userData As String
-    Public Property [UserData]() As String Implements IWidget.UserData
+    Public Property [UserData]() As String Implements IGenericAttributes.UserData
         Get
             Return m_userData
         End Get
@@ -471,7 +471,7 @@ Public Class WRadioButton
     '***************
     Private Const m_Version As String = "10.0"
 
-    Public ReadOnly Property Version() As String
+    Public ReadOnly Property Version() As String Implements IGenericAttributes.Version
         Get
             Return m_Version
         End Get
@@ -480,7 +480,7 @@ Public Class WRadioButton
     '*************
     '** Visible **
     '*************
-    Public Property [Visible] As Boolean Implements IWidget.[Visible]
+    Public Property [Visible] As Boolean Implements IGenericAttributes.[Visible]
         Get
             Return MyBase.Visible
         End Get
@@ -492,7 +492,7 @@ Public Class WRadioButton
     '***********
     '** Width **
     '***********
-    Public Property Width As Integer
+    Public Property Width As Integer Implements IGenericAttributes.Width
         Get
             Return WidgetSharedLibrary.DialogWidth(Me)
         End Get
@@ -503,7 +503,7 @@ Public Class WRadioButton
     '*********
     '** X   **
     '*********
-    Public Property X As Integer
+    Public Property X As Integer Implements IGenericAttributes.X
         Get
             Return WidgetSharedLibrary.DialogX(Me)
         End Get
@@ -514,7 +514,7 @@ Public Class WRadioButton
     '*********
     '** Y   **
     '*********
-    Public Property Y As Integer Implements IWidget.Y
+    Public Property Y As Integer Implements IGenericAttributes.Y
         Get
             Return WidgetSharedLibrary.DialogY(Me)
         End Get
@@ -614,7 +614,7 @@ Public Class WRadioButton
         End Set
     End Property
 
-    Public Property Closeable() As Boolean Implements IDialogAttributes.Closeable
+    Public Property Closeable() As Boolean
         Get
             Return WidgetSharedLibrary.Closable(Me)
         End Get
@@ -623,7 +623,7 @@ Public Class WRadioButton
         End Set
     End Property
 
-    Public Property [Columns]() As Integer Implements IDialogAttributes.Columns
+    Public Property [Columns]() As Integer
         Get
             Return WidgetSharedLibrary.DialogColumns(Me)
         End Get
@@ -642,18 +642,20 @@ Public Class WRadioButton
 
     ''' <summary>
     ''' CheckBox does not clear its siblings, so grouping is done here. A group is a run of
-    ''' WRadioButton controls in Parent.Controls order. It begins at one with TabStop set and ends
-    ''' before the next one with TabStop set. Other control types inside the run neither end the
-    ''' group nor get changed. Only the exact type counts, so subclasses are ignored. Requires
+    ''' WRadioButton controls in creation order, which is the reverse of Parent.Controls order
+    ''' because the host brings each new child to the front. It begins at one with TabStop set and
+    ''' ends before the next one with TabStop set. Other control types inside the run neither end
+    ''' the group nor get changed. Only the exact type counts, so subclasses are ignored. Requires
     ''' Parent to be set.
     ''' </summary>
     Private Sub WRadioButton_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.CheckedChanged
         If Checked Then
             Dim sibling As Control
-            ' Walks back from this control, inclusive, clearing checked siblings until it passes
-            ' the group's first button (the one with TabStop). If this button has TabStop, it
-            ' leads the group and the walk stops at once.
-            For index As Integer = [Parent].Controls.IndexOf(Me) To 0 Step -1
+            ' Walks from this control, inclusive, toward the earlier-created buttons (higher
+            ' indexes), clearing checked siblings until it passes the group's first button (the
+            ' one with TabStop). If this button has TabStop, it leads the group and the walk stops
+            ' at once.
+            For index As Integer = [Parent].Controls.IndexOf(Me) To [Parent].Controls.Count - 1
                 sibling = [Parent].Controls(index)
                 If sibling.GetType() Is GetType(WRadioButton) Then
                     If sibling IsNot Me AndAlso CType(sibling, WRadioButton).Checked Then
@@ -666,9 +668,10 @@ Public Class WRadioButton
                     End If
                 End If
             Next
-            ' Walks forward, skipping this control, and stops before touching the next button with
-            ' TabStop, since that one leads the following group.
-            For index As Integer = [Parent].Controls.IndexOf(Me) To [Parent].Controls.Count - 1
+            ' Walks toward the later-created buttons (lower indexes), skipping this control, and
+            ' stops before touching the next button with TabStop, since that one leads the
+            ' following group.
+            For index As Integer = [Parent].Controls.IndexOf(Me) To 0 Step -1
                 sibling = [Parent].Controls(index)
                 If sibling IsNot Me AndAlso sibling.GetType() Is GetType(WRadioButton) Then
                     If sibling.TabStop Then
