@@ -84,6 +84,32 @@ Public Class SeparatorTests
         sep.FindForm().Close()
     End Sub
 
+    <Fact>
+    Public Sub F1AndRightClickAskTheHelpViewerForTheTopic()
+        Dim s As WSystemWidget.WSystemWidget = Nothing
+        Dim sep As Control = InPanel(s, "SEPARATOR")(0)
+        Dim log As String = IO.Path.GetTempFileName()
+        Dim file As String = IO.Path.GetTempFileName()
+        Environment.SetEnvironmentVariable("MONO_HELP_VIEWER", IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/helpviewer.sh")))
+        Environment.SetEnvironmentVariable("HELP_VIEWER_LOG", log)
+        s("HelpFile") = file
+        s("HelpTopic") = "Bands"
+        Raise(sep, "OnKeyDown", New KeyEventArgs(Keys.F1 Or Keys.Shift))
+        Raise(sep, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
+        Raise(sep, "OnKeyDown", New KeyEventArgs(Keys.F1))
+        Raise(sep, "OnMouseClick", New MouseEventArgs(MouseButtons.Right, 1, 5, 5, 0))
+        For i As Integer = 1 To 50
+            Threading.Thread.Sleep(100)
+            If IO.File.ReadAllLines(log).Length >= 2 Then Exit For
+        Next
+        Threading.Thread.Sleep(300)
+        Assert.Equal({"HELP " & file & " Bands", "HELP " & file & " Bands"}, IO.File.ReadAllLines(log))
+        Environment.SetEnvironmentVariable("HELP_VIEWER_LOG", Nothing)
+        IO.File.Delete(log)
+        IO.File.Delete(file)
+        sep.FindForm().Close()
+    End Sub
+
 End Class
 
 Public Class LabelTests
