@@ -28,10 +28,13 @@ Public Class WSliderTests
     ''' A horizontal 300 x 60 slider from 0 to 100 set to 50, as the host makes it.
     ''' </summary>
     Private Shared Function NewSlider() As WSlider.WSlider
-        Dim s As New WSlider.WSlider()
-        s.Initialize()
+        Dim sys As WSystemWidget.WSystemWidget = StartTests.NewSystem()
+        Dim top As String = StartTests.Unique("w")
+        StartTests.Create(sys, top, "PANEL")
+        Dim s As WSlider.WSlider = CType(StartTests.Create(sys, top & "/s", "SLIDER"), WSlider.WSlider)
         s.Attribute("Orientation") = WSlider.WSlider.SliderOrientation.Horizontal
-        s.Size = New Size(300, 60)
+        s.Attribute("Width") = 300
+        s.Attribute("Height") = 60
         s.Attribute("Value") = 50.0
         Return s
     End Function
@@ -60,7 +63,8 @@ Public Class WSliderTests
 
     <Fact>
     Public Sub ArrowsStepTrackPagesAndThumbDragsWithinTheLimits()
-        Using s As WSlider.WSlider = NewSlider()
+        Dim s As WSlider.WSlider = NewSlider()
+        Using s.FindForm()
             Dim off As Integer = Offset(s)
             Click(s, 300 - off - 15, 30)
             Assert.Equal(51.0, s.Attribute("Value"))
@@ -94,7 +98,8 @@ Public Class WSliderTests
         Configuration.InitialDelay = 100
         Configuration.RepeatDelay = 20
         Try
-            Using s As WSlider.WSlider = NewSlider()
+            Dim s As WSlider.WSlider = NewSlider()
+            Using s.FindForm()
                 Dim off As Integer = Offset(s)
                 s.Attribute("AutoRepeat") = True
                 Mouse(s, "Down", 300 - off - 15, 30)
@@ -116,13 +121,13 @@ Public Class WSliderTests
                 s.Attribute("DirectMove") = True
                 Dim fh As Integer = s.Font.Height
                 Dim trackX As Integer = off + 30, trackW As Integer = 300 - 2 * (off + 30)
-                Click(s, trackX + trackW \ 2, 30)
-                Assert.InRange(CDbl(s.Attribute("Value")), 48.0, 52.0)
+                Click(s, CInt(trackX + fh + (trackW - 2 * fh) * 0.25), 30)
+                Assert.InRange(CDbl(s.Attribute("Value")), 24.0, 26.0)
                 s.Attribute("Minimum") = 1.0
                 s.Attribute("Maximum") = 10000.0
                 s.Attribute("Logarithmic") = True
-                Click(s, trackX + trackW \ 2, 30)
-                Assert.InRange(CDbl(s.Attribute("Value")), 80.0, 125.0)
+                Click(s, CInt(trackX + fh + (trackW - 2 * fh) * 0.75), 30)
+                Assert.InRange(CDbl(s.Attribute("Value")), 900.0, 1100.0)
             End Using
         Finally
             Configuration.InitialDelay = initial
@@ -134,7 +139,8 @@ Public Class WSliderTests
     Public Sub DragLogsChangedOnEachMoveAndDoneOnRelease()
         AddHandler WidgetManagement.EventLogged, AddressOf Logged
         Try
-            Using s As WSlider.WSlider = NewSlider()
+            Dim s As WSlider.WSlider = NewSlider()
+            Using s.FindForm()
                 Dim off As Integer = Offset(s), fh As Integer = s.Font.Height
                 Dim ratio As Double = (300 - 2 * (off + 30) - 2 * fh) / 100.0
                 Dim thumbX As Integer = CInt(off + 30 + 50 * ratio + fh)
@@ -156,7 +162,8 @@ Public Class WSliderTests
 
     <Fact>
     Public Sub OrientationLimitsValueFormatAndLogarithmicScale()
-        Using s As WSlider.WSlider = NewSlider()
+        Dim s As WSlider.WSlider = NewSlider()
+        Using s.FindForm()
             s.Size = New Size(300, 300)
             Dim off As Integer = Offset(s)
             ' Turning the slider lays the buttons out again: the increment button is now at the top.
@@ -199,7 +206,8 @@ Public Class WSliderTests
 
     <Fact>
     Public Sub ColoursBorderFontAndColumns()
-        Using s As WSlider.WSlider = NewSlider()
+        Dim s As WSlider.WSlider = NewSlider()
+        Using s.FindForm()
             s.Attribute("Value") = 100.0
             s.Attribute("Border") = False
             s.Attribute("Background") = Color.FromArgb(0, 0, 255)
