@@ -28,13 +28,11 @@ Public Class HVScrollBar
 
                 Dim scrollbarNew As ScrollBar
 
-                ' The replacement bar copies only LargeChange, SmallChange and Value, so it starts
-                ' with DirectMove False. Value is carried in Value units.
+                ' The replacement bar takes over only LargeChange, SmallChange and Value, in Value
+                ' units, so it starts with DirectMove False.
                 scrollbarNew = New HorizontalScrollBar
                 scrollbarNew.Maximum = Me.ClientRectangle.Width
                 scrollbarNew.Minimum = 0
-                scrollbarNew.LargeChange = Me.m_scrollbar.LargeChange
-                scrollbarNew.SmallChange = Me.m_scrollbar.SmallChange
 
                 Me.m_scrollbar = Nothing
                 Me.m_scrollbar = scrollbarNew
@@ -58,8 +56,6 @@ Public Class HVScrollBar
                 scrollbarNew = New VerticalScrollBar
                 scrollbarNew.Maximum = Me.ClientRectangle.Height
                 scrollbarNew.Minimum = 0
-                scrollbarNew.LargeChange = Me.m_scrollbar.LargeChange
-                scrollbarNew.SmallChange = Me.m_scrollbar.SmallChange
 
                 Me.m_scrollbar = Nothing
                 Me.m_scrollbar = scrollbarNew
@@ -337,10 +333,15 @@ Public Class HVScrollBar
     End Sub
 
     ''' <summary>
-    ''' After the ratio changes, maps Value onto the inner bar's pixels again, so it keeps its
-    ''' meaning in Value units. It is held inside the inner range.
+    ''' After the ratio changes, maps Value, LargeChange and SmallChange onto the inner bar's pixels
+    ''' again, so they keep their meaning in Value units. Value is held inside the inner range. The
+    ''' steps wait while Minimum lies above Maximum, as pixel steps cannot be negative.
     ''' </summary>
     Private Sub KeepValue(ByVal oldValue As Double)
+        If Me.Ratio() > 0 Then
+            Me.LargeChange = Me.m_largeChange
+            Me.SmallChange = Me.m_smallChange
+        End If
         Dim pixels As Double = (oldValue - Me.m_minimum) * Me.Ratio()
         Me.m_scrollbar.Value = CInt(Math.Max(Me.m_scrollbar.Minimum, Math.Min(Me.m_scrollbar.Maximum, pixels)))
     End Sub
