@@ -45,6 +45,7 @@ Public Enum Errors As Short
    UnsupportedNumberOfParameters = 1109 ' BPlus error 1109 (Unsupported number of parameters)
    StackOverflow = 2000                ' BPlus error 2000 (Stack overflow)
    HelpNotFound = 2002                 ' BPlus error 2002 (No help available)
+   SearchFailure = 32764               ' Search string not found (the library's own code; no BPlus number has this meaning)
    ''' <summary>
    ''' Highest value here, still below the Short limit of 32767.
    ''' </summary>

@@ -131,7 +131,7 @@ Public Class WPrinter
 
 
     'IGenericAttributes
-    Public Property Attribute(ByVal name As String) As Object Implements IGenericAttributes.Attribute
+    Public Property Attribute(ByVal name As String) As Object Implements IWidget.Attribute
         Get
             Return WidgetSharedLibrary.Attribute(Me, name)
         End Get
@@ -140,13 +140,13 @@ Public Class WPrinter
         End Set
     End Property
 
-    Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements IGenericAttributes.AttributeType
+    Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements IWidget.AttributeType
         Get
             Return WidgetSharedLibrary.AttributeType(Me, name)
         End Get
     End Property
 
-    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements IGenericAttributes.HasAttribute
+    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements IWidget.HasAttribute
         Get
             Return WidgetSharedLibrary.HasAttribute(Me, name)
         End Get
@@ -163,7 +163,7 @@ Public Class WPrinter
     Public Function AddToParent(ByVal parent As Object) As WidgetControl.Errors Implements IWidget.AddToParent
         'handled by ContainedForm
         'shouldn't be called
-        Return Errors.NO_VALUE
+        Return Errors.ParentWidgetDoesNotSupportChild
     End Function
 
     Public Shared ReadOnly Property WidgetName() As String
@@ -837,7 +837,7 @@ Public Class WPrinter
     End Property
 
     'IDialogAttributes implementation
-    Public Property Closeable() As Boolean Implements IDialogAttributes.Closeable
+    Public Property Closeable() As Boolean
         Get
             Return WidgetSharedLibrary.Closable(Me)
         End Get
@@ -846,7 +846,7 @@ Public Class WPrinter
         End Set
     End Property
 
-    Public Property Columns() As Integer Implements IDialogAttributes.Columns
+    Public Property Columns() As Integer
         Get
             Return WidgetSharedLibrary.DialogColumns(Me)
         End Get
@@ -868,7 +868,7 @@ Public Class WPrinter
 
             ' Current Line must be between 1 and num valid lines
             If CurLine < 0 Or CurLine = 0 And valLines > 0 Or CurLine > valLines Then
-                WidgetManagement.Report_Error(Errors.PRINTER_ERR_DATA)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
             ElseIf CurLine = m_CurrentLine Then
                 ' Don't do anything
             Else
@@ -924,7 +924,7 @@ Public Class WPrinter
 
 
             If numValid = 0 And Value > 0 Or curLine - 1 + Value > numValid Then
-                WidgetManagement.Report_Error(Errors.PRINTER_ERR_DATA)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
             Else
                 UnHiliteLine(curLine - 1)
 
@@ -972,7 +972,7 @@ Public Class WPrinter
         End Get
         Set(ByVal Value As Integer)
             If Value < 0 Then
-                WidgetManagement.Report_Error(Errors.PRINTER_ERR_DATA)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
             Else
                 Dim numValid As Integer = Me.ValidLines
                 Dim numRows As Integer = Rows
@@ -1134,7 +1134,7 @@ Public Class WPrinter
         End Set
     End Property
 
-    Public Property Rows() As Integer Implements IDialogAttributes.Rows
+    Public Property Rows() As Integer
         Get
             Return WidgetSharedLibrary.DialogRows(Me)
         End Get
@@ -1227,7 +1227,7 @@ Public Class WPrinter
         End Get
         Set(ByVal Value As Integer)
             If Value <= 0 Or Value > Me.ValidLines Then
-                WidgetManagement.Report_Error(Errors.PRINTER_ERR_DATA)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
             Else
                 ' Use win helper to get a char idx that is in the given line
                 ' Line numbers start at 0 and m_topLine is the line number
@@ -1265,7 +1265,7 @@ Public Class WPrinter
         End Get
         Set(ByVal Value As Integer)
             If Value > Me.Lines.Length Then
-                WidgetManagement.Report_Error(Errors.PRINTER_ERR_DATA)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
             ElseIf Value = Me.Lines.Length Then
                 ' Do nothing
             Else

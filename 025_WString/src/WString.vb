@@ -35,7 +35,7 @@ Public Class WString
     ''' Default setup for a new widget: a one-row, 20-column single-line field with no auto-size and
     ''' no word wrap.
     ''' </summary>
-    Public Sub Initialize()
+    Public Sub Initialize() Implements IWidget.Initialize
         Title = "String"
 
         AutoSize = False
@@ -101,7 +101,7 @@ Public Class WString
     ''' Always returns Errors.WidgetOrder without touching the parent.
     ''' </summary>
     Public Function AddToParent(ByVal parent As Object) As WidgetControl.Errors Implements WidgetControl.IWidget.AddToParent
-        Return Errors.WidgetOrder
+        Return Errors.ParentWidgetDoesNotSupportChild
     End Function
     Public Shared ReadOnly Property WidgetName() As String
         Get
@@ -243,7 +243,7 @@ Public Class WString
         End Set
     End Property
     Public Property Height() As Integer _
-        Implements IDialogAttributes.Height
+        Implements IGenericAttributes.Height
         Get
             Return WidgetSharedLibrary.DialogHeight(Me)
         End Get
@@ -273,7 +273,7 @@ Public Class WString
     ''' A level-0 widget reports the client height of its form instead of its own.
     ''' </summary>
     Public ReadOnly Property InsideHeight() As Integer _
-        Implements IDialogAttributes.InsideHeight
+        Implements IGenericAttributes.InsideHeight
         Get
             Dim result As Integer
             result = ClientSize.Height
@@ -288,7 +288,7 @@ Public Class WString
     ''' A level-0 widget reports the client width of its form instead of its own.
     ''' </summary>
     Public ReadOnly Property InsideWidth() As Integer _
-        Implements IDialogAttributes.InsideWidth
+        Implements IGenericAttributes.InsideWidth
         Get
             Dim result As Integer
             result = ClientSize.Width
@@ -349,7 +349,7 @@ Public Class WString
         End Set
     End Property
     Public Property Width() As Integer _
-        Implements IDialogAttributes.Width
+        Implements IGenericAttributes.Width
         Get
             Return WidgetSharedLibrary.DialogWidth(Me)
         End Get
@@ -358,7 +358,7 @@ Public Class WString
         End Set
     End Property
     Public Property X() As Integer _
-        Implements IDialogAttributes.X
+        Implements IGenericAttributes.X
         Get
             Return WidgetSharedLibrary.DialogX(Me)
         End Get
@@ -367,7 +367,7 @@ Public Class WString
         End Set
     End Property
     Public Property Y() As Integer _
-        Implements IDialogAttributes.Y
+        Implements IGenericAttributes.Y
         Get
             Return WidgetSharedLibrary.DialogY(Me)
         End Get
@@ -430,7 +430,8 @@ Public Class WString
     ''' The getter returns the first system menu entry, or an empty string when the menu is empty.
     ''' The setter replaces the whole menu with a single entry.
     ''' </summary>
-    Public Property S_SYS_MENU() As String
+    Public Property S_SYS_MENU() As String _
+        Implements IDialogAttributes.S_SYS_MENU
         Get
             If SystemMenu.Length = 0 Then Return String.Empty
             Return SystemMenu(0)
@@ -441,7 +442,8 @@ Public Class WString
             SystemMenu = sysMenu.ToArray
         End Set
     End Property
-    Public Property A_SYS_MENU() As String()
+    Public Property A_SYS_MENU() As String() _
+        Implements IDialogAttributes.A_SYS_MENU
         Get
             Return SystemMenu
         End Get
@@ -481,7 +483,7 @@ Public Class WString
 
     ''' <summary>
     ''' Upper bounds used by MaximumLength and Value. Values above them are reported as
-    ''' InputInvalid.
+    ''' ValueOutOfRange.
     ''' </summary>
     Const c_MaxTextLength As Integer = 65535
     Const c_MaxNumLines As Integer = 32767
@@ -525,7 +527,7 @@ Public Class WString
     End Property
     ''' <summary>
     ''' Only the exact upper-case strings UPSHIFT, DOWNSHIFT and NONE are accepted. Any other value
-    ''' reports InputInvalid and keeps the current mode.
+    ''' reports InvalidValue and keeps the current mode.
     ''' </summary>
     Public Property ConvertCase() As String
         Get
@@ -547,7 +549,7 @@ Public Class WString
                 Case "NONE"
                     m_ConvertCase = CaseProcessing.ConvertCase_None
                 Case Else
-                    WidgetManagement.Report_Error(Errors.InputInvalid)
+                    WidgetManagement.Report_Error(Errors.InvalidValue)
             End Select
         End Set
     End Property
@@ -561,7 +563,7 @@ Public Class WString
     End Property
     ''' <summary>
     ''' Valid positions run from 0 to Text.Length inclusive. For "abc", 0 to 3 are accepted.
-    ''' Anything else reports InputInvalid and leaves the caret where it was.
+    ''' Anything else reports ValueOutOfRange and leaves the caret where it was.
     ''' </summary>
     Public Property CursorPosition() As Integer
         Get
@@ -569,7 +571,7 @@ Public Class WString
         End Get
         Set(ByVal Value As Integer)
             If Value < 0 Or Value > Text.Length Then
-                WidgetManagement.Report_Error(Errors.InputInvalid)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Return
             End If
             SelectionStart = Value
@@ -616,7 +618,7 @@ Public Class WString
     End Property
     Public WriteOnly Property HorizontalScroll() As Integer
         Set(ByVal Value As Integer)
-            TextBoxAPIHelper.ScrollHorizontally(Me, CustomDrawing.FontWidth(Me, Font))
+            PrinterTextBoxAPIHelper.ScrollHorizontally(Me, CustomDrawing.FontWidth(Me, Font))
         End Set
     End Property
     ''' <summary>
@@ -671,9 +673,9 @@ Public Class WString
         End Get
         Set(ByVal Value As Integer)
             If Value < 0 Or Value >= Lines() Then
-                WidgetManagement.Report_Error(Errors.InputInvalid)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
             End If
-            Me.SelectionStart = TextBoxAPIHelper.GetLineIndex(Me, Value)
+            Me.SelectionStart = PrinterTextBoxAPIHelper.GetLineIndex(Me, Value)
         End Set
     End Property
     Public ReadOnly Property Lines() As Integer
@@ -690,7 +692,7 @@ Public Class WString
         End Get
         Set(ByVal Value As Integer)
             If Value > c_MaxTextLength Then
-                WidgetManagement.Report_Error(Errors.InputInvalid)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Return
             End If
             MyBase.MaxLength = Value
@@ -721,7 +723,7 @@ Public Class WString
         End Get
         Set(ByVal Value As String)
             If Value.Length > 1 Then
-                WidgetManagement.Report_Error(Errors.InputInvalid)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
                 Return
             End If
             PasswordChar = Value(0)
@@ -745,7 +747,7 @@ Public Class WString
     End Property
     ''' <summary>
     ''' SelectionLength is cleared first so the file contents are inserted at the caret instead of
-    ''' replacing the current selection. Any exception is reported as Errors.FileReadFailure.
+    ''' replacing the current selection. Any exception is reported as Errors.FileOrPathNotFound.
     ''' </summary>
     Public WriteOnly Property ReadFile() As String
         Set(ByVal Value As String)
@@ -755,7 +757,7 @@ Public Class WString
                 SelectionLength = 0
                 SelectedText = io.ReadToEnd()
             Catch exc As System.Exception
-                WidgetManagement.Report_Error(Errors.FileReadFailure)
+                WidgetManagement.Report_Error(Errors.FileOrPathNotFound)
             Finally
                 If io IsNot Nothing Then
                     io.Close()
@@ -816,7 +818,7 @@ Public Class WString
         End Get
         Set(ByVal Value As Integer)
             If Value < 0 Then
-                WidgetManagement.Report_Error(Errors.InputInvalid)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Return
             End If
             MyBase.SelectionLength = Value
@@ -845,7 +847,7 @@ Public Class WString
             Else
                 If MyBase.Multiline Then
                     If Value.a.Length > c_MaxNumLines Then
-                        WidgetManagement.Report_Error(Errors.InputInvalid)
+                        WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                         Return
                     Else
                         MyBase.Lines = Value.a
@@ -855,7 +857,7 @@ Public Class WString
                 End If
             End If
             If Text.Length > c_MaxTextLength Then
-                WidgetManagement.Report_Error(Errors.InputInvalid)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
             End If
         End Set
     End Property
@@ -886,12 +888,12 @@ Public Class WString
     ''' </summary>
     Public WriteOnly Property VerticalScroll() As Integer
         Set(ByVal Value As Integer)
-            TextBoxAPIHelper.ScrollVertically(Me, Value * CustomDrawing.FontHeight(Me, Font))
+            PrinterTextBoxAPIHelper.ScrollVertically(Me, Value * CustomDrawing.FontHeight(Me, Font))
         End Set
     End Property
     ''' <summary>
     ''' Writes the whole Text to the file, not just the selection. Any exception is reported as
-    ''' Errors.FileReadFailure, and the writer is closed in every case.
+    ''' Errors.IOOperationNotAllowed, and the writer is closed in every case.
     ''' </summary>
     Public WriteOnly Property Writefile() As String
         Set(ByVal Value As String)
@@ -900,7 +902,7 @@ Public Class WString
                 io = New System.IO.StreamWriter(Value)
                 io.Write(Text)
             Catch exc As System.Exception
-                WidgetManagement.Report_Error(Errors.FileReadFailure)
+                WidgetManagement.Report_Error(Errors.IOOperationNotAllowed)
             Finally
                 If io IsNot Nothing Then
                     io.Close()
