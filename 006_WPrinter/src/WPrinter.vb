@@ -764,6 +764,13 @@ Public Class WPrinter
 
         MyBase.AppendText(newText)
 
+        If m_CurrentLine = 0 Then
+            ' The first line into an empty printer becomes the current line.
+            m_CurrentLine = 1
+            selLine = 0
+            unHide = True
+        End If
+
         ' The caret position after the append is saved because HiliteLine moves SelectionStart to
         ' the highlighted line; it is restored below.
         sS = Me.SelectionStart
@@ -1157,8 +1164,9 @@ Public Class WPrinter
         Set(ByVal Value As WidgetControl.StringOrStringArray)
             Dim lineNum As Integer = Me.CurrentLine - 1
 
-            ' Unhilite current line
+            ' Unhilite current line; the old number does not apply to the new text
             UnHiliteLine(lineNum)
+            m_CurrentLine = 0
 
             If Value.t Is GetType(String()) Then
                 If Value.a.Length = 0 Then
@@ -1185,7 +1193,7 @@ Public Class WPrinter
             CurrentLine = lineNum
 
             ' Hilite new line
-            HiliteLine(0)
+            HiliteLine(lineNum - 1)
         End Set
     End Property
 
@@ -1270,6 +1278,9 @@ Public Class WPrinter
                 ' Do nothing
             Else
                 UnHiliteLine(Me.CurrentLine - 1)
+                If m_CurrentLine > Value Then
+                    m_CurrentLine = Value
+                End If
 
                 ' Shrinking goes through Array.Resize on the Lines property. Because Lines is
                 ' passed to a ByRef parameter, Visual Basic writes the shortened array back

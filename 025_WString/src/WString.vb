@@ -618,7 +618,7 @@ Public Class WString
     End Property
     Public WriteOnly Property HorizontalScroll() As Integer
         Set(ByVal Value As Integer)
-            PrinterTextBoxAPIHelper.ScrollHorizontally(Me, CustomDrawing.FontWidth(Me, Font))
+            PrinterTextBoxAPIHelper.ScrollHorizontally(Me, Value * CustomDrawing.FontWidth(Me, Font))
         End Set
     End Property
     ''' <summary>
@@ -674,6 +674,7 @@ Public Class WString
         Set(ByVal Value As Integer)
             If Value < 0 Or Value >= Lines() Then
                 WidgetManagement.Report_Error(Errors.ValueOutOfRange)
+                Return
             End If
             Me.SelectionStart = PrinterTextBoxAPIHelper.GetLineIndex(Me, Value)
         End Set
@@ -726,7 +727,7 @@ Public Class WString
                 WidgetManagement.Report_Error(Errors.InvalidValue)
                 Return
             End If
-            PasswordChar = Value(0)
+            PasswordChar = If(Value.Length = 0, Chr(0), Value(0))
         End Set
     End Property
     ''' <summary>
