@@ -669,7 +669,7 @@ Public Class WString
     ''' </summary>
     Public Property LineNumber() As Integer
         Get
-            Return GetLineFromCharIndex(Me.SelectionStart)
+            Return PrinterTextBoxAPIHelper.GetLineFromCharIndex(Me, Me.SelectionStart)
         End Get
         Set(ByVal Value As Integer)
             If Value < 0 Or Value >= Lines() Then
@@ -713,6 +713,9 @@ Public Class WString
         End Get
         Set(ByVal Value As Boolean)
             MyBase.Multiline = Value
+            ' Mono's TextBox drops a WordWrap set while single-line, so AutoScroll's choice is
+            ' applied again.
+            WordWrap = Not m_AutoScroll
         End Set
     End Property
     ''' <summary>
