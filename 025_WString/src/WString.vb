@@ -98,7 +98,7 @@ Public Class WString
         End Get
     End Property
     ''' <summary>
-    ''' Always returns Errors.WidgetOrder without touching the parent.
+    ''' Always returns Errors.ParentWidgetDoesNotSupportChild (embed me) without touching the parent.
     ''' </summary>
     Public Function AddToParent(ByVal parent As Object) As WidgetControl.Errors Implements WidgetControl.IWidget.AddToParent
         Return Errors.ParentWidgetDoesNotSupportChild
