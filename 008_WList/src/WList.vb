@@ -21,7 +21,7 @@ Public Class WList
         DoubleBuffered = True
     End Sub
 
-    Public Sub Initialize()
+    Public Sub Initialize() Implements IWidget.Initialize
         ' Turning off IntegralHeight keeps the height from snapping to whole item rows, so Rows
         ' and Height give an exact size.
         IntegralHeight = False
@@ -63,9 +63,9 @@ Public Class WList
         End Get
     End Property
 
-    Public Function AddToParent(ByVal parent As Object) As Errors
-        ' This always returns EBPW_SET_INVALID and never attaches the list to parent.
-        Return Errors.EBPW_SET_INVALID
+    Public Function AddToParent(ByVal parent As Object) As Errors Implements IWidget.AddToParent
+        ' This always returns ParentWidgetDoesNotSupportChild and never attaches the list to parent.
+        Return Errors.ParentWidgetDoesNotSupportChild
     End Function
 
     Public Shared ReadOnly Property WidgetName() As String
@@ -94,7 +94,7 @@ Public Class WList
 #End Region
 
 #Region " IGenericAttributes "
-    Public Property Attribute(ByVal name As String) As Object Implements IGenericAttributes.Attribute
+    Public Property Attribute(ByVal name As String) As Object Implements IWidget.Attribute
         Get
             Return WidgetSharedLibrary.Attribute(Me, name)
         End Get
@@ -103,18 +103,18 @@ Public Class WList
         End Set
     End Property
 
-    Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements IGenericAttributes.AttributeType
+    Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements IWidget.AttributeType
         Get
             Return WidgetSharedLibrary.AttributeType(Me, name)
         End Get
     End Property
 
-    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements IGenericAttributes.HasAttribute
+    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements IWidget.HasAttribute
         Get
             Return WidgetSharedLibrary.HasAttribute(Me, name)
         End Get
     End Property
-    Public ReadOnly Property PropertyNames() As String() Implements WidgetControl.IGenericAttributes.PropertyNames
+    Public ReadOnly Property PropertyNames() As String() Implements WidgetControl.IWidget.PropertyNames
         Get
             ' This returns the array that FilterProperties itself reads. Changing its contents
             ' changes which properties are exposed.
@@ -198,7 +198,7 @@ Public Class WList
 #End Region
 #End Region
 
-    Public Property Background() As Color Implements IDialogAttributes.Background
+    Public Property Background() As Color Implements IGenericAttributes.Background
         Get
             Return MyBase.BackColor
         End Get
@@ -207,7 +207,7 @@ Public Class WList
         End Set
     End Property
 
-    Public Property Border() As Boolean Implements IDialogAttributes.Border
+    Public Property Border() As Boolean Implements IGenericAttributes.Border
         Get
             ' Only Fixed3D counts as a border. A FixedSingle border reads as False.
             Return BorderStyle = Windows.Forms.BorderStyle.Fixed3D
@@ -221,7 +221,7 @@ Public Class WList
         End Set
     End Property
 
-    Public Shadows Property Focus() As Boolean Implements IDialogAttributes.Focus
+    Public Shadows Property Focus() As Boolean Implements IGenericAttributes.Focus
         Get
             Return MyBase.Focused
         End Get
@@ -237,7 +237,7 @@ Public Class WList
         End Set
     End Property
 
-    Public Property Height() As Integer Implements IDialogAttributes.Height
+    Public Property Height() As Integer Implements IGenericAttributes.Height
         Get
             Return WidgetSharedLibrary.DialogHeight(Me)
         End Get
@@ -246,7 +246,7 @@ Public Class WList
         End Set
     End Property
 
-    Public Property HelpFile() As String Implements IDialogAttributes.HelpFile
+    Public Property HelpFile() As String Implements IGenericAttributes.HelpFile
         Get
             Return m_helpFile
         End Get
@@ -255,7 +255,7 @@ Public Class WList
         End Set
     End Property
 
-    Public Property HelpTopic() As String Implements IDialogAttributes.HelpTopic
+    Public Property HelpTopic() As String Implements IGenericAttributes.HelpTopic
         Get
             Return m_helpTopic
         End Get
@@ -264,7 +264,7 @@ Public Class WList
         End Set
     End Property
 
-    Public ReadOnly Property InsideHeight() As Integer Implements IDialogAttributes.InsideHeight
+    Public ReadOnly Property InsideHeight() As Integer Implements IGenericAttributes.InsideHeight
         Get
             Dim h As Integer = Me.ClientSize.Height
             ' For a level-0 widget, the inside size is the client area of the parent form, not the
@@ -276,7 +276,7 @@ Public Class WList
         End Get
     End Property
 
-    Public ReadOnly Property InsideWidth() As Integer Implements IDialogAttributes.InsideWidth
+    Public ReadOnly Property InsideWidth() As Integer Implements IGenericAttributes.InsideWidth
         Get
             Dim h As Integer = Me.ClientSize.Width
             If WidgetSharedLibrary.IsLevel0Widget(Me) Then
@@ -293,7 +293,7 @@ Public Class WList
         End Get
     End Property
 
-    Public Property RestoreScreen() As Boolean Implements IDialogAttributes.RestoreScreen
+    Public Property RestoreScreen() As Boolean Implements IGenericAttributes.RestoreScreen
         Get
             ' RestoreScreen always reads False, and any value written to it is discarded.
             Return False
@@ -302,7 +302,7 @@ Public Class WList
         End Set
     End Property
 
-    Public Property StackingOrder() As Integer Implements IDialogAttributes.StackingOrder
+    Public Property StackingOrder() As Integer Implements IGenericAttributes.StackingOrder
         Get
             ' The stacking order is the list's index among its parent's controls. Without a parent
             ' the getter falls through and returns 0, and the setter does nothing.
@@ -318,7 +318,7 @@ Public Class WList
     End Property
 
     Private m_userData As String
-    Public Property UserData() As String Implements IDialogAttributes.UserData
+    Public Property UserData() As String Implements IGenericAttributes.UserData
         Get
             Return m_userData
         End Get
@@ -327,13 +327,13 @@ Public Class WList
         End Set
     End Property
 
-    Public ReadOnly Property Version() As String Implements IDialogAttributes.Version
+    Public ReadOnly Property Version() As String Implements IGenericAttributes.Version
         Get
             Return m_Version
         End Get
     End Property
 
-    Public Property Visible() As Boolean Implements IDialogAttributes.Visible
+    Public Property Visible() As Boolean Implements IGenericAttributes.Visible
         Get
             Return MyBase.Visible
         End Get
@@ -342,7 +342,7 @@ Public Class WList
         End Set
     End Property
 
-    Public Property Width() As Integer Implements IDialogAttributes.Width
+    Public Property Width() As Integer Implements IGenericAttributes.Width
         Get
             Return WidgetSharedLibrary.DialogWidth(Me)
         End Get
@@ -351,7 +351,7 @@ Public Class WList
         End Set
     End Property
 
-    Public Property X() As Integer Implements IDialogAttributes.X
+    Public Property X() As Integer Implements IGenericAttributes.X
         Get
             Return WidgetSharedLibrary.DialogX(Me)
         End Get
@@ -360,7 +360,7 @@ Public Class WList
         End Set
     End Property
 
-    Public Property Y() As Integer Implements IDialogAttributes.Y
+    Public Property Y() As Integer Implements IGenericAttributes.Y
         Get
             Return WidgetSharedLibrary.DialogY(Me)
         End Get
@@ -465,7 +465,7 @@ Public Class WList
     End Property
 #End Region
 
-    Public Property Columns() As Integer Implements IDialogAttributes.Columns
+    Public Property Columns() As Integer
         Get
             Return WidgetSharedLibrary.DialogColumns(Me)
         End Get
@@ -474,7 +474,7 @@ Public Class WList
         End Set
     End Property
 
-    Public Property Closeable() As Boolean Implements IDialogAttributes.Closeable
+    Public Property Closeable() As Boolean
         Get
             Return WidgetSharedLibrary.Closable(Me)
         End Get
@@ -483,7 +483,7 @@ Public Class WList
         End Set
     End Property
 
-    Public Property FONTS() As String Implements IDialogAttributes.FONTS
+    Public Property FONTS() As String
         Get
             ' This reflects only the font last set through FONTS. A font assigned directly to Font
             ' is not seen here.
@@ -499,13 +499,13 @@ Public Class WList
         End Set
     End Property
 
-    Public ReadOnly Property ItemCount() As Integer Implements IDialogAttributes.ItemCount
+    Public ReadOnly Property ItemCount() As Integer
         Get
             Return MyBase.Items.Count
         End Get
     End Property
 
-    Public Property Items() As String() Implements IDialogAttributes.Items
+    Public Property Items() As String()
         Get
             Dim lst As New List(Of String)
             ' Every item must be a String. Items are added only through the Items setter, which
@@ -523,7 +523,7 @@ Public Class WList
         End Set
     End Property
 
-    Public Property MultiSelect() As Boolean Implements IDialogAttributes.MultiSelect
+    Public Property MultiSelect() As Boolean
         Get
             ' Only MultiExtended counts as multi-select. MultiSimple or None read as False, and
             ' setting False always selects One.
@@ -538,7 +538,7 @@ Public Class WList
         End Set
     End Property
 
-    Public Property Pen() As Color Implements IDialogAttributes.Pen
+    Public Property Pen() As Color
         Get
             Return MyBase.ForeColor
         End Get
@@ -547,7 +547,7 @@ Public Class WList
         End Set
     End Property
 
-    Public Property Rows() As Integer Implements IDialogAttributes.Rows
+    Public Property Rows() As Integer
         Get
             Return WidgetSharedLibrary.DialogRows(Me)
         End Get
@@ -556,7 +556,7 @@ Public Class WList
         End Set
     End Property
 
-    Public Property Selection() As IntegerOrIntegerArray Implements IDialogAttributes.Selection
+    Public Property Selection() As IntegerOrIntegerArray
         Get
             ' Return an IntegerOrIntegerArray
             Dim sel As New IntegerOrIntegerArray()
@@ -575,10 +575,12 @@ Public Class WList
                     End If
                 Next
                 sel.a = l.ToArray()
+                sel.t = GetType(Integer())
             Else
                 ' In single-select mode the result is the plain index, which is -1 when nothing is
                 ' selected.
                 sel.n = MyBase.SelectedIndex
+                sel.t = GetType(Integer)
             End If
             Return sel
         End Get
@@ -589,14 +591,14 @@ Public Class WList
             ' unchanged.
             If value.t Is GetType(Integer) Then
                 If Me.MultiSelect Then
-                    WidgetManagement.Report_Error(Errors.EBPW_BAD_DATATYPE)
+                    WidgetManagement.Report_Error(Errors.WrongParamterType)
                     Return
                 Else
                     MyBase.SelectedIndex = value.n
                 End If
             Else
                 If Not Me.MultiSelect Then
-                    WidgetManagement.Report_Error(Errors.EBPW_BAD_DATATYPE)
+                    WidgetManagement.Report_Error(Errors.WrongParamterType)
                     Return
                 Else
                     ' The old selection is cleared first, so any item whose flag is 0, or that
@@ -612,7 +614,7 @@ Public Class WList
             End If
         End Set
     End Property
-    Public Property SelectedItem() As Integer Implements IDialogAttributes.SelectedItem
+    Public Property SelectedItem() As Integer
         Get
             Dim sel As IntegerOrIntegerArray = Me.Selection()
             If Not Me.MultiSelect Then
@@ -620,7 +622,7 @@ Public Class WList
             Else
                 ' Reading a single index is rejected in multi-select mode. The error is reported
                 ' and 0 is returned, which callers cannot tell apart from item 0.
-                WidgetManagement.Report_Error(Errors.EBPW_BAD_DATATYPE)
+                WidgetManagement.Report_Error(Errors.WrongParamterType)
                 Return 0
             End If
         End Get
@@ -634,7 +636,7 @@ Public Class WList
         End Set
     End Property
 
-    Public Property SelectedItems() As Integer() Implements IDialogAttributes.SelectedItems
+    Public Property SelectedItems() As Integer()
         Get
             ' This returns the same per-item 0/1 flags as Selection, not the selected indices. In
             ' single-select mode the error is reported and an empty array is returned.
@@ -646,7 +648,7 @@ Public Class WList
                     selected.Add(x)
                 Next
             Else
-                WidgetManagement.Report_Error(Errors.EBPW_BAD_DATATYPE)
+                WidgetManagement.Report_Error(Errors.WrongParamterType)
             End If
             Return selected.ToArray()
         End Get
@@ -659,7 +661,7 @@ Public Class WList
         End Set
     End Property
 
-    Public Property Sensitive() As Boolean Implements IDialogAttributes.Sensitive
+    Public Property Sensitive() As Boolean
         Get
             Return MyBase.Enabled
         End Get
@@ -670,7 +672,7 @@ Public Class WList
 
     ' Contrary to the documentation, the TopItem property has a read access
     ' specifier and must return an integer.
-    Public Property TopItem() As Integer Implements IDialogAttributes.TopItem
+    Public Property TopItem() As Integer
         Get
             Return MyBase.TopIndex
         End Get
@@ -678,7 +680,7 @@ Public Class WList
             ' TopItem accepts only 0 to ItemCount - 1, so every value is rejected while the list
             ' is empty. A rejected value is reported, and the scroll position stays as it was.
             If value < 0 Or value >= ItemCount Then
-                WidgetManagement.Report_Error(Errors.ELIMIT_EXCEEDED)
+                WidgetManagement.Report_Error(Errors.ValueOutOfRange)
             Else
                 MyBase.TopIndex = value
             End If

@@ -42,7 +42,7 @@ Public Class WCombo
     Private m_userData As String
 #End Region
     Private Const m_Version As String = "10.0"
-    Private m_editable As Boolean = False
+    Private m_editable As Boolean = True
     Private m_hFont As IntPtr
     ''' <summary>
     ''' Both colours are copied from the control once at construction; later changes to Background
@@ -135,7 +135,7 @@ Public Class WCombo
     ''' OwnerDrawFixed is what makes DrawItem run, so without this call ListBackground and ListPen
     ''' have no effect. Rows is computed from the ItemHeight at this point.
     ''' </summary>
-    Public Sub Initialize()
+    Public Sub Initialize() Implements WidgetControl.IWidget.Initialize
         Me.DrawMode = DrawMode.OwnerDrawFixed
         Me.DoubleBuffered = True
         Me.FlatStyle = FlatStyle.Standard
@@ -193,14 +193,14 @@ Public Class WCombo
     End Property
 
     '.: HasAttribute Shared Member ------------------------------------------------------=
-    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements WidgetControl.IGenericAttributes.HasAttribute
+    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements WidgetControl.IWidget.HasAttribute
         Get
             Return WidgetControl.WidgetSharedLibrary.HasAttribute(Me, name)
         End Get
     End Property
 
     '.: PropertyNames Member ------------------------------------------------------------=
-    Public ReadOnly Property PropertyNames As String() Implements WidgetControl.IGenericAttributes.PropertyNames
+    Public ReadOnly Property PropertyNames As String() Implements WidgetControl.IWidget.PropertyNames
         Get
             ' Returns the array field itself, not a copy, so a caller that changes an element
             ' changes what FilterProperties lets through.
@@ -223,7 +223,7 @@ Public Class WCombo
     '.: AddToParent Shared Method -------------------------------------------------------=
     Public Function AddToParent(ByVal parent As Object) As WidgetControl.Errors Implements WidgetControl.IWidget.AddToParent
         ' This function currently not used except for standardization
-        Return Errors.NAME_CONFLICT
+        Return Errors.ParentWidgetDoesNotSupportChild
     End Function
 
     '.: WidgetName Shared Property ------------------------------------------------------=
@@ -761,11 +761,11 @@ Public Class WCombo
         End Get
         Set(ByVal value As Integer)
             ' -1 is accepted and clears the selection; an index below -1 or past the last item is
-            ' reported as VALUE_OUT_OF_RANGE and the current selection stays.
+            ' reported as ValueOutOfRange and the current selection stays.
             If ((value >= -1) AndAlso (value < MyBase.Items.Count)) Then
                 MyBase.SelectedIndex = value
             Else
-                WidgetControl.WidgetManagement.Report_Error(Errors.VALUE_OUT_OF_RANGE)
+                WidgetControl.WidgetManagement.Report_Error(Errors.ValueOutOfRange)
             End If
         End Set
     End Property
@@ -849,7 +849,7 @@ Public Class WCombo
             Dim FGBrush As SolidBrush
             ' Selected items keep the colours supplied in e; all others use ListBackground and
             ' ListPen.
-            If e.State = DrawItemState.Selected Then
+            If (e.State And DrawItemState.Selected) = DrawItemState.Selected Then
                 BGBrush = New SolidBrush(e.BackColor)
                 FGBrush = New SolidBrush(e.ForeColor)
             Else
