@@ -1,21 +1,9 @@
+Imports System.Reflection
+
 ''' <summary>
-''' 024_WCombo: the COMBO widget, driven by attribute name as the host drives it.
+''' 024_WCombo: the COMBO widget, created and driven through the system widget as the host does.
 ''' </summary>
 Public Class WComboTests
-
-    ''' <summary>Reaches the protected event raisers that a user's keys and the list paint go through.</summary>
-    Private Class TestCombo
-        Inherits WCombo.WCombo
-        Public Sub Key(ByVal c As Char)
-            OnKeyPress(New KeyPressEventArgs(c))
-        End Sub
-        Public Sub KeyUpOn(ByVal k As Keys)
-            OnKeyUp(New KeyEventArgs(k))
-        End Sub
-        Public Sub Paint(ByVal e As DrawItemEventArgs)
-            OnDrawItem(e)
-        End Sub
-    End Class
 
     Private Shared Function Events() As List(Of String)
         Dim l As New List(Of String)
@@ -25,139 +13,149 @@ Public Class WComboTests
         Return l
     End Function
 
-    ''' <summary>A shown combo named main/combo holding One..Four, events queued.</summary>
-    Private Shared Function MakeCombo(ByVal f As Form) As TestCombo
-        Dim w As New TestCombo() With {.Name = "main/combo"}
-        w.Initialize()
-        f.Controls.Add(w)
-        f.Show()
-        w.Attribute("Items") = New String() {"One", "Two", "Three", "Four"}
+    ''' <summary>Calls a protected event raiser (OnKeyPress, OnDrawItem, ...) as a user's input would.</summary>
+    Private Shared Sub Raise(ByVal c As Control, ByVal raiser As String, ByVal e As EventArgs)
+        c.GetType().GetMethod(raiser, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public, Nothing, New Type() {e.GetType()}, Nothing).Invoke(c, New Object() {e})
+    End Sub
+
+    ''' <summary>
+    ''' A COMBO holding One..Four in a PANEL, made through the system widget, which then addresses
+    ''' it; events are queued and the last error is cleared.
+    ''' </summary>
+    Private Shared Function MakeCombo(ByRef s As WSystemWidget.WSystemWidget) As ComboBox
+        s = StartTests.NewSystem()
+        Dim top As String = StartTests.Unique("w")
+        StartTests.Create(s, top, "PANEL")
+        Dim cb As ComboBox = CType(StartTests.Create(s, top & "/combo", "COMBO"), ComboBox)
+        s("Items") = New String() {"One", "Two", "Three", "Four"}
         WidgetManagement.SysQueueEvents = True
         Dim dummy As Long = WidgetManagement.SysFlushQueuedEvents
         WidgetManagement.ClearLastError()
-        Return w
+        Return cb
     End Function
+
+    Private Shared Sub Close(ByVal c As Control)
+        WidgetManagement.SysQueueEvents = False
+        c.FindForm().Close()
+    End Sub
 
     <Fact>
     Public Sub ItemsCountAndTextFollowThePick()
-        Using f As New Form()
-            Dim w As TestCombo = MakeCombo(f)
-            Assert.Equal(New String() {"One", "Two", "Three", "Four"}, w.Attribute("Items"))
-            Assert.Equal(4, w.Attribute("ItemCount"))
-            w.Attribute("Selection") = 2
-            Assert.Equal("Three", w.Attribute("Text"))
-            w.Attribute("Text") = "typed"
-            Assert.Equal("typed", w.Attribute("Text"))
-        End Using
+        Dim s As WSystemWidget.WSystemWidget = Nothing
+        Dim cb As ComboBox = MakeCombo(s)
+        Assert.Equal(New String() {"One", "Two", "Three", "Four"}, s("Items"))
+        Assert.Equal(4, s("ItemCount"))
+        s("Selection") = 2
+        Assert.Equal("Three", s("Text"))
+        s("Text") = "typed"
+        Assert.Equal("typed", s("Text"))
+        Close(cb)
     End Sub
 
     <Fact>
     Public Sub SelectionMinusOneClearsAndOutOfRangeIsAnError()
-        Using f As New Form()
-            Dim w As TestCombo = MakeCombo(f)
-            w.Attribute("Selection") = 1
-            Assert.Equal(1, w.Attribute("Selection"))
-            w.Attribute("Selection") = 4
-            Assert.Equal(Errors.ValueOutOfRange, WidgetManagement.GetLastError())
-            Assert.Equal(1, w.Attribute("Selection"))
-            WidgetManagement.ClearLastError()
-            w.Attribute("Selection") = -1
-            Assert.Equal(-1, w.Attribute("Selection"))
-            Assert.Equal(Errors.Success, WidgetManagement.GetLastError())
-        End Using
+        Dim s As WSystemWidget.WSystemWidget = Nothing
+        Dim cb As ComboBox = MakeCombo(s)
+        s("Selection") = 1
+        Assert.Equal(1, s("Selection"))
+        s("Selection") = 4
+        Assert.Equal(Errors.ValueOutOfRange, WidgetManagement.GetLastError())
+        Assert.Equal(1, s("Selection"))
+        WidgetManagement.ClearLastError()
+        s("Selection") = -1
+        Assert.Equal(-1, s("Selection"))
+        Assert.Equal(Errors.Success, WidgetManagement.GetLastError())
+        Close(cb)
     End Sub
 
     <Fact>
     Public Sub ShowListOpensTheList()
-        Using f As New Form()
-            Dim w As TestCombo = MakeCombo(f)
-            w.Attribute("ShowList") = True
-            Application.DoEvents()
-            Assert.True(w.DroppedDown)
-            w.Attribute("ShowList") = False
-            Application.DoEvents()
-            Assert.False(w.DroppedDown)
-        End Using
+        Dim s As WSystemWidget.WSystemWidget = Nothing
+        Dim cb As ComboBox = MakeCombo(s)
+        s("ShowList") = True
+        Application.DoEvents()
+        Assert.True(cb.DroppedDown)
+        s("ShowList") = False
+        Application.DoEvents()
+        Assert.False(cb.DroppedDown)
+        Close(cb)
     End Sub
 
     <Fact>
     Public Sub RowsSizeTheListAndColumnsTheWidth()
-        Using f As New Form()
-            Dim w As TestCombo = MakeCombo(f)
-            w.Attribute("Rows") = 3
-            Assert.Equal(3 * w.ItemHeight, w.DropDownHeight)
-            Assert.Equal(3, w.Attribute("Rows"))
-            Dim wd As Integer = w.Width
-            w.Attribute("Columns") = 30
-            Assert.Equal(30, w.Attribute("Columns"))
-            Assert.True(w.Width > wd)
-        End Using
+        Dim s As WSystemWidget.WSystemWidget = Nothing
+        Dim cb As ComboBox = MakeCombo(s)
+        s("Rows") = 3
+        Assert.Equal(3 * cb.ItemHeight, cb.DropDownHeight)
+        Assert.Equal(3, s("Rows"))
+        Dim wd As Integer = cb.Width
+        s("Columns") = 30
+        Assert.Equal(30, s("Columns"))
+        Assert.True(cb.Width > wd)
+        Close(cb)
     End Sub
 
     <Fact>
     Public Sub EditableAndDropDownButtonChooseTheThreeStyles()
-        Using f As New Form()
-            Dim w As TestCombo = MakeCombo(f)
-            Assert.Equal(ComboBoxStyle.DropDown, w.DropDownStyle)
-            Assert.True(CBool(w.Attribute("Editable")))
-            Assert.True(CBool(w.Attribute("DropDownButton")))
-            w.Attribute("Editable") = False
-            Assert.Equal(ComboBoxStyle.DropDownList, w.DropDownStyle)
-            w.Attribute("DropDownButton") = False
-            Assert.Equal(ComboBoxStyle.Simple, w.DropDownStyle)
-            w.Attribute("DropDownButton") = True
-            Assert.Equal(ComboBoxStyle.DropDownList, w.DropDownStyle)
-        End Using
+        Dim s As WSystemWidget.WSystemWidget = Nothing
+        Dim cb As ComboBox = MakeCombo(s)
+        Assert.Equal(ComboBoxStyle.DropDown, cb.DropDownStyle)
+        Assert.Equal(True, s("Editable"))
+        Assert.Equal(True, s("DropDownButton"))
+        s("Editable") = False
+        Assert.Equal(ComboBoxStyle.DropDownList, cb.DropDownStyle)
+        s("DropDownButton") = False
+        Assert.Equal(ComboBoxStyle.Simple, cb.DropDownStyle)
+        s("DropDownButton") = True
+        Assert.Equal(ComboBoxStyle.DropDownList, cb.DropDownStyle)
+        Close(cb)
     End Sub
 
     <Fact>
     Public Sub ListColoursPaintItemsAndSelectedItemsKeepSelectionColours()
-        Using f As New Form(), bmp As New Bitmap(100, 40), g As Graphics = Graphics.FromImage(bmp)
-            Dim w As TestCombo = MakeCombo(f)
-            w.Attribute("ListBackground") = Color.Yellow
-            w.Attribute("ListPen") = Color.Blue
-            Dim plain As New DrawItemEventArgs(g, w.Font, New Rectangle(0, 0, 100, 20), 0, DrawItemState.None, Color.Black, Color.White)
-            Dim picked As New DrawItemEventArgs(g, w.Font, New Rectangle(0, 20, 100, 20), 1, DrawItemState.Selected Or DrawItemState.Focus, Color.White, Color.Navy)
-            w.Paint(plain)
-            w.Paint(picked)
+        Dim s As WSystemWidget.WSystemWidget = Nothing
+        Dim cb As ComboBox = MakeCombo(s)
+        s("ListBackground") = Color.Yellow
+        s("ListPen") = Color.Blue
+        Using bmp As New Bitmap(100, 40), g As Graphics = Graphics.FromImage(bmp)
+            Raise(cb, "OnDrawItem", New DrawItemEventArgs(g, cb.Font, New Rectangle(0, 0, 100, 20), 0, DrawItemState.None, Color.Black, Color.White))
+            Raise(cb, "OnDrawItem", New DrawItemEventArgs(g, cb.Font, New Rectangle(0, 20, 100, 20), 1, DrawItemState.Selected Or DrawItemState.Focus, Color.White, Color.Navy))
             Assert.Equal(Color.Yellow.ToArgb(), bmp.GetPixel(90, 10).ToArgb())
             Assert.Equal(Color.Navy.ToArgb(), bmp.GetPixel(90, 30).ToArgb())
         End Using
+        Close(cb)
     End Sub
 
     <Fact>
     Public Sub PenBackgroundBorderSensitiveAndFontApply()
-        Using f As New Form()
-            Dim w As TestCombo = MakeCombo(f)
-            w.Attribute("Pen") = Color.Red
-            w.Attribute("Background") = Color.Green
-            Assert.Equal(Color.Red, w.ForeColor)
-            Assert.Equal(Color.Green, w.BackColor)
-            w.Attribute("Border") = False
-            Assert.Equal(FlatStyle.Flat, w.FlatStyle)
-            Assert.False(CBool(w.Attribute("Border")))
-            w.Attribute("Sensitive") = False
-            Assert.False(w.Enabled)
-            w.Attribute("FONTS") = "Sans, 16, italic"
-            Assert.Equal("Sans,16,ITALIC", w.Attribute("FONTS"))
-            Assert.True(w.Font.Italic)
-        End Using
+        Dim s As WSystemWidget.WSystemWidget = Nothing
+        Dim cb As ComboBox = MakeCombo(s)
+        s("Pen") = Color.Red
+        s("Background") = Color.Green
+        Assert.Equal(Color.Red, cb.ForeColor)
+        Assert.Equal(Color.Green, cb.BackColor)
+        s("Border") = False
+        Assert.Equal(FlatStyle.Flat, cb.FlatStyle)
+        Assert.Equal(False, s("Border"))
+        s("Sensitive") = False
+        Assert.False(cb.Enabled)
+        s("FONTS") = "Sans, 16, italic"
+        Assert.Equal("Sans,16,ITALIC", s("FONTS"))
+        Assert.True(cb.Font.Italic)
+        Close(cb)
     End Sub
 
     <Fact>
     Public Sub PickKeystrokeAndReturnAreLogged()
-        Try
-            Using f As New Form()
-                Dim w As TestCombo = MakeCombo(f)
-                w.Attribute("Selection") = 3
-                w.Key("a"c)
-                w.Key(ChrW(13))
-                w.KeyUpOn(Keys.Enter)
-                Assert.Equal(New String() {"main/combo SELECTION", "main/combo KEYSTROKE", "main/combo KEYSTROKE", "main/combo RETURN"}, Events())
-            End Using
-        Finally
-            WidgetManagement.SysQueueEvents = False
-        End Try
+        Dim s As WSystemWidget.WSystemWidget = Nothing
+        Dim cb As ComboBox = MakeCombo(s)
+        s("Selection") = 3
+        Raise(cb, "OnKeyPress", New KeyPressEventArgs("a"c))
+        Raise(cb, "OnKeyPress", New KeyPressEventArgs(ChrW(13)))
+        Raise(cb, "OnKeyUp", New KeyEventArgs(Keys.Enter))
+        Dim n As String = cb.Name
+        Assert.Equal(New String() {n & " SELECTION", n & " KEYSTROKE", n & " KEYSTROKE", n & " RETURN"}, Events())
+        Close(cb)
     End Sub
 
 End Class

@@ -1,5 +1,5 @@
 ''' <summary>
-''' 008_WList: the LIST widget, driven by attribute name as the host drives it.
+''' 008_WList: the LIST widget, created and driven through the system widget as the host does.
 ''' </summary>
 Public Class WListTests
 
@@ -11,149 +11,157 @@ Public Class WListTests
         Return l
     End Function
 
-    ''' <summary>A shown list named main/list holding One..Four, events queued.</summary>
-    Private Shared Function MakeList(ByVal f As Form, Optional ByVal passEvents As Boolean = True) As IWidget
-        Dim w As New WList.WList(passEvents) With {.Name = "main/list"}
-        w.Initialize()
-        f.Controls.Add(w)
-        f.Show()
-        w.Attribute("Items") = New String() {"One", "Two", "Three", "Four"}
+    ''' <summary>
+    ''' A LIST holding One..Four in a PANEL, made through the system widget, which then addresses
+    ''' it; events are queued and the last error is cleared.
+    ''' </summary>
+    Private Shared Function MakeList(ByRef s As WSystemWidget.WSystemWidget) As ListBox
+        s = StartTests.NewSystem()
+        Dim top As String = StartTests.Unique("w")
+        StartTests.Create(s, top, "PANEL")
+        Dim lb As ListBox = CType(StartTests.Create(s, top & "/list", "LIST"), ListBox)
+        s("Items") = New String() {"One", "Two", "Three", "Four"}
         WidgetManagement.SysQueueEvents = True
         Dim dummy As Long = WidgetManagement.SysFlushQueuedEvents
         WidgetManagement.ClearLastError()
-        Return w
+        Return lb
     End Function
+
+    Private Shared Sub Close(ByVal c As Control)
+        WidgetManagement.SysQueueEvents = False
+        c.FindForm().Close()
+    End Sub
 
     <Fact>
     Public Sub ItemsReplaceTheListAndCount()
-        Using f As New Form()
-            Dim w As IWidget = MakeList(f)
-            Assert.Equal(New String() {"One", "Two", "Three", "Four"}, w.Attribute("Items"))
-            w.Attribute("Items") = New String() {"A", "B"}
-            Assert.Equal(New String() {"A", "B"}, w.Attribute("ITEMS"))
-            Assert.Equal(2, w.Attribute("ItemCount"))
-        End Using
+        Dim s As WSystemWidget.WSystemWidget = Nothing
+        Dim lb As ListBox = MakeList(s)
+        Assert.Equal(New String() {"One", "Two", "Three", "Four"}, s("Items"))
+        s("Items") = New String() {"A", "B"}
+        Assert.Equal(New String() {"A", "B"}, s("ITEMS"))
+        Assert.Equal(2, s("ItemCount"))
+        Assert.Equal(2, lb.Items.Count)
+        Close(lb)
     End Sub
 
     <Fact>
     Public Sub MultiSelectAllowsSeveralPicksAndOffKeepsOne()
-        Using f As New Form()
-            Dim w As IWidget = MakeList(f)
-            Dim lb As ListBox = CType(w, ListBox)
-            w.Attribute("MultiSelect") = True
-            lb.SetSelected(0, True)
-            lb.SetSelected(2, True)
-            Assert.Equal(2, lb.SelectedIndices.Count)
-            w.Attribute("MultiSelect") = False
-            Assert.False(CBool(w.Attribute("MultiSelect")))
-            lb.SetSelected(1, True)
-            lb.SetSelected(3, True)
-            Assert.Equal(1, lb.SelectedIndices.Count)
-        End Using
+        Dim s As WSystemWidget.WSystemWidget = Nothing
+        Dim lb As ListBox = MakeList(s)
+        s("MultiSelect") = True
+        lb.SetSelected(0, True)
+        lb.SetSelected(2, True)
+        Assert.Equal(2, lb.SelectedIndices.Count)
+        s("MultiSelect") = False
+        Assert.Equal(False, s("MultiSelect"))
+        lb.SetSelected(1, True)
+        lb.SetSelected(3, True)
+        Assert.Equal(1, lb.SelectedIndices.Count)
+        Close(lb)
     End Sub
 
     <Fact>
     Public Sub SelectionReadsBackAndWritesBackInBothModes()
-        Using f As New Form()
-            Dim w As IWidget = MakeList(f)
-            CType(w, ListBox).SelectedIndex = 2
-            Dim sel As IntegerOrIntegerArray = CType(w.Attribute("Selection"), IntegerOrIntegerArray)
-            Assert.Equal(2, sel.n)
-            CType(w, ListBox).SelectedIndex = 0
-            w.Attribute("Selection") = sel
-            Assert.Equal(Errors.Success, WidgetManagement.GetLastError())
-            Assert.Equal(2, CType(w, ListBox).SelectedIndex)
+        Dim s As WSystemWidget.WSystemWidget = Nothing
+        Dim lb As ListBox = MakeList(s)
+        lb.SelectedIndex = 2
+        Dim sel As IntegerOrIntegerArray = CType(s("Selection"), IntegerOrIntegerArray)
+        Assert.Equal(2, sel.n)
+        lb.SelectedIndex = 0
+        s("Selection") = sel
+        Assert.Equal(Errors.Success, WidgetManagement.GetLastError())
+        Assert.Equal(2, lb.SelectedIndex)
 
-            w.Attribute("MultiSelect") = True
-            w.Attribute("SelectedItems") = New Integer() {1, 0, 0, 1}
-            sel = CType(w.Attribute("Selection"), IntegerOrIntegerArray)
-            Assert.Equal(New Integer() {1, 0, 0, 1}, sel.a)
-            CType(w, ListBox).ClearSelected()
-            w.Attribute("Selection") = sel
-            Assert.Equal(Errors.Success, WidgetManagement.GetLastError())
-            Assert.Equal(New Integer() {1, 0, 0, 1}, w.Attribute("SelectedItems"))
-        End Using
+        s("MultiSelect") = True
+        lb.SetSelected(0, True)
+        lb.SetSelected(3, True)
+        sel = CType(s("Selection"), IntegerOrIntegerArray)
+        Assert.Equal(New Integer() {1, 0, 0, 1}, sel.a)
+        lb.ClearSelected()
+        s("Selection") = sel
+        Assert.Equal(Errors.Success, WidgetManagement.GetLastError())
+        Assert.Equal(New Integer() {0, 3}, lb.SelectedIndices.Cast(Of Integer)().ToArray())
+        Close(lb)
     End Sub
 
     <Fact>
     Public Sub SelectedItemAndSelectedItemsAreErrorsInTheWrongMode()
-        Using f As New Form()
-            Dim w As IWidget = MakeList(f)
-            w.Attribute("SelectedItem") = 1
-            Assert.Equal(1, w.Attribute("SelectedItem"))
-            Assert.Equal(Errors.Success, WidgetManagement.GetLastError())
-            Assert.Empty(CType(w.Attribute("SelectedItems"), Integer()))
-            Assert.Equal(Errors.WrongParamterType, WidgetManagement.GetLastError())
+        Dim s As WSystemWidget.WSystemWidget = Nothing
+        Dim lb As ListBox = MakeList(s)
+        s("SelectedItem") = 1
+        Assert.Equal(1, s("SelectedItem"))
+        Assert.Equal(Errors.Success, WidgetManagement.GetLastError())
+        Assert.Empty(CType(s("SelectedItems"), Integer()))
+        Assert.Equal(Errors.WrongParamterType, WidgetManagement.GetLastError())
 
-            w.Attribute("MultiSelect") = True
-            WidgetManagement.ClearLastError()
-            w.Attribute("SelectedItems") = New Integer() {0, 1, 1, 0}
-            Assert.Equal(New Integer() {0, 1, 1, 0}, w.Attribute("SelectedItems"))
-            Assert.Equal(Errors.Success, WidgetManagement.GetLastError())
-            w.Attribute("SelectedItem") = 3
-            Assert.Equal(Errors.WrongParamterType, WidgetManagement.GetLastError())
-            Assert.Equal(New Integer() {0, 1, 1, 0}, w.Attribute("SelectedItems"))
-        End Using
+        s("MultiSelect") = True
+        WidgetManagement.ClearLastError()
+        s("SelectedItems") = New Integer() {0, 1, 1, 0}
+        Assert.Equal(New Integer() {0, 1, 1, 0}, s("SelectedItems"))
+        Assert.Equal(Errors.Success, WidgetManagement.GetLastError())
+        Assert.Equal(0, s("SelectedItem"))
+        Assert.Equal(Errors.WrongParamterType, WidgetManagement.GetLastError())
+        WidgetManagement.ClearLastError()
+        s("SelectedItem") = 3
+        Assert.Equal(Errors.WrongParamterType, WidgetManagement.GetLastError())
+        Assert.Equal(New Integer() {0, 1, 1, 0}, s("SelectedItems"))
+        Close(lb)
     End Sub
 
     <Fact>
     Public Sub TopItemScrollsAndRejectsOutOfRangeAndSensitiveDisables()
-        Using f As New Form()
-            Dim w As IWidget = MakeList(f)
-            w.Attribute("Items") = Enumerable.Range(1, 30).Select(Function(i) "Item " & i).ToArray()
-            w.Attribute("TopItem") = 10
-            Assert.Equal(10, w.Attribute("TopItem"))
-            w.Attribute("TopItem") = 30
-            Assert.Equal(Errors.ValueOutOfRange, WidgetManagement.GetLastError())
-            Assert.Equal(10, w.Attribute("TopItem"))
-            w.Attribute("Sensitive") = False
-            Assert.False(CType(w, Control).Enabled)
-        End Using
+        Dim s As WSystemWidget.WSystemWidget = Nothing
+        Dim lb As ListBox = MakeList(s)
+        s("Items") = Enumerable.Range(1, 30).Select(Function(i) "Item " & i).ToArray()
+        s("TopItem") = 10
+        Assert.Equal(10, s("TopItem"))
+        s("TopItem") = 30
+        Assert.Equal(Errors.ValueOutOfRange, WidgetManagement.GetLastError())
+        Assert.Equal(10, s("TopItem"))
+        s("Sensitive") = False
+        Assert.False(lb.Enabled)
+        Close(lb)
     End Sub
 
     <Fact>
     Public Sub ColoursBorderFontRowsAndColumnsShapeTheList()
-        Using f As New Form()
-            Dim w As IWidget = MakeList(f)
-            Dim c As Control = CType(w, Control)
-            w.Attribute("Background") = Color.Yellow
-            w.Attribute("Pen") = Color.Blue
-            Assert.Equal(Color.Yellow, c.BackColor)
-            Assert.Equal(Color.Blue, c.ForeColor)
-            w.Attribute("Border") = False
-            Assert.Equal(BorderStyle.None, CType(w, ListBox).BorderStyle)
-            w.Attribute("FONTS") = "Sans, 14, bold"
-            Assert.Equal("Sans,14,BOLD", w.Attribute("FONTS"))
-            Assert.True(c.Font.Bold)
-            Dim h As Integer = c.Height
-            w.Attribute("Rows") = 10
-            Assert.Equal(10, w.Attribute("Rows"))
-            Assert.True(c.Height > h)
-            Dim wd As Integer = c.Width
-            w.Attribute("Columns") = 30
-            Assert.Equal(30, w.Attribute("Columns"))
-            Assert.True(c.Width > wd)
-        End Using
+        Dim s As WSystemWidget.WSystemWidget = Nothing
+        Dim lb As ListBox = MakeList(s)
+        s("Background") = Color.Yellow
+        s("Pen") = Color.Blue
+        Assert.Equal(Color.Yellow, lb.BackColor)
+        Assert.Equal(Color.Blue, lb.ForeColor)
+        s("Border") = False
+        Assert.Equal(BorderStyle.None, lb.BorderStyle)
+        s("FONTS") = "Sans, 14, bold"
+        Assert.Equal("Sans,14,BOLD", s("FONTS"))
+        Assert.True(lb.Font.Bold)
+        Dim h As Integer = lb.Height
+        s("Rows") = 10
+        Assert.Equal(10, s("Rows"))
+        Assert.True(lb.Height > h)
+        Dim wd As Integer = lb.Width
+        s("Columns") = 30
+        Assert.Equal(30, s("Columns"))
+        Assert.True(lb.Width > wd)
+        Close(lb)
     End Sub
 
     <Fact>
     Public Sub APickLogsSelectionUnlessBuiltQuiet()
-        Try
-            Using f As New Form()
-                Dim w As IWidget = MakeList(f)
-                CType(w, ListBox).SelectedIndex = 1
-                Assert.Equal(New String() {"main/list SELECTION"}, Events())
-                w.Attribute("Items") = New String() {"X"}
-                Assert.Empty(Events())
-            End Using
-            Using f As New Form()
-                Dim w As IWidget = MakeList(f, False)
-                CType(w, ListBox).SelectedIndex = 1
-                Assert.Empty(Events())
-            End Using
-        Finally
-            WidgetManagement.SysQueueEvents = False
-        End Try
+        Dim s As WSystemWidget.WSystemWidget = Nothing
+        Dim lb As ListBox = MakeList(s)
+        lb.SelectedIndex = 1
+        Assert.Equal(New String() {lb.Name & " SELECTION"}, Events())
+        s("Items") = New String() {"X"}
+        Assert.Empty(Events())
+        Dim quiet As New WList.WList(False)
+        lb.Parent.Controls.Add(quiet)
+        quiet.Initialize()
+        quiet.Items = New String() {"A", "B"}
+        quiet.SelectedIndex = 1
+        Assert.Empty(Events())
+        Close(lb)
     End Sub
 
 End Class
