@@ -73,6 +73,7 @@ Public Class WListTests
         Assert.Equal(2, lb.SelectedIndex)
 
         s("MultiSelect") = True
+        lb.ClearSelected()
         lb.SetSelected(0, True)
         lb.SetSelected(3, True)
         sel = CType(s("Selection"), IntegerOrIntegerArray)
