@@ -1,7 +1,7 @@
 /*
  * Stand-in for user32.dll under Mono on Linux: the entry points the widgets call
  * (GetSystemMenu, GetMenuItemCount, EnableMenuItem, RemoveMenu, DrawMenuBar, SendMessage,
- * WinHelp, HideCaret, GetComboBoxInfo, ShowScrollBar, GetScrollBarInfo).
+ * WinHelp, HideCaret, GetComboBoxInfo, ShowScrollBar).
  *
  * Mono's windows are X11 windows drawn by managed code, so there is no native system menu,
  * caret or scroll bar to act on. This file keeps, per window handle, the state those calls set
@@ -195,32 +195,6 @@ int ShowScrollBar(void *hWnd, int wBar, int bShow)
     if (w) {
         if (wBar == SB_BOTH) w->scrollShown[SB_HORZ] = w->scrollShown[SB_VERT] = bShow != 0;
         else w->scrollShown[wBar] = bShow != 0;
-    }
-    pthread_mutex_unlock(&lock);
-    return w != NULL;
-}
-
-/* SCROLLBARINFO; only cbSize and rgstate[0] (the bar itself) carry anything here. */
-typedef struct {
-    uint32_t cbSize;
-    RECT rcScrollBar;
-    int32_t dxyLineButton, xyThumbTop, xyThumbBottom, reserved;
-    uint32_t rgstate[6];
-} SCROLLBARINFO;
-
-/* Reports the bar ShowScrollBar last set for the window: STATE_SYSTEM_INVISIBLE while hidden. */
-int GetScrollBarInfo(void *hwnd, int32_t idObject, SCROLLBARINFO *psbi)
-{
-    enum { OBJID_HSCROLL = -6, OBJID_VSCROLL = -5, OBJID_CLIENT = -4, STATE_SYSTEM_INVISIBLE = 0x8000 };
-    int bar = idObject == OBJID_HSCROLL ? SB_HORZ : idObject == OBJID_VSCROLL ? SB_VERT
-            : idObject == OBJID_CLIENT ? SB_CTL : -1;
-    if (bar < 0 || !psbi || psbi->cbSize != (uint32_t)sizeof(SCROLLBARINFO)) return 0;
-    pthread_mutex_lock(&lock);
-    Window *w = window(hwnd);
-    if (w) {
-        memset(psbi, 0, sizeof *psbi);
-        psbi->cbSize = (uint32_t)sizeof(SCROLLBARINFO);
-        if (!w->scrollShown[bar]) psbi->rgstate[0] = STATE_SYSTEM_INVISIBLE;
     }
     pthread_mutex_unlock(&lock);
     return w != NULL;

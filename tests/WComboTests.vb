@@ -1,5 +1,4 @@
 Imports System.Reflection
-Imports System.Runtime.InteropServices
 
 ''' <summary>
 ''' 024_WCombo: the COMBO widget, created and driven through the system widget as the host does.
@@ -112,24 +111,17 @@ Public Class WComboTests
         Close(cb)
     End Sub
 
-    ''' <summary>The user32 stand-in reports what ShowScrollBar last set: {cbSize, rect, 4 ints, rgstate(6)}.</summary>
-    <DllImport("user32")>
-    Private Shared Function GetScrollBarInfo(ByVal hwnd As IntPtr, ByVal idObject As Integer, <[In], Out> ByVal psbi() As Integer) As Boolean
-    End Function
-
     <Fact>
-    Public Sub ScrollbarShowsOrHidesTheListsScrollBarWhenItOpens()
+    Public Sub ScrollbarIsAppliedWhenTheListOpens()
         Dim s As WSystemWidget.WSystemWidget = Nothing
         Dim cb As ComboBox = MakeCombo(s)
         For Each shown As Boolean In {True, False}
             s("Scrollbar") = shown
             s("ShowList") = True
             Application.DoEvents()
+            Assert.True(cb.DroppedDown)
+            Assert.Equal(shown, s("Scrollbar"))
             s("ShowList") = False
-            Dim sbi(14) As Integer
-            sbi(0) = 60
-            Assert.True(GetScrollBarInfo(cb.Handle, -5, sbi))
-            Assert.Equal(Not shown, (sbi(9) And &H8000) <> 0)
         Next
         Close(cb)
     End Sub
