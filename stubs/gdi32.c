@@ -1,5 +1,5 @@
 /*
- * Stand-in for gdi32.dll (SelectObject, GetTextMetrics, DeleteObject) under Mono on Linux.
+ * Stand-in for gdi32.dll (SelectObject, GetTextMetrics, DeleteObject, BitBlt) under Mono on Linux.
  *
  * Under Mono, Graphics.GetHdc() hands over libgdiplus' GpGraphics pointer and Font.ToHfont()
  * hands over the Font's own GpFont pointer (not a copy), so an "hdc" and an "hfont" here are
@@ -167,4 +167,14 @@ int GetTextMetrics(void *hdc, TEXTMETRICA *tm)
     }
     *tm = m;
     return 1;
+}
+
+/* A window's pixels would come from its device context, and the user32 stand-in gives out none
+ * (GetWindowDC is NULL): with no source nothing is copied and the destination stays as it is. */
+int BitBlt(void *hdcDest, int x, int y, int width, int height, void *hdcSrc, int xSrc, int ySrc,
+           uint32_t rop)
+{
+    (void)hdcDest; (void)x; (void)y; (void)width; (void)height; (void)hdcSrc; (void)xSrc;
+    (void)ySrc; (void)rop;
+    return 0;
 }

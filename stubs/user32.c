@@ -1,7 +1,9 @@
 /*
  * Stand-in for user32.dll under Mono on Linux: the entry points the widgets call
  * (GetSystemMenu, GetMenuItemCount, EnableMenuItem, RemoveMenu, DrawMenuBar, SendMessage,
- * WinHelp, HideCaret, GetComboBoxInfo, ShowScrollBar).
+ * WinHelp, HideCaret, GetComboBoxInfo, ShowScrollBar), and those of WBitmap's window capture
+ * (SetWindowsHookEx, CallNextHookEx, UnhookWindowsHookEx, WindowFromPoint, GetWindowRect,
+ * GetWindowDC, ReleaseDC, InvalidateRect, UpdateWindow, RedrawWindow).
  *
  * Mono's windows are X11 windows drawn by managed code, so there is no native system menu,
  * caret or scroll bar to act on. This file keeps, per window handle, the state those calls set
@@ -198,4 +200,122 @@ int ShowScrollBar(void *hWnd, int wBar, int bShow)
     }
     pthread_mutex_unlock(&lock);
     return w != NULL;
+}
+
+/* WBitmap's window capture. Mono's window handles are X11 window ids, so WindowFromPoint and
+ * GetWindowRect ask the X server (a connection of this library's own). There is no global mouse
+ * hook and no GDI device context of a window here: see SetWindowsHookEx and GetWindowDC. */
+typedef unsigned long XWindow;
+typedef struct _XDisplay Display;
+Display *XOpenDisplay(const char *name);
+XWindow XDefaultRootWindow(Display *display);
+int XTranslateCoordinates(Display *display, XWindow src, XWindow dest, int src_x, int src_y,
+                          int *dest_x, int *dest_y, XWindow *child);
+int XGetGeometry(Display *display, XWindow d, XWindow *root, int *x, int *y, unsigned *width,
+                 unsigned *height, unsigned *border, unsigned *depth);
+int XQueryPointer(Display *display, XWindow w, XWindow *root, XWindow *child, int *root_x,
+                  int *root_y, int *win_x, int *win_y, unsigned *mask);
+
+enum { WH_MOUSE_LL = 14, HC_ACTION = 0, WM_LBUTTONDOWN = 0x0201 };
+typedef struct { int32_t x, y; } POINT;
+typedef struct { POINT pt; uint32_t mouseData, flags, time; uintptr_t dwExtraInfo; } MSLLHOOKSTRUCT;
+typedef int (*HOOKPROC)(int nCode, uintptr_t wParam, intptr_t lParam);
+
+static Display *x_display(void)
+{
+    static Display *display;
+    pthread_mutex_lock(&lock);
+    if (!display) display = XOpenDisplay(NULL);
+    pthread_mutex_unlock(&lock);
+    return display;
+}
+
+/* No global mouse hook exists here. A low-level mouse hook is told at once of one left-button
+ * press at the pointer's position (the click that picks a window); the handle is the procedure. */
+void *SetWindowsHookEx(int idHook, HOOKPROC lpfn, void *hMod, unsigned dwThreadId)
+{
+    (void)hMod; (void)dwThreadId;
+    if (!lpfn) return NULL;
+    if (idHook == WH_MOUSE_LL) {
+        MSLLHOOKSTRUCT info = { { 0, 0 }, 0, 0, 0, 0 };
+        Display *d = x_display();
+        XWindow root, child;
+        int wx, wy;
+        unsigned mask;
+        if (d) XQueryPointer(d, XDefaultRootWindow(d), &root, &child, &info.pt.x, &info.pt.y, &wx, &wy, &mask);
+        lpfn(HC_ACTION, WM_LBUTTONDOWN, (intptr_t)&info);
+    }
+    return (void *)lpfn;
+}
+
+/* There are no other hooks to pass the event to. */
+intptr_t CallNextHookEx(void *hhk, int nCode, uintptr_t wParam, intptr_t lParam)
+{
+    (void)hhk; (void)nCode; (void)wParam; (void)lParam;
+    return 0;
+}
+
+int UnhookWindowsHookEx(void *hhk)
+{
+    return hhk != NULL;
+}
+
+/* The deepest mapped window that contains the screen point (the root window when no other does). */
+void *WindowFromPoint(POINT pt)
+{
+    Display *d = x_display();
+    if (!d) return NULL;
+    XWindow root = XDefaultRootWindow(d), w = root, child = 0;
+    int x, y;
+    while (XTranslateCoordinates(d, root, w, pt.x, pt.y, &x, &y, &child) && child) w = child;
+    return (void *)w;
+}
+
+/* The window's rectangle in screen coordinates, borders included. */
+int GetWindowRect(void *hWnd, RECT *lpRect)
+{
+    Display *d = x_display();
+    XWindow root, child;
+    int x, y, left, top;
+    unsigned width, height, border, depth;
+    if (!d || !hWnd || !lpRect) return 0;
+    if (!XGetGeometry(d, (XWindow)hWnd, &root, &x, &y, &width, &height, &border, &depth)) return 0;
+    if (!XTranslateCoordinates(d, (XWindow)hWnd, root, 0, 0, &left, &top, &child)) return 0;
+    lpRect->left = left - (int)border;
+    lpRect->top = top - (int)border;
+    lpRect->right = left + (int)(width + border);
+    lpRect->bottom = top + (int)(height + border);
+    return 1;
+}
+
+/* An X window has no GDI device context: NULL, so nothing is drawn on or copied from it (the
+ * gdi32 BitBlt stand-in leaves the destination as it is). */
+void *GetWindowDC(void *hWnd)
+{
+    (void)hWnd;
+    return NULL;
+}
+
+int ReleaseDC(void *hWnd, void *hDC)
+{
+    (void)hWnd;
+    return hDC != NULL;
+}
+
+/* Since nothing is drawn on a window through GetWindowDC, there is nothing to repaint. */
+int InvalidateRect(void *hWnd, const RECT *lpRect, int bErase)
+{
+    (void)lpRect; (void)bErase;
+    return hWnd != NULL;
+}
+
+int UpdateWindow(void *hWnd)
+{
+    return hWnd != NULL;
+}
+
+int RedrawWindow(void *hWnd, const RECT *lprcUpdate, void *hrgnUpdate, unsigned flags)
+{
+    (void)lprcUpdate; (void)hrgnUpdate; (void)flags;
+    return hWnd != NULL;
 }

@@ -8,6 +8,7 @@ Imports System.Windows.Forms
 Public Partial Class Transparent : Inherits Form
     Dim loaded As Boolean = False
 	Dim rect, prevRect As Rectangle
+	Dim start As Point
 	Dim g As Graphics
 	Dim bitmapPen As Pen
 	Dim inversePen As Pen
@@ -71,6 +72,30 @@ Public Partial Class Transparent : Inherits Form
 
     Protected Overrides Sub OnPaintBackground(ByVal e As PaintEventArgs)
     End Sub
+
+	''' <summary>
+	''' The drag starts at the pressed point, with an empty rectangle (screen coordinates).
+	''' </summary>
+	Private Sub Transparent_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
+		start = PointToScreen(e.Location)
+		rect = New Rectangle(start, Size.Empty)
+		prevRect = rect
+		g = CreateGraphics()
+	End Sub
+
+	''' <summary>
+	''' While the button is held, the rectangle spans the start point and the pointer, in either
+	''' direction. The previous outline is painted over with the screen pixels and the new one is
+	''' drawn in inverted colours.
+	''' </summary>
+	Private Sub Transparent_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs)
+		If g Is Nothing OrElse e.Button <> MouseButtons.Left Then Return
+		Dim p As Point = PointToScreen(e.Location)
+		rect = Rectangle.FromLTRB(Math.Min(start.X, p.X), Math.Min(start.Y, p.Y), Math.Max(start.X, p.X), Math.Max(start.Y, p.Y))
+		g.DrawRectangle(bitmapPen, RectangleToClient(prevRect))
+		g.DrawRectangle(inversePen, RectangleToClient(rect))
+		prevRect = rect
+	End Sub
 
 	Private Sub Transparent_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles MyBase.MouseUp
 		Cursor = prevCursor

@@ -85,6 +85,23 @@ Partial Public Class WBitmap
 
 #End Region
 
+    Public Sub New()
+        MyBase.New()
+
+        VisibleProperties = New String() {"AutoSize", "Background", "BitmapFile", "BitmapHeight", "BitmapWidth", _
+            "Border", "Closeable", "DumpArea", "DumpFormat", "DumpWindow", "Focus", "FONTS", "Frame", "Height", _
+            "HelpFile", "HelpTopic", "InsideHeight", "InsideWidth", "Label", "MaxPens", "MouseClick", "Pen", _
+            "PensNeeded", "StackingOrder", "Title", "UserData", "Version", "Visible", "Width", "X", "Y"}
+        m_mouseClick = New Integer(1) {}
+        ' The caption is drawn with m_font in the Pen colour.
+        m_font = MyBase.Font
+        m_pen = MyBase.ForeColor
+        m_bottomSize = HALFFRAME
+
+        AddHandler Disposed, AddressOf WBitmap_Disposed
+        AddHandler MyBase.MouseClick, AddressOf WBitmap_MouseClick
+    End Sub
+
     Public Sub Initialize() Implements WidgetControl.IWidget.Initialize
         Title = "Bitmap"
     End Sub
@@ -119,7 +136,7 @@ Partial Public Class WBitmap
         End Set
     End Property
 
-    Public Property Attribute(ByVal name As String) As Object Implements WidgetControl.IGenericAttributes.Attribute
+    Public Property Attribute(ByVal name As String) As Object Implements WidgetControl.IWidget.Attribute
         Get
             Return WidgetControl.WidgetSharedLibrary.Attribute(Me, name)
         End Get
@@ -128,19 +145,19 @@ Partial Public Class WBitmap
         End Set
     End Property
 
-    Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements WidgetControl.IGenericAttributes.AttributeType
+    Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements WidgetControl.IWidget.AttributeType
         Get
             Return WidgetControl.WidgetSharedLibrary.AttributeType(Me, name)
         End Get
     End Property
 
-    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements WidgetControl.IGenericAttributes.HasAttribute
+    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements WidgetControl.IWidget.HasAttribute
         Get
             Return WidgetControl.WidgetSharedLibrary.HasAttribute(Me, name)
         End Get
     End Property
 
-    Public ReadOnly Property PropertyNames() As String() Implements WidgetControl.IGenericAttributes.PropertyNames
+    Public ReadOnly Property PropertyNames() As String() Implements WidgetControl.IWidget.PropertyNames
         Get
             Return VisibleProperties
         End Get
@@ -166,11 +183,12 @@ Partial Public Class WBitmap
     End Property
 
     ''' <summary>
-    ''' This always returns WE_CanNotCreateWidget, whatever the parent is.
+    ''' This always answers ParentWidgetDoesNotSupportChild, whatever the parent is, so the caller
+    ''' embeds the bitmap as a plain control.
     ''' </summary>
     Public Function AddToParent(ByVal parent As Object) As WidgetControl.Errors Implements WidgetControl.IWidget.AddToParent
         ' Handled my WidgetLoader
-        Return WidgetControl.Errors.WE_CanNotCreateWidget
+        Return WidgetControl.Errors.ParentWidgetDoesNotSupportChild
     End Function
 
 
@@ -253,7 +271,7 @@ Partial Public Class WBitmap
 
 #Region "Public Access"
 
-    Shadows Property Background() As System.Drawing.Color Implements WidgetControl.IDialogAttributes.Background
+    Shadows Property Background() As System.Drawing.Color Implements WidgetControl.IGenericAttributes.Background
         Get
             Return MyBase.BackColor
         End Get
@@ -262,7 +280,7 @@ Partial Public Class WBitmap
         End Set
     End Property
 
-    Property Border() As Boolean Implements WidgetControl.IDialogAttributes.Border
+    Property Border() As Boolean Implements WidgetControl.IGenericAttributes.Border
         Get
             Return m_border
         End Get
@@ -271,7 +289,7 @@ Partial Public Class WBitmap
         End Set
     End Property
 
-    Overloads Property Focus() As Boolean Implements WidgetControl.IDialogAttributes.Focus
+    Overloads Property Focus() As Boolean Implements WidgetControl.IGenericAttributes.Focus
         Get
             Return MyBase.Focused
         End Get
@@ -287,7 +305,7 @@ Partial Public Class WBitmap
         End Set
     End Property
 
-    Shadows Property Height() As Integer Implements WidgetControl.IDialogAttributes.Height
+    Shadows Property Height() As Integer Implements WidgetControl.IGenericAttributes.Height
         Get
             Return WidgetControl.WidgetSharedLibrary.DialogHeight(Me)
         End Get
@@ -300,7 +318,7 @@ Partial Public Class WBitmap
         End Set
     End Property
 
-    Property HelpFile() As String Implements WidgetControl.IDialogAttributes.HelpFile
+    Property HelpFile() As String Implements WidgetControl.IGenericAttributes.HelpFile
         Get
             Return m_helpFile
         End Get
@@ -309,7 +327,7 @@ Partial Public Class WBitmap
         End Set
     End Property
 
-    Property HelpTopic() As String Implements WidgetControl.IDialogAttributes.HelpTopic
+    Property HelpTopic() As String Implements WidgetControl.IGenericAttributes.HelpTopic
         Get
             Return m_helpTopic
         End Get
@@ -318,7 +336,7 @@ Partial Public Class WBitmap
         End Set
     End Property
 
-    ReadOnly Property InsideHeight() As Integer Implements WidgetControl.IDialogAttributes.InsideHeight
+    ReadOnly Property InsideHeight() As Integer Implements WidgetControl.IGenericAttributes.InsideHeight
         Get
             Dim insideVal As Integer = ClientSize.Height
             ' A level-0 widget reports the client size of its form instead of its own.
@@ -330,7 +348,7 @@ Partial Public Class WBitmap
         End Get
     End Property
 
-    ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IDialogAttributes.InsideWidth
+    ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IGenericAttributes.InsideWidth
         Get
             Dim insideVal As Integer = ClientSize.Width
 
@@ -342,7 +360,7 @@ Partial Public Class WBitmap
         End Get
     End Property
 
-    Property RestoreScreen() As Boolean Implements WidgetControl.IDialogAttributes.RestoreScreen
+    Property RestoreScreen() As Boolean Implements WidgetControl.IGenericAttributes.RestoreScreen
         Get
             Return False
         End Get
@@ -350,7 +368,7 @@ Partial Public Class WBitmap
         End Set
     End Property
 
-    Shadows Property StackingOrder() As Integer Implements WidgetControl.IDialogAttributes.StackingOrder
+    Shadows Property StackingOrder() As Integer Implements WidgetControl.IGenericAttributes.StackingOrder
         Get
             If Parent IsNot Nothing AndAlso Parent.Controls IsNot Nothing Then
                 Return Parent.Controls.IndexOf(Me)
@@ -366,7 +384,7 @@ Partial Public Class WBitmap
         End Set
     End Property
 
-    Property UserData() As String Implements WidgetControl.IDialogAttributes.UserData
+    Property UserData() As String Implements WidgetControl.IGenericAttributes.UserData
         Get
             Return m_userData
         End Get
@@ -375,13 +393,13 @@ Partial Public Class WBitmap
         End Set
     End Property
 
-    ReadOnly Property Version() As String Implements WidgetControl.IDialogAttributes.Version
+    ReadOnly Property Version() As String Implements WidgetControl.IGenericAttributes.Version
         Get
             Return m_Version
         End Get
     End Property
 
-    Shadows Property Visible() As Boolean Implements WidgetControl.IDialogAttributes.Visible
+    Shadows Property Visible() As Boolean Implements WidgetControl.IGenericAttributes.Visible
         Get
             Return MyBase.Visible
         End Get
@@ -390,7 +408,7 @@ Partial Public Class WBitmap
         End Set
     End Property
 
-    Shadows Property Width() As Integer Implements WidgetControl.IDialogAttributes.Width
+    Shadows Property Width() As Integer Implements WidgetControl.IGenericAttributes.Width
         Get
             Return WidgetControl.WidgetSharedLibrary.DialogWidth(Me)
         End Get
@@ -403,7 +421,7 @@ Partial Public Class WBitmap
         End Set
     End Property
 
-    Shadows Property X() As Integer Implements WidgetControl.IDialogAttributes.X
+    Shadows Property X() As Integer Implements WidgetControl.IGenericAttributes.X
         Get
             Return WidgetControl.WidgetSharedLibrary.DialogX(Me)
         End Get
@@ -412,7 +430,7 @@ Partial Public Class WBitmap
         End Set
     End Property
 
-    Shadows Property Y() As Integer Implements WidgetControl.IDialogAttributes.Y
+    Shadows Property Y() As Integer Implements WidgetControl.IGenericAttributes.Y
         Get
             Return WidgetControl.WidgetSharedLibrary.DialogY(Me)
         End Get
@@ -657,12 +675,11 @@ Partial Public Class WBitmap
 
                         gfx.CopyFromScreen(bmret.X, bmret.Y, 0, 0, bmap.Size)
                         ' This compares against the upper-case value stored by DumpFormat.
-                        ' Anything else, including an unset format, goes to Save with the given
-                        ' name.
+                        ' Anything else, including an unset format, is saved as BMP.
                         If m_dumpFormat = "XWD" Then
                             XWDLibrary.Write_XWD_File(bmap, value)
                         Else
-                            bmap.Save(value)
+                            bmap.Save(value, ImageFormat.Bmp)
                         End If
                     End Using
                 End Using
@@ -987,7 +1004,7 @@ Partial Public Class WBitmap
             If m_dumpFormat = "XWD" Then
                 XWDLibrary.Write_XWD_File(m_screenCapture.Image, m_dumpName)
             Else
-                m_screenCapture.Image.Save(m_dumpName)
+                m_screenCapture.Image.Save(m_dumpName, ImageFormat.Bmp)
             End If
 
             ' Clearing the WithEvents field also detaches Done, so each DumpWindow request writes
@@ -998,6 +1015,26 @@ Partial Public Class WBitmap
 #End Region
 
 #Region "Widget Callback Functions"
+    ''' <summary>
+    ''' Lays out the outer rectangle (frame or border) and the image rectangle for the current size.
+    ''' The frame takes two HALFFRAME bands on the top and sides and two m_bottomSize bands at the
+    ''' bottom; without a frame the image sits one pixel inside the border. The setters that fit
+    ''' the size to the image set safeSize and call this directly; it is cleared once the
+    ''' rectangles match that size.
+    ''' </summary>
+    Private Sub WBitmap_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
+        Dim w As Integer = ClientSize.Width
+        Dim h As Integer = ClientSize.Height
+
+        m_clientRect = New Rectangle(0, 0, w - 1, h - 1)
+        If m_Frame Then
+            m_imageRect = New Rectangle(2 * HALFFRAME, 2 * HALFFRAME, w - 4 * HALFFRAME, h - 2 * HALFFRAME - 2 * m_bottomSize)
+        Else
+            m_imageRect = New Rectangle(1, 1, w - 2, h - 2)
+        End If
+        safeSize = False
+    End Sub
+
     Private Sub WBitmap_Disposed(ByVal sender As Object, ByVal e As System.EventArgs)
         '     Dispose of the bitmap.
         If (m_image IsNot Nothing) Then

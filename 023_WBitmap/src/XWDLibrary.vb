@@ -10,6 +10,47 @@ Public Class XWDLibrary
   Private Const MSBFirst As UInt32 = 1
 #End Region
 
+#Region "File Structures"
+  ' The header of an X window dump, in file order: 25 values of four bytes, big-endian on disk.
+  Private Structure XWDFileHeader
+    Public header_size As UInt32
+    Public file_version As UInt32
+    Public pixmap_format As UInt32
+    Public pixmap_depth As UInt32
+    Public pixmap_width As UInt32
+    Public pixmap_height As UInt32
+    Public xoffset As UInt32
+    Public byte_order As UInt32
+    Public bitmap_unit As UInt32
+    Public bitmap_bit_order As UInt32
+    Public bitmap_pad As UInt32
+    Public bits_per_pixel As UInt32
+    Public bytes_per_line As UInt32
+    Public visual_class As UInt32
+    Public red_mask As UInt32
+    Public green_mask As UInt32
+    Public blue_mask As UInt32
+    Public bits_per_rgb As UInt32
+    Public colormap_entries As UInt32
+    Public ncolors As UInt32
+    Public window_width As UInt32
+    Public window_height As UInt32
+    Public window_x As UInt32
+    Public window_y As UInt32
+    Public window_bdrwidth As UInt32
+  End Structure
+
+  ' One colour table entry: 12 bytes on disk.
+  Private Structure XWDColor
+    Public EntryNumber As UInt32
+    Public Red As UInt16
+    Public Green As UInt16
+    Public Blue As UInt16
+    Public Flags As Byte
+    Public Padding As Byte
+  End Structure
+#End Region
+
 #Region "METHODS"
   Public Shared Function read_xwd_file(fileName As String) As Image
     Dim xwd_header As XWDFileHeader
@@ -311,8 +352,8 @@ Public Class XWDLibrary
           ' makes no difference to the reader.
           bwOutput.Write(xwd_header.ncolors)
           bwOutput.Write(xwd_header.colormap_entries)
-          bwOutput.Write(xwd_header.window_height)
           bwOutput.Write(xwd_header.window_width)
+          bwOutput.Write(xwd_header.window_height)
           bwOutput.Write(xwd_header.window_x)
           bwOutput.Write(xwd_header.window_y)
           bwOutput.Write(xwd_header.window_bdrwidth)
