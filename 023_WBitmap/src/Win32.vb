@@ -45,7 +45,7 @@ Public Class Win32
 	Public Shared Function CallNextHookEx(ByVal hhk As IntPtr, ByVal nCode As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Integer
 	End Function
 
-	<DllImport("kernel32.dll")> _
+	<DllImport("kernel32")> _
 	Public Shared Function GetModuleHandle(ByVal lpModuleName As String) As IntPtr
 	End Function
 
