@@ -710,7 +710,7 @@ Public Class DCombo
 
 #Region "f_ control functions"
 
-    Public Property Background() As System.Drawing.Color Implements WidgetControl.IDialog.Background
+    Public Property Background() As System.Drawing.Color
         Get
             Return m_ComboBox.Background
         End Get
@@ -721,7 +721,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Property Border() As Boolean Implements WidgetControl.IDialog.Border
+    Public Property Border() As Boolean
         Get
             Return m_ComboBox.Border
         End Get
@@ -730,7 +730,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Property Closeable() As Boolean Implements WidgetControl.IDialog.Closeable
+    Public Property Closeable() As Boolean
         Get
             ' Closeable, Background, X and Y use the host without a check and require a
             ' WidgetDialog parent.
@@ -741,7 +741,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Property Columns() As Integer Implements WidgetControl.IDialog.Columns
+    Public Property Columns() As Integer
         Get
             Return m_ComboBox.Columns
         End Get
@@ -751,7 +751,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Property DropDownButton() As Boolean Implements WidgetControl.IDialog.DropDownButton
+    Public Property DropDownButton() As Boolean
         Get
             Return m_ComboBox.DropDownButton
         End Get
@@ -760,7 +760,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Property Editable() As Boolean Implements WidgetControl.IDialog.Editable
+    Public Property Editable() As Boolean
         Get
             Return m_ComboBox.Editable
         End Get
@@ -769,16 +769,16 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Property Focus() As Boolean Implements WidgetControl.IDialog.Focus
+    Public Property Focus() As Boolean
         Get
             Return m_ComboBox.Focus
         End Get
         Set(ByVal value As Boolean)
-            m_ComboBox.Focus = True
+            m_ComboBox.Focus = value
         End Set
     End Property
 
-    Public Property FONTS() As String Implements WidgetControl.IDialog.FONTS
+    Public Property FONTS() As String
         Get
             Dim hFont As String
 
@@ -797,7 +797,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Property Justification() As DialogJustification Implements WidgetControl.IDialog.Justification
+    Public Property Justification() As DialogJustification
         Get
             ' should be either left or center
             If m_Label.TextAlign = ContentAlignment.TopLeft Then Return DialogJustification.Left
@@ -817,13 +817,13 @@ Public Class DCombo
         End Set
     End Property
 
-    Public ReadOnly Property ItemCount() As Integer Implements WidgetControl.IDialog.ItemCount
+    Public ReadOnly Property ItemCount() As Integer
         Get
             Return m_ComboBox.ItemCount
         End Get
     End Property
 
-    Public Property Items() As String() Implements WidgetControl.IDialog.Items
+    Public Property Items() As String()
         Get
             Return m_ComboBox.Items
         End Get
@@ -832,7 +832,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Property ListBackground() As System.Drawing.Color Implements WidgetControl.IDialog.ListBackground
+    Public Property ListBackground() As System.Drawing.Color
         Get
             Return m_ComboBox.ListBackground
         End Get
@@ -841,7 +841,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Property ListPen() As System.Drawing.Color Implements WidgetControl.IDialog.ListPen
+    Public Property ListPen() As System.Drawing.Color
         Get
             Return m_ComboBox.ListPen
         End Get
@@ -850,7 +850,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Property Pen() As System.Drawing.Color Implements WidgetControl.IDialog.Pen
+    Public Property Pen() As System.Drawing.Color
         Get
             Return m_ComboBox.Pen
         End Get
@@ -861,7 +861,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Property Rows() As Integer Implements WidgetControl.IDialog.Rows
+    Public Property Rows() As Integer
         Get
             Return m_ComboBox.Rows
         End Get
@@ -870,7 +870,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Property Scrollbar() As Boolean Implements WidgetControl.IDialog.Scrollbar
+    Public Property Scrollbar() As Boolean
         Get
             Return m_ComboBox.Scrollbar
         End Get
@@ -879,7 +879,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Property Selection() As Integer Implements WidgetControl.IDialog.Selection
+    Public Property Selection() As Integer
         Get
             Return m_ComboBox.Selection
         End Get
@@ -888,7 +888,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Property Sensitive() As Boolean Implements WidgetControl.IDialog.Sensitive
+    Public Property Sensitive() As Boolean
         Get
             Return m_ComboBox.Sensitive
         End Get
@@ -897,7 +897,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public WriteOnly Property ShowList() As Boolean Implements WidgetControl.IDialog.ShowList
+    Public WriteOnly Property ShowList() As Boolean
         Set(ByVal value As Boolean)
             m_ComboBox.ShowList = value
         End Set
@@ -912,7 +912,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Shadows Property Width() As Integer Implements WidgetControl.IDialog.Width
+    Public Shadows Property Width() As Integer
         Get
             If ImmediateParentForm IsNot Nothing Then
                 Return ImmediateParentForm.Width
@@ -932,7 +932,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Shadows Property Height() As Integer Implements WidgetControl.IDialog.Height
+    Public Shadows Property Height() As Integer
         Get
             If ImmediateParentForm IsNot Nothing Then
                 Return ImmediateParentForm.Height
@@ -950,7 +950,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Property X() As Integer Implements WidgetControl.IDialog.X
+    Public Property X() As Integer
         Get
             Return ImmediateParentForm.Location.X
         End Get
@@ -962,7 +962,7 @@ Public Class DCombo
         End Set
     End Property
 
-    Public Property Y() As Integer Implements WidgetControl.IDialog.Y
+    Public Property Y() As Integer
         Get
             Return ImmediateParentForm.Location.Y
         End Get

@@ -165,7 +165,7 @@ Public Class DError
 
         ' Must run after the vertical move, because CenterPrompt's test compares the label's
         ' current Y with the image.
-        If Justification = DialogJustification.Centered Then
+        If Justification = DialogJustification.Center Then
             CenterPrompt()
         Else
             LeftJustPrompt()
@@ -234,7 +234,7 @@ Public Class DError
         LabelSize = m_Label.Bounds
 
         ' Must follow the vertical placement, for the same reason as in AutoSizeAdjust.
-        If Justification = DialogJustification.Centered Then
+        If Justification = DialogJustification.Center Then
             CenterPrompt()
         Else
             LeftJustPrompt()
@@ -620,7 +620,7 @@ Public Class DError
 
     End Sub
 
-    Public Property Background() As System.Drawing.Color Implements WidgetControl.IDialogAttributes.Background
+    Public Property Background() As System.Drawing.Color
         ' ****************************************************************************
         '  
         '   Description:    Set/Get backcolor value
@@ -637,7 +637,7 @@ Public Class DError
     End Property
 
 
-    Public Property Closeable() As Boolean Implements WidgetControl.IDialogAttributes.Closeable
+    Public Property Closeable() As Boolean
         ' ****************************************************************************
         '  
         '   Description:    Set/Get boolean value
@@ -651,7 +651,7 @@ Public Class DError
         End Set
     End Property
 
-    Public Property FONTS() As String Implements WidgetControl.IDialogAttributes.FONTS
+    Public Property FONTS() As String
         ' ****************************************************************************
         '  
         '   Description:    Set/Get FONT value
@@ -680,18 +680,18 @@ Public Class DError
         End Set
     End Property
 
-    Public Property Justification() As WidgetControl.DialogJustification Implements WidgetControl.IDialogAttributes.Justification
+    Public Property Justification() As WidgetControl.DialogJustification
         Get
             ' Only TopLeft reads as Left; any other alignment reads as Centered.
             If m_Label.TextAlign = ContentAlignment.TopLeft Then
                 Return DialogJustification.Left
             End If
-            Return DialogJustification.Centered
+            Return DialogJustification.Center
         End Get
         Set(ByVal value As WidgetControl.DialogJustification)
             ' Values other than Centered and Left leave the alignment unchanged.
             Select Case value
-                Case DialogJustification.Centered
+                Case DialogJustification.Center
                     m_Label.TextAlign = ContentAlignment.TopCenter
                 Case DialogJustification.Left
                     m_Label.TextAlign = ContentAlignment.TopLeft
@@ -700,7 +700,7 @@ Public Class DError
         End Set
     End Property
 
-    Public Property Pen() As System.Drawing.Color Implements WidgetControl.IDialogAttributes.Pen
+    Public Property Pen() As System.Drawing.Color
         ' ****************************************************************************
         '  
         '   Description:    Set/Get color value
@@ -715,7 +715,7 @@ Public Class DError
         End Set
     End Property
 
-    Public ReadOnly Property InsideHeight() As Integer Implements WidgetControl.IDialogAttributes.InsideHeight
+    Public ReadOnly Property InsideHeight() As Integer
         Get
             ' Height and Width here resolve to the Overloads properties below. When hosted, that
             ' is the host form's outer size minus this control's Padding.
@@ -723,13 +723,13 @@ Public Class DError
         End Get
     End Property
 
-    Public ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IDialogAttributes.InsideWidth
+    Public ReadOnly Property InsideWidth() As Integer
         Get
             Return Width - Padding.Horizontal
         End Get
     End Property
 
-    Public Property UserData() As String Implements WidgetControl.IDialogAttributes.UserData
+    Public Property UserData() As String
         ' ****************************************************************************
         '  
         '   Description:    Set/Get String value
@@ -743,7 +743,7 @@ Public Class DError
         End Set
     End Property
 
-    Public Overloads Property Width() As Integer Implements WidgetControl.IDialogAttributes.Width
+    Public Overloads Property Width() As Integer
         ' ****************************************************************************
         '  
         '   Description:    Set/Get Integer value
@@ -769,7 +769,7 @@ Public Class DError
         End Set
     End Property
 
-    Public Overloads Property Height() As Integer Implements WidgetControl.IDialogAttributes.Height
+    Public Overloads Property Height() As Integer
         Get
             If ImmediateParentForm IsNot Nothing Then
                 Return ImmediateParentForm.Height
@@ -787,7 +787,7 @@ Public Class DError
         End Set
     End Property
 
-    Public Property X() As Integer Implements WidgetControl.IDialogAttributes.X
+    Public Property X() As Integer
         ' ****************************************************************************
         '  
         '   Description:    Set/Get Integer value
@@ -813,7 +813,7 @@ Public Class DError
         End Set
     End Property
 
-    Public Property Y() As Integer Implements WidgetControl.IDialogAttributes.Y
+    Public Property Y() As Integer
         ' ****************************************************************************
         '  
         '   Description:    Set/Get Integer value

@@ -267,48 +267,48 @@ Public Class DFile
         Return Me
     End Function
 
-    Public Property Maximizable() As Boolean Implements WidgetControl.IDialog.Maximizable
+    Public Property Maximizable() As Boolean Implements WidgetControl.IDialogAttributes.Maximizable
         Get
-            Return WidgetControl.WidgetSharedLibrary.Maximizable(Me)
+            Return ImmediateParentForm.Maximizable
         End Get
         Set(ByVal value As Boolean)
-            WidgetControl.WidgetSharedLibrary.Maximizable(Me) = value
+            ImmediateParentForm.Maximizable = value
         End Set
     End Property
 
-    Public Property Minimizable() As Boolean Implements WidgetControl.IDialog.Minimizable
+    Public Property Minimizable() As Boolean Implements WidgetControl.IDialogAttributes.Minimizable
         Get
-            Return WidgetControl.WidgetSharedLibrary.Minimizable(Me)
+            Return ImmediateParentForm.Minimizable
         End Get
         Set(ByVal value As Boolean)
-            WidgetControl.WidgetSharedLibrary.Minimizable(Me) = value
+            ImmediateParentForm.Minimizable = value
         End Set
     End Property
 
-    Public Property Movable() As Boolean Implements WidgetControl.IDialog.Movable
+    Public Property Movable() As Boolean Implements WidgetControl.IDialogAttributes.Movable
         Get
-            Return WidgetControl.WidgetSharedLibrary.Movable(Me)
+            Return ImmediateParentForm.Movable
         End Get
         Set(ByVal value As Boolean)
-            WidgetControl.WidgetSharedLibrary.Movable(Me) = value
+            ImmediateParentForm.Movable = value
         End Set
     End Property
 
-    Public Property Resizable() As Boolean Implements WidgetControl.IDialog.Resizable
+    Public Property Resizable() As Boolean Implements WidgetControl.IDialogAttributes.Resizable
         Get
-            Return WidgetControl.WidgetSharedLibrary.Resizable(Me)
+            Return ImmediateParentForm.Resizable
         End Get
         Set(ByVal value As Boolean)
-            WidgetControl.WidgetSharedLibrary.Resizable(Me) = value
+            ImmediateParentForm.Resizable = value
         End Set
     End Property
 
-    Public Property SystemMenu() As String() Implements WidgetControl.IDialog.SystemMenu
+    Public Property SystemMenu() As String() Implements WidgetControl.IDialogAttributes.SystemMenu
         Get
-            Return WidgetControl.WidgetSharedLibrary.SystemMenu(Me)
+            Return ImmediateParentForm.SystemMenu
         End Get
         Set(ByVal value As String())
-            WidgetControl.WidgetSharedLibrary.SystemMenu(Me) = value
+            ImmediateParentForm.SystemMenu = value
         End Set
     End Property
 
@@ -337,30 +337,30 @@ Public Class DFile
         End Set
     End Property
 
-    Public ReadOnly Property SystemMenuCount() As Integer Implements WidgetControl.IDialog.SystemMenuCount
+    Public ReadOnly Property SystemMenuCount() As Integer Implements WidgetControl.IDialogAttributes.SystemMenuCount
         Get
-            Return WidgetControl.WidgetSharedLibrary.SystemMenuCount(Me)
+            Return ImmediateParentForm.SystemMenuCount
         End Get
     End Property
 
-    Public ReadOnly Property SystemMenuEvent() As Integer Implements WidgetControl.IDialog.SystemMenuEvent
+    Public ReadOnly Property SystemMenuEvent() As Integer Implements WidgetControl.IDialogAttributes.SystemMenuEvent
         Get
-            Return WidgetControl.WidgetSharedLibrary.SystemMenuEvent(Me)
+            Return ImmediateParentForm.SystemMenuEvent
         End Get
     End Property
 
-    Public Property Title() As String Implements WidgetControl.IDialog.Title
+    Public Property Title() As String Implements WidgetControl.IDialogAttributes.Title
         Get
-            Return WidgetControl.WidgetSharedLibrary.Title(Me)
+            Return ImmediateParentForm.Title
         End Get
         Set(ByVal value As String)
-            WidgetControl.WidgetSharedLibrary.Title(Me) = value
+            ImmediateParentForm.Title = value
         End Set
     End Property
 
     ''' <summary>
-    ''' This is Nothing when the control is not on a WidgetDialog. The layout routines, X, Y,
-    ''' Background and Closeable use it without a check, so they require that host.
+    ''' This is Nothing when the control is not on a WidgetDialog. The layout routines, the window
+    ''' attributes, X, Y, Background and Closeable use it without a check, so they require that host.
     ''' </summary>
     Private ReadOnly Property ImmediateParentForm() As WidgetControl.WidgetDialog
         Get
@@ -368,7 +368,7 @@ Public Class DFile
         End Get
     End Property
 
-    Public Property Attribute(ByVal name As String) As Object Implements WidgetControl.IDialogAttributes.Attribute
+    Public Property Attribute(ByVal name As String) As Object Implements WidgetControl.IDialog.Attribute
         Get
             Return WidgetControl.WidgetSharedLibrary.Attribute(Me, name)
         End Get
@@ -401,13 +401,13 @@ Public Class DFile
         Me.ImmediateParentForm.AdjustBPSize()
     End Sub
 
-    Public ReadOnly Property AttributeType(ByVal name As String) As Type Implements WidgetControl.IDialogAttributes.AttributeType
+    Public ReadOnly Property AttributeType(ByVal name As String) As Type Implements WidgetControl.IDialog.AttributeType
         Get
             Return WidgetControl.WidgetSharedLibrary.AttributeType(Me, name)
         End Get
     End Property
 
-    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements WidgetControl.IDialogAttributes.HasAttribute
+    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements WidgetControl.IDialog.HasAttribute
         Get
             Return WidgetControl.WidgetSharedLibrary.HasAttribute(Me, name)
         End Get
@@ -486,7 +486,7 @@ Public Class DFile
         End Set
     End Property
 
-    Public Property Closeable() As Boolean Implements WidgetControl.IDialog.Closeable
+    Public Property Closeable() As Boolean
         Get
             Return CType(ImmediateParentForm, WidgetControl.WidgetForm).Closeable
         End Get
@@ -495,7 +495,7 @@ Public Class DFile
         End Set
     End Property
 
-    Public Property Directory() As String Implements WidgetControl.IDialog.Directory
+    Public Property Directory() As String
         Get
             Return m_fileWidget.Directory
         End Get
@@ -504,7 +504,7 @@ Public Class DFile
         End Set
     End Property
 
-    Public Property FONTS() As String Implements WidgetControl.IDialog.FONTS
+    Public Property FONTS() As String
         Get
             Dim f As String = WidgetGetFontSpec(m_hFont)
             Return f
@@ -518,7 +518,7 @@ Public Class DFile
         End Set
     End Property
 
-    Public Property Justification() As WidgetControl.DialogJustification Implements WidgetControl.IDialog.Justification
+    Public Property Justification() As WidgetControl.DialogJustification
         Get
             ' Only TopLeft reads back as Left; every other alignment reads as Center.
             If (m_Label.TextAlign = Drawing.ContentAlignment.TopLeft) Then
@@ -538,7 +538,7 @@ Public Class DFile
         End Set
     End Property
 
-    Public Property Pattern() As String Implements WidgetControl.IDialog.Pattern
+    Public Property Pattern() As String
         Get
             Return m_fileWidget.Pattern
         End Get
@@ -547,7 +547,7 @@ Public Class DFile
         End Set
     End Property
 
-    Public Property Pen() As System.Drawing.Color Implements WidgetControl.IDialog.Pen
+    Public Property Pen() As System.Drawing.Color
         Get
             Return m_fileWidget.Pen
         End Get
@@ -559,7 +559,7 @@ Public Class DFile
         End Set
     End Property
 
-    Public Property Selection() As String Implements WidgetControl.IDialog.Selection
+    Public Property Selection() As String
         Get
             Return m_fileWidget.Selection
         End Get
@@ -569,7 +569,7 @@ Public Class DFile
     End Property
 
 
-    Public Shadows Property Width() As Integer Implements WidgetControl.IDialog.Width
+    Public Shadows Property Width() As Integer
         Get
             If (ImmediateParentForm IsNot Nothing) Then
                 Return CType(ImmediateParentForm, WidgetControl.WidgetForm).Width
@@ -588,7 +588,7 @@ Public Class DFile
         End Set
     End Property
 
-    Public Shadows Property Height() As Integer Implements WidgetControl.IDialog.Height
+    Public Shadows Property Height() As Integer
         Get
             If (ImmediateParentForm IsNot Nothing) Then
                 Return CType(ImmediateParentForm, WidgetControl.WidgetForm).Height
@@ -608,7 +608,7 @@ Public Class DFile
         End Set
     End Property
 
-    Public Shadows Property X() As Integer Implements WidgetControl.IDialog.X
+    Public Shadows Property X() As Integer
         Get
             Return ImmediateParentForm.Location.X
         End Get
@@ -620,7 +620,7 @@ Public Class DFile
         End Set
     End Property
 
-    Public Shadows Property Y() As Integer Implements WidgetControl.IDialog.Y
+    Public Shadows Property Y() As Integer
         Get
             Return ImmediateParentForm.Location.Y
         End Get
@@ -632,7 +632,7 @@ Public Class DFile
         End Set
     End Property
 
-    Public Property PromptString() As String Implements WidgetControl.IDialog.PromptString
+    Public Property PromptString() As String
         Get
             Return m_Label.Text
         End Get

@@ -436,7 +436,7 @@ Public Class DInformation
             Return "INFORMATION"
         End Get
     End Property
-    Public Property DefaultButton() As Integer Implements WidgetControl.IDialogAttributes.DefaultButton
+    Public Property DefaultButton() As Integer Implements WidgetControl.IDialog.DefaultButton
         Get
             If ImmediateParentForm IsNot Nothing Then Return ImmediateParentForm.DefaultButton Else Return Nothing
         End Get
@@ -444,7 +444,7 @@ Public Class DInformation
             If ImmediateParentForm IsNot Nothing Then ImmediateParentForm.DefaultButton = value
         End Set
     End Property
-    Public Property DialogButtons() As String() Implements WidgetControl.IDialogAttributes.DialogButtons
+    Public Property DialogButtons() As String() Implements WidgetControl.IDialog.DialogButtons
         Get
             If ImmediateParentForm IsNot Nothing Then Return ImmediateParentForm.DialogButtons Else Return Nothing
         End Get
@@ -455,7 +455,7 @@ Public Class DInformation
     ''' <summary>
     ''' A new array is returned on every call.
     ''' </summary>
-    Public ReadOnly Property DefaultButtons() As String() Implements WidgetControl.IDialogAttributes.DefaultButtons
+    Public ReadOnly Property DefaultButtons() As String() Implements WidgetControl.IDialog.DefaultButtons
         Get
             Return New String() {"OK"}
         End Get
@@ -474,7 +474,7 @@ Public Class DInformation
         ResumeLayout()
         PerformLayout()
     End Sub
-    Public Property Background() As System.Drawing.Color Implements WidgetControl.IDialogAttributes.Background
+    Public Property Background() As System.Drawing.Color
         Get
             Return Me.ImmediateParentForm.BackColor
         End Get
@@ -482,7 +482,7 @@ Public Class DInformation
             Me.ImmediateParentForm.BackColor = value
         End Set
     End Property
-    Public Property Closeable() As Boolean Implements WidgetControl.IDialogAttributes.Closeable
+    Public Property Closeable() As Boolean
         Get
             Return Me.ImmediateParentForm.Closeable
         End Get
@@ -490,7 +490,7 @@ Public Class DInformation
             Me.ImmediateParentForm.Closeable = value
         End Set
     End Property
-    Public Property FONTS() As String Implements WidgetControl.IDialogAttributes.Fonts
+    Public Property FONTS() As String
         Get
             Dim ss As String = WidgetManagement.WidgetGetFontSpec(m_hFont)
             Return ss
@@ -504,7 +504,7 @@ Public Class DInformation
             SetFont(nf)
         End Set
     End Property
-    Public Property Justification() As WidgetControl.DialogJustification Implements WidgetControl.IDialogAttributes.Justification
+    Public Property Justification() As WidgetControl.DialogJustification
         Get
             ' Any alignment other than TopLeft reads back as Center.
             If m_Label.TextAlign = ContentAlignment.TopLeft Then Return WidgetControl.DialogJustification.Left Else Return WidgetControl.DialogJustification.Center
@@ -531,17 +531,17 @@ Public Class DInformation
     ''' This is measured from this control's padding, not from the host window, unlike Width and
     ''' Height.
     ''' </summary>
-    Public ReadOnly Property InsideHeight() As Integer Implements WidgetControl.IDialogAttributes.InsideHeight
+    Public ReadOnly Property InsideHeight() As Integer
         Get
             Return Me.Height - Me.Padding.Vertical
         End Get
     End Property
-    Public ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IDialogAttributes.InsideWidth
+    Public ReadOnly Property InsideWidth() As Integer
         Get
             Return Me.Width - Me.Padding.Horizontal
         End Get
     End Property
-    Public Property UserData() As String Implements WidgetControl.IDialogAttributes.UserData
+    Public Property UserData() As String
         Get
             Return m_userData
         End Get
@@ -549,7 +549,7 @@ Public Class DInformation
             m_userData = value
         End Set
     End Property
-    Public Shadows Property Width() As Integer Implements WidgetControl.IDialogAttributes.Width
+    Public Shadows Property Width() As Integer
         Get
             If ImmediateParentForm IsNot Nothing Then Return ImmediateParentForm.Width Else Return MyBase.Width
         End Get
@@ -563,7 +563,7 @@ Public Class DInformation
             End If
         End Set
     End Property
-    Public Shadows Property Height() As Integer Implements WidgetControl.IDialogAttributes.Height
+    Public Shadows Property Height() As Integer
         Get
             If ImmediateParentForm IsNot Nothing Then Return ImmediateParentForm.Height Else Return MyBase.Height
         End Get
@@ -577,7 +577,7 @@ Public Class DInformation
             End If
         End Set
     End Property
-    Public Overloads Property X() As Integer Implements WidgetControl.IDialogAttributes.X
+    Public Overloads Property X() As Integer
         Get
             If ImmediateParentForm IsNot Nothing Then Return ImmediateParentForm.Location.X Else Return Me.Location.X
         End Get
@@ -590,7 +590,7 @@ Public Class DInformation
             End If
         End Set
     End Property
-    Public Overloads Property Y() As Integer Implements WidgetControl.IDialogAttributes.Y
+    Public Overloads Property Y() As Integer
         Get
             If ImmediateParentForm IsNot Nothing Then Return ImmediateParentForm.Location.Y Else Return Me.Location.Y
         End Get

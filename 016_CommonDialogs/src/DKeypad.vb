@@ -180,7 +180,7 @@ Public Class DKeypad
         kpR = Me.m_WKeypad.Bounds
 
         ' Horizontal placement comes last, once the vertical positions are final.
-        If Me.Justification = WidgetControl.DialogJustification.DlgCenter Then
+        If Me.Justification = WidgetControl.DialogJustification.Center Then
             Call CenterPrompt()
         Else
             Call LeftJustPrompt()
@@ -254,7 +254,7 @@ Public Class DKeypad
         Me.m_WKeypad.Location = New Point(kpR.X, promptR.Bottom)
         kpR = Me.m_WKeypad.Bounds
 
-        If Me.Justification = WidgetControl.DialogJustification.DlgCenter Then
+        If Me.Justification = WidgetControl.DialogJustification.Center Then
             Call CenterPrompt()
         Else
             Call LeftJustPrompt()
@@ -347,7 +347,7 @@ Public Class DKeypad
     '========================================================
     'IDialog properties
     '========================================================
-    Public Property Maximizable() As Boolean Implements WidgetControl.IDialog.Maximizable
+    Public Property Maximizable() As Boolean Implements WidgetControl.IDialogAttributes.Maximizable
         Get
             Return Not Me.ImmediateParentForm Is Nothing AndAlso CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Maximizable
         End Get
@@ -358,7 +358,7 @@ Public Class DKeypad
         End Set
     End Property
 
-    Public Property Minimizable() As Boolean Implements WidgetControl.IDialog.Minimizable
+    Public Property Minimizable() As Boolean Implements WidgetControl.IDialogAttributes.Minimizable
         Get
             Return Not Me.ImmediateParentForm Is Nothing AndAlso CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Minimizable
         End Get
@@ -369,7 +369,7 @@ Public Class DKeypad
         End Set
     End Property
 
-    Public Property Movable() As Boolean Implements WidgetControl.IDialog.Movable
+    Public Property Movable() As Boolean Implements WidgetControl.IDialogAttributes.Movable
         Get
             Return Not Me.ImmediateParentForm Is Nothing AndAlso CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Movable
         End Get
@@ -380,7 +380,7 @@ Public Class DKeypad
         End Set
     End Property
 
-    Public Property Resizable() As Boolean Implements WidgetControl.IDialog.Resizable
+    Public Property Resizable() As Boolean Implements WidgetControl.IDialogAttributes.Resizable
         Get
             Return Not Me.ImmediateParentForm Is Nothing AndAlso CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Resizable
         End Get
@@ -391,7 +391,7 @@ Public Class DKeypad
         End Set
     End Property
 
-    Public Property SystemMenu() As String() Implements WidgetControl.IDialog.SystemMenu
+    Public Property SystemMenu() As String() Implements WidgetControl.IDialogAttributes.SystemMenu
         Get
             If Not Me.ImmediateParentForm Is Nothing Then
                 Return CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).SystemMenu
@@ -405,7 +405,7 @@ Public Class DKeypad
         End Set
     End Property
 
-    Public Property S_SYS_MENU() As String Implements WidgetControl.IDialog.S_SYS_MENU
+    Public Property S_SYS_MENU() As String Implements WidgetControl.IDialogAttributes.S_SYS_MENU
         Get
             ' Only the first entry is returned, or an empty string when there are none.
             If Me.SystemMenu.Length = 0 Then
@@ -421,7 +421,7 @@ Public Class DKeypad
         End Set
     End Property
 
-    Public Property A_SYS_MENU() As String() Implements WidgetControl.IDialog.A_SYS_MENU
+    Public Property A_SYS_MENU() As String() Implements WidgetControl.IDialogAttributes.A_SYS_MENU
         Get
             Return Me.SystemMenu
         End Get
@@ -430,7 +430,7 @@ Public Class DKeypad
         End Set
     End Property
 
-    Public ReadOnly Property SystemMenuCount() As Integer Implements WidgetControl.IDialog.SystemMenuCount
+    Public ReadOnly Property SystemMenuCount() As Integer Implements WidgetControl.IDialogAttributes.SystemMenuCount
         Get
             If Not Me.ImmediateParentForm Is Nothing Then
                 Return CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).SystemMenuCount
@@ -439,7 +439,7 @@ Public Class DKeypad
         End Get
     End Property
 
-    Public ReadOnly Property SystemMenuEvent() As Integer Implements WidgetControl.IDialog.SystemMenuEvent
+    Public ReadOnly Property SystemMenuEvent() As Integer Implements WidgetControl.IDialogAttributes.SystemMenuEvent
         Get
             If Not Me.ImmediateParentForm Is Nothing Then
                 Return CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).SystemMenuEvent
@@ -448,7 +448,7 @@ Public Class DKeypad
         End Get
     End Property
 
-    Public Property Title() As String Implements WidgetControl.IDialog.Title
+    Public Property Title() As String Implements WidgetControl.IDialogAttributes.Title
         Get
             If Not Me.ImmediateParentForm Is Nothing Then
                 Return CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Title
@@ -471,7 +471,7 @@ Public Class DKeypad
     End Property
 
 #Region "IDialogAttributes"
-    Public Property Attribute(ByVal name As String) As Object Implements WidgetControl.IDialogAttributes.Attribute
+    Public Property Attribute(ByVal name As String) As Object Implements WidgetControl.IDialog.Attribute
         Get
             Return WidgetControl.WidgetSharedLibrary.Attribute(Me, name)
         End Get
@@ -504,13 +504,13 @@ Public Class DKeypad
         Me.ImmediateParentForm.AdjustBPSize()
     End Sub
 
-    Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements WidgetControl.IDialogAttributes.AttributeType
+    Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements WidgetControl.IDialog.AttributeType
         Get
             Return WidgetControl.WidgetSharedLibrary.AttributeType(Me, name)
         End Get
     End Property
 
-    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements WidgetControl.IDialogAttributes.HasAttribute
+    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements WidgetControl.IDialog.HasAttribute
         Get
             Return WidgetControl.WidgetSharedLibrary.HasAttribute(Me, name)
         End Get
@@ -578,7 +578,7 @@ Public Class DKeypad
         Me.PerformLayout()
     End Sub
 
-    Public Property Background() As System.Drawing.Color Implements WidgetControl.IDialog.Background
+    Public Property Background() As System.Drawing.Color
         Get
             Return Me.m_WKeypad.Background
         End Get
@@ -589,7 +589,7 @@ Public Class DKeypad
         End Set
     End Property
 
-    Public Property Border() As Boolean Implements WidgetControl.IDialog.Border
+    Public Property Border() As Boolean
         Get
             Return Me.m_WKeypad.Border
         End Get
@@ -616,7 +616,7 @@ Public Class DKeypad
         End Set
     End Property
 
-    Public Property Closeable() As Boolean Implements WidgetControl.IDialog.Closeable
+    Public Property Closeable() As Boolean
         Get
             Return CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Closeable
         End Get
@@ -625,7 +625,7 @@ Public Class DKeypad
         End Set
     End Property
 
-    Public Property FONTS() As String Implements WidgetControl.IDialog.Fonts
+    Public Property FONTS() As String
         Get
             Dim sFontsSpec As String = WidgetControl.WidgetManagement.WidgetGetFontSpec(Me.m_hFont)
             Return sFontsSpec
@@ -667,20 +667,20 @@ Public Class DKeypad
         End Set
     End Property
 
-    Public Property Justification() As WidgetControl.DialogJustification Implements WidgetControl.IDialog.Justification
+    Public Property Justification() As WidgetControl.DialogJustification
         Get
             ' Only TopLeft reads as DlgLeft; any other alignment reports DlgCenter. The setter
             ' ignores values other than the two it handles.
             If Me.m_Label.TextAlign = ContentAlignment.TopLeft Then
-                Return WidgetControl.DialogJustification.DlgLeft
+                Return WidgetControl.DialogJustification.Left
             End If
-            Return WidgetControl.DialogJustification.DlgCenter
+            Return WidgetControl.DialogJustification.Center
         End Get
         Set(ByVal value As WidgetControl.DialogJustification)
             Select Case value
-                Case WidgetControl.DialogJustification.DlgCenter
+                Case WidgetControl.DialogJustification.Center
                     Me.m_Label.TextAlign = ContentAlignment.TopCenter
-                Case WidgetControl.DialogJustification.DlgLeft
+                Case WidgetControl.DialogJustification.Left
                     Me.m_Label.TextAlign = ContentAlignment.TopLeft
             End Select
         End Set
@@ -704,7 +704,7 @@ Public Class DKeypad
         End Set
     End Property
 
-    Public Property Maximum() As Double Implements WidgetControl.IDialog.Maximum
+    Public Property Maximum() As Double
         Get
             Return Me.m_WKeypad.Maximum
         End Get
@@ -730,7 +730,7 @@ Public Class DKeypad
         End Set
     End Property
 
-    Public Property Minimum() As Double Implements WidgetControl.IDialog.Minimum
+    Public Property Minimum() As Double
         Get
             Return Me.m_WKeypad.Minimum
         End Get
@@ -756,7 +756,7 @@ Public Class DKeypad
         End Set
     End Property
 
-    Public Property Pen() As System.Drawing.Color Implements WidgetControl.IDialog.Pen
+    Public Property Pen() As System.Drawing.Color
         Get
             Return Me.m_WKeypad.Pen
         End Get
@@ -809,7 +809,7 @@ Public Class DKeypad
         End Get
     End Property
 
-    Public Shadows Property Width() As Integer Implements WidgetControl.IDialog.Width
+    Public Shadows Property Width() As Integer
         Get
             If Not Me.ImmediateParentForm Is Nothing Then
                 Return CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Width
@@ -827,7 +827,7 @@ Public Class DKeypad
         End Set
     End Property
 
-    Public Shadows Property Height() As Integer Implements WidgetControl.IDialog.Height
+    Public Shadows Property Height() As Integer
         Get
             If Not Me.ImmediateParentForm Is Nothing Then
                 Return CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Height
@@ -845,7 +845,7 @@ Public Class DKeypad
         End Set
     End Property
 
-    Public Property Value() As WidgetControl.Number Implements WidgetControl.IDialog.Value
+    Public Property Value() As WidgetControl.Number
         Get
             Dim n As WidgetControl.Number
             ' While the keypad holds invalid input, reads fall back to its last good value. The
@@ -865,14 +865,14 @@ Public Class DKeypad
                 Exit Property
             End If
             If Me.m_WKeypad.IsNumInMinMaxRange(value.d) = False Then
-                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.E_INVALID_DATA_RANGE)
+                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ValueOutOfRange)
             Else
                 Me.m_WKeypad.Value = value
             End If
         End Set
     End Property
 
-    Public Property X() As Integer Implements WidgetControl.IDialog.X
+    Public Property X() As Integer
         Get
             Return Me.ImmediateParentForm.Location.X
         End Get
@@ -884,7 +884,7 @@ Public Class DKeypad
         End Set
     End Property
 
-    Public Property Y() As Integer Implements WidgetControl.IDialog.Y
+    Public Property Y() As Integer
         Get
             Return Me.ImmediateParentForm.Location.Y
         End Get

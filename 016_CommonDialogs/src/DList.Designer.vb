@@ -27,7 +27,7 @@ Partial Class DList
         Me.SetFocusTimer = New System.Windows.Forms.Timer(Me.components)
         Me.m_ImageBox = New System.Windows.Forms.PictureBox()
         Me.m_Label = New System.Windows.Forms.Label()
-        Me.m_ListBox = New WList.WList()
+        Me.m_ListBox = New WList.WList(False)
         CType(Me.m_ImageBox, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
         '

@@ -483,7 +483,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Property Attribute(ByVal name As String) As Object Implements WidgetControl.IDialogAttributes.Attribute
+    Public Property Attribute(ByVal name As String) As Object Implements WidgetControl.IDialog.Attribute
         Get
             Return WidgetControl.WidgetSharedLibrary.Attribute(Me, name)
         End Get
@@ -515,7 +515,7 @@ Public Class DList
         ImmediateParentForm.AdjustBPSize()
     End Sub
 
-    Public Property AttributeType(ByVal name As String) As Type Implements WidgetControl.IDialogAttributes.AttributeType
+    Public Property AttributeType(ByVal name As String) As Type Implements WidgetControl.IDialog.AttributeType
         Get
             Return WidgetControl.WidgetSharedLibrary.AttributeType(Me, name)
         End Get
@@ -523,7 +523,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Property HasAttribute(ByVal name As String) As Boolean Implements WidgetControl.IDialogAttributes.HasAttribute
+    Public Property HasAttribute(ByVal name As String) As Boolean Implements WidgetControl.IDialog.HasAttribute
         Get
             Return WidgetControl.WidgetSharedLibrary.HasAttribute(Me, name)
         End Get
@@ -587,7 +587,7 @@ Public Class DList
         PerformLayout()
     End Sub
 
-    Public Property Background As System.Drawing.Color Implements WidgetControl.IDialogAttributes.Background
+    Public Property Background As System.Drawing.Color
         Get
             Return m_ListBox.Background
         End Get
@@ -599,7 +599,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Property Border As Boolean Implements WidgetControl.IDialogAttributes.Border
+    Public Property Border As Boolean
         Get
             Return m_ListBox.Border
         End Get
@@ -608,7 +608,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Property Columns As Integer Implements WidgetControl.IDialogAttributes.Columns
+    Public Property Columns As Integer
         Get
             Return m_ListBox.Columns
         End Get
@@ -617,7 +617,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Property Closeable As Boolean Implements WidgetControl.IDialog.Closeable
+    Public Property Closeable As Boolean
         Get
             Return ImmediateParentForm.Closeable
         End Get
@@ -626,7 +626,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Property FONTS As String Implements WidgetControl.IDialogAttributes.FONTS
+    Public Property FONTS As String
         Get
             Dim s As String
             s = WidgetControl.WidgetManagement.WidgetGetFontSpec(m_hFont)
@@ -642,13 +642,13 @@ Public Class DList
         End Set
     End Property
 
-    Public ReadOnly Property ItemCount As Integer Implements WidgetControl.IDialogAttributes.ItemCount
+    Public ReadOnly Property ItemCount As Integer
         Get
             Return m_ListBox.ItemCount
         End Get
     End Property
 
-    Public Property Items As String() Implements WidgetControl.IDialogAttributes.Items
+    Public Property Items As String()
         Get
             Return m_ListBox.Items
         End Get
@@ -657,7 +657,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Property Justification As WidgetControl.DialogJustification Implements WidgetControl.IDialog.Justification
+    Public Property Justification As WidgetControl.DialogJustification
         Get
             ' Any alignment other than TopLeft reports CENTER. The setter ignores values other
             ' than CENTER and LEFT.
@@ -677,7 +677,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Property MultiSelect As Boolean Implements WidgetControl.IDialogAttributes.MultiSelect
+    Public Property MultiSelect As Boolean
         Get
             Return m_ListBox.MultiSelect
         End Get
@@ -686,7 +686,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Property Pen As System.Drawing.Color Implements WidgetControl.IDialogAttributes.Pen
+    Public Property Pen As System.Drawing.Color
         Get
             Return m_ListBox.Pen
         End Get
@@ -697,7 +697,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Property Rows As Integer Implements WidgetControl.IDialogAttributes.Rows
+    Public Property Rows As Integer
         Get
             Return m_ListBox.Rows
         End Get
@@ -707,7 +707,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Property Selection As WidgetControl.IntegerOrIntegerArray Implements WidgetControl.IDialogAttributes.Selection
+    Public Property Selection As WidgetControl.IntegerOrIntegerArray
         Get
             Return m_ListBox.Selection
         End Get
@@ -716,7 +716,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Property SELECTEDITEM As Integer Implements WidgetControl.IDialogAttributes.SELECTEDITEM
+    Public Property SELECTEDITEM As Integer
         Get
             Dim i As WidgetControl.IntegerOrIntegerArray = Selection
             ' Valid only for single selection. With MultiSelect on, it reports an error and
@@ -724,7 +724,7 @@ Public Class DList
             If Not MultiSelect Then
                 Return i.n
             End If
-            WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.SelectAttrMulti)
+            WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.WrongParamterType)
             Return 0
         End Get
         Set(ByVal value As Integer)
@@ -736,7 +736,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Property SELECTEDITEMS As Integer() Implements WidgetControl.IDialogAttributes.SELECTEDITEMS
+    Public Property SELECTEDITEMS As Integer()
         Get
             Dim i As WidgetControl.IntegerOrIntegerArray = Selection
             Dim SelArray As New List(Of Integer)
@@ -747,7 +747,7 @@ Public Class DList
                     SelArray.Add(s)
                 Next
             Else
-                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.SelectAttrMulti)
+                WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.WrongParamterType)
             End If
             Return SelArray.ToArray
         End Get
@@ -759,7 +759,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Property Sensitive As Boolean Implements WidgetControl.IDialogAttributes.Sensitive
+    Public Property Sensitive As Boolean
         Get
             Return m_ListBox.Sensitive
         End Get
@@ -768,7 +768,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Property TopItem As Integer Implements WidgetControl.IDialogAttributes.TopItem
+    Public Property TopItem As Integer
         Get
             Return m_ListBox.TopItem
         End Get
@@ -777,7 +777,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Shadows Property Width As Integer Implements WidgetControl.IDialogAttributes.Width
+    Public Shadows Property Width As Integer
         Get
             If ImmediateParentForm IsNot Nothing Then
                 Return ImmediateParentForm.Width
@@ -796,7 +796,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Shadows Property Height As Integer Implements WidgetControl.IDialogAttributes.Height
+    Public Shadows Property Height As Integer
         Get
             If ImmediateParentForm IsNot Nothing Then
                 Return ImmediateParentForm.Height
@@ -813,7 +813,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Property X As Integer Implements WidgetControl.IDialogAttributes.X
+    Public Property X As Integer
         Get
             Return ImmediateParentForm.Location.X
         End Get
@@ -825,7 +825,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Property Y As Integer Implements WidgetControl.IDialogAttributes.Y
+    Public Property Y As Integer
         Get
             Return ImmediateParentForm.Location.Y
         End Get
@@ -835,7 +835,7 @@ Public Class DList
         End Set
     End Property
 
-    Public Property PromptString As String Implements WidgetControl.IDialog.PromptString
+    Public Property PromptString As String
         Get
             Return m_Label.Text
         End Get

@@ -182,7 +182,7 @@ Public Class DNumber
 
         ' Only the prompt's X changes here. CenterWidget then runs last and places the entry under
         ' the prompt's final bottom.
-        If Justification = DialogJustification.Centered Then
+        If Justification = DialogJustification.Center Then
             CenterPrompt()
         Else
             LeftJustPrompt()
@@ -256,7 +256,7 @@ Public Class DNumber
         m_TextBox.Location = New Point(wBounds.X, lBounds.Bottom)
         wBounds = m_TextBox.Bounds
 
-        If Justification = DialogJustification.Centered Then
+        If Justification = DialogJustification.Center Then
             CenterPrompt()
         Else
             LeftJustPrompt()
@@ -381,7 +381,7 @@ Public Class DNumber
         End Get
     End Property
 
-    Public Property Maximizable() As Boolean Implements WidgetControl.IDialog.Maximizable
+    Public Property Maximizable() As Boolean Implements WidgetControl.IDialogAttributes.Maximizable
         Get
             Return (ImmediateParentForm IsNot Nothing AndAlso _
                     ImmediateParentForm.Maximizable)
@@ -391,7 +391,7 @@ Public Class DNumber
         End Set
     End Property
 
-    Public Property Minimizable() As Boolean Implements WidgetControl.IDialog.Minimizable
+    Public Property Minimizable() As Boolean Implements WidgetControl.IDialogAttributes.Minimizable
         Get
             Return (ImmediateParentForm IsNot Nothing AndAlso _
                     ImmediateParentForm.Minimizable)
@@ -401,7 +401,7 @@ Public Class DNumber
         End Set
     End Property
 
-    Public Property Movable() As Boolean Implements WidgetControl.IDialog.Movable
+    Public Property Movable() As Boolean Implements WidgetControl.IDialogAttributes.Movable
         Get
             Return (ImmediateParentForm IsNot Nothing AndAlso _
                     ImmediateParentForm.Movable)
@@ -411,7 +411,7 @@ Public Class DNumber
         End Set
     End Property
 
-    Public Property Resizable() As Boolean Implements WidgetControl.IDialog.Resizable
+    Public Property Resizable() As Boolean Implements WidgetControl.IDialogAttributes.Resizable
         Get
             Return (ImmediateParentForm IsNot Nothing AndAlso _
                     ImmediateParentForm.Resizable)
@@ -421,7 +421,7 @@ Public Class DNumber
         End Set
     End Property
 
-    Public Property SystemMenu() As String() Implements WidgetControl.IDialog.SystemMenu
+    Public Property SystemMenu() As String() Implements WidgetControl.IDialogAttributes.SystemMenu
         Get
             If ImmediateParentForm IsNot Nothing Then
                 Return ImmediateParentForm.SystemMenu
@@ -434,7 +434,7 @@ Public Class DNumber
         End Set
     End Property
 
-    Public Property S_SYS_MENU() As String Implements WidgetControl.IDialog.S_SYS_MENU
+    Public Property S_SYS_MENU() As String Implements WidgetControl.IDialogAttributes.S_SYS_MENU
         Get
             ' Only the first menu entry is exposed. An empty menu gives String.Empty.
             If SystemMenu.Length = 0 Then
@@ -453,7 +453,7 @@ Public Class DNumber
         End Set
     End Property
 
-    Public Property A_SYS_MENU() As String() Implements WidgetControl.IDialog.A_SYS_MENU
+    Public Property A_SYS_MENU() As String() Implements WidgetControl.IDialogAttributes.A_SYS_MENU
         Get
             Return SystemMenu
         End Get
@@ -462,7 +462,7 @@ Public Class DNumber
         End Set
     End Property
 
-    Public ReadOnly Property SystemMenuCount() As Integer Implements WidgetControl.IDialog.SystemMenuCount
+    Public ReadOnly Property SystemMenuCount() As Integer Implements WidgetControl.IDialogAttributes.SystemMenuCount
         Get
             If ImmediateParentForm IsNot Nothing Then
                 Return ImmediateParentForm.SystemMenuCount
@@ -472,7 +472,7 @@ Public Class DNumber
         End Get
     End Property
 
-    Public ReadOnly Property SystemMenuEvent() As Integer Implements WidgetControl.IDialog.SystemMenuEvent
+    Public ReadOnly Property SystemMenuEvent() As Integer Implements WidgetControl.IDialogAttributes.SystemMenuEvent
         Get
             If ImmediateParentForm IsNot Nothing Then
                 Return ImmediateParentForm.SystemMenuEvent
@@ -482,7 +482,7 @@ Public Class DNumber
         End Get
     End Property
 
-    Public Property Title() As String Implements WidgetControl.IDialog.Title
+    Public Property Title() As String Implements WidgetControl.IDialogAttributes.Title
         Get
             If ImmediateParentForm IsNot Nothing Then
                 Return ImmediateParentForm.Title
@@ -501,7 +501,7 @@ Public Class DNumber
 
 #Region " Members Required by IDialogAttributes "
 
-    Public Property Attribute(ByVal name As String) As Object Implements WidgetControl.IDialogAttributes.Attribute
+    Public Property Attribute(ByVal name As String) As Object Implements WidgetControl.IDialog.Attribute
         Get
             Return WidgetControl.WidgetSharedLibrary.Attribute(Me, name)
         End Get
@@ -532,13 +532,13 @@ Public Class DNumber
 
     End Sub
 
-    Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements WidgetControl.IDialogAttributes.AttributeType
+    Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements WidgetControl.IDialog.AttributeType
         Get
             Return WidgetControl.WidgetSharedLibrary.AttributeType(Me, name)
         End Get
     End Property
 
-    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements WidgetControl.IDialogAttributes.HasAttribute
+    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements WidgetControl.IDialog.HasAttribute
         Get
             Return WidgetControl.WidgetSharedLibrary.HasAttribute(Me, name)
         End Get
@@ -716,12 +716,12 @@ Public Class DNumber
             If m_Label.TextAlign = System.Drawing.ContentAlignment.TopLeft Then
                 Return DialogJustification.Left
             Else
-                Return DialogJustification.Centered
+                Return DialogJustification.Center
             End If
         End Get
         Set(ByVal value As DialogJustification)
             Select Case value
-                Case DialogJustification.Centered
+                Case DialogJustification.Center
                     m_Label.TextAlign = System.Drawing.ContentAlignment.TopCenter
                 Case DialogJustification.Left
                     m_Label.TextAlign = System.Drawing.ContentAlignment.TopLeft
@@ -738,7 +738,7 @@ Public Class DNumber
             ' A new maximum is applied only if the entry box recorded no error. If it did, the
             ' current value is clamped down to the maximum. Otherwise the error is cleared and the
             ' value is left as is.
-            If GetLastError() = Errors.GCN_OK Then
+            If GetLastError() = Errors.Success Then
                 If m_TextBox.NVALUE > value Then m_TextBox.NVALUE = value
             Else
                 ClearLastError()
@@ -763,7 +763,7 @@ Public Class DNumber
             m_TextBox.Minimum = value
             ' Same rule as Maximum: a successful minimum clamps the current value up to it, and a
             ' failed one clears the error.
-            If GetLastError() = Errors.GCN_OK Then
+            If GetLastError() = Errors.Success Then
                 If m_TextBox.NVALUE < value Then m_TextBox.NVALUE = value
             Else
                 ClearLastError()
@@ -866,9 +866,9 @@ Public Class DNumber
 
             ' Does nothing while an earlier error is pending. An out-of-range value reports an
             ' error and leaves the current value unchanged.
-            If GetLastError() <> Errors.GCN_OK Then Exit Property
+            If GetLastError() <> Errors.Success Then Exit Property
             If Not m_TextBox.IsNumInMinMaxRange(value.d) Then
-                Report_Error(Errors.GCN_CONTROLVALUEORANGE)
+                Report_Error(Errors.ValueOutOfRange)
                 Exit Property
             End If
 

@@ -118,7 +118,7 @@ Public Class DQuestion
 
 
         ' Vertical placement is done first; justification only changes X afterwards.
-        If Me.Justification = DialogJustification.DJ_CENTER Then
+        If Me.Justification = DialogJustification.Center Then
             CenterPrompt()
         Else
             LeftJustPrompt()
@@ -182,7 +182,7 @@ Public Class DQuestion
 
         m_Label.Location = New Point(controlRect.X, centery)
         controlRect = m_Label.Bounds
-        If Me.Justification = DialogJustification.DJ_CENTER Then
+        If Me.Justification = DialogJustification.Center Then
             CenterPrompt()
         Else
             LeftJustPrompt()
@@ -569,7 +569,7 @@ Public Class DQuestion
     ''' Unlike most forwarding properties, this one and Closeable dereference the parent form
     ''' without a null check.
     ''' </summary>
-    Public Property Background() As Color Implements IDialogAttributes.Background
+    Public Property Background() As Color
         Get
             Return ImmediateParentForm.BackColor
         End Get
@@ -586,7 +586,7 @@ Public Class DQuestion
         End Set
     End Property
 
-    Public Property FONTS() As String Implements IDialogAttributes.FONTS
+    Public Property FONTS() As String
         Get
             Return WidgetManagement.WidgetGetFontSpec(m_hFont)
         End Get
@@ -600,27 +600,27 @@ Public Class DQuestion
         End Set
     End Property
 
-    Public Property Justification() As DialogJustification Implements IDialogAttributes.Justification
+    Public Property Justification() As DialogJustification
         Get
             ' Any alignment other than TopLeft reads as centred.
             If m_Label.TextAlign = System.Drawing.ContentAlignment.TopLeft Then
-                Return DialogJustification.DJ_LEFT
+                Return DialogJustification.Left
             Else
-                Return DialogJustification.DJ_CENTER
+                Return DialogJustification.Center
             End If
         End Get
         Set(ByVal value As DialogJustification)
             ' Values other than the two handled cases leave the alignment unchanged.
             Select Case value
-                Case DialogJustification.DJ_CENTER
+                Case DialogJustification.Center
                     m_Label.TextAlign = System.Drawing.ContentAlignment.TopCenter
-                Case DialogJustification.DJ_LEFT
+                Case DialogJustification.Left
                     m_Label.TextAlign = System.Drawing.ContentAlignment.TopLeft
             End Select
         End Set
     End Property
 
-    Public Property Pen() As Color Implements IDialogAttributes.Pen
+    Public Property Pen() As Color
         Get
             Return Me.ForeColor
         End Get
@@ -631,17 +631,17 @@ Public Class DQuestion
     ''' <summary>
     ''' Measured on this control less its padding, not on the form, unlike Width and Height.
     ''' </summary>
-    Public ReadOnly Property InsideHeight() As Integer Implements IDialogAttributes.InsideHeight
+    Public ReadOnly Property InsideHeight() As Integer
         Get
             Return Me.Height - Me.Padding.Vertical
         End Get
     End Property
-    Public ReadOnly Property InsideWidth() As Integer Implements IDialogAttributes.InsideWidth
+    Public ReadOnly Property InsideWidth() As Integer
         Get
             Return Me.Width - Me.Padding.Horizontal
         End Get
     End Property
-    Public Property UserData() As String Implements IDialogAttributes.UserData
+    Public Property UserData() As String
         Get
             Return m_userData
         End Get
@@ -652,7 +652,7 @@ Public Class DQuestion
     ''' <summary>
     ''' When hosted, this reads and writes the form's width, not the control's.
     ''' </summary>
-    Public Overloads Property Width() As Integer Implements IDialogAttributes.Width
+    Public Overloads Property Width() As Integer
         Get
             If ImmediateParentForm IsNot Nothing Then
                 Return (ImmediateParentForm.Width)
@@ -670,7 +670,7 @@ Public Class DQuestion
             End If
         End Set
     End Property
-    Public Overloads Property Height() As Integer Implements IDialogAttributes.Height
+    Public Overloads Property Height() As Integer
         Get
             If ImmediateParentForm IsNot Nothing Then
                 Return (ImmediateParentForm.Height)
@@ -691,7 +691,7 @@ Public Class DQuestion
     ''' <summary>
     ''' When hosted, X and Y move the form; otherwise they move this control within its parent.
     ''' </summary>
-    Public Property X() As Integer Implements IDialogAttributes.X
+    Public Property X() As Integer
         Get
             If ImmediateParentForm IsNot Nothing Then
                 Return (ImmediateParentForm.Location.X)
@@ -706,7 +706,7 @@ Public Class DQuestion
             End If
         End Set
     End Property
-    Public Property Y() As Integer Implements IDialogAttributes.Y
+    Public Property Y() As Integer
         Get
             If ImmediateParentForm IsNot Nothing Then
                 Return (ImmediateParentForm.Location.Y)

@@ -383,7 +383,7 @@ Public Class DString
         End Get
     End Property
 
-    Public Property Maximizable() As Boolean Implements IDialog.Maximizable
+    Public Property Maximizable() As Boolean Implements IDialogAttributes.Maximizable
         Get
             If ImmediateParentForm IsNot Nothing Then
                 Return ImmediateParentForm.Maximizable
@@ -400,7 +400,7 @@ Public Class DString
         End Set
     End Property
 
-    Public Property Minimizable() As Boolean Implements IDialog.Minimizable
+    Public Property Minimizable() As Boolean Implements IDialogAttributes.Minimizable
         Get
             If ImmediateParentForm IsNot Nothing Then
                 Return ImmediateParentForm.Minimizable
@@ -415,7 +415,7 @@ Public Class DString
         End Set
     End Property
 
-    Public Property Movable() As Boolean Implements IDialog.Movable
+    Public Property Movable() As Boolean Implements IDialogAttributes.Movable
         Get
             If ImmediateParentForm IsNot Nothing Then
                 Return ImmediateParentForm.Movable
@@ -430,7 +430,7 @@ Public Class DString
         End Set
     End Property
 
-    Public Property Resizable() As Boolean Implements IDialog.Resizable
+    Public Property Resizable() As Boolean Implements IDialogAttributes.Resizable
         Get
             If ImmediateParentForm IsNot Nothing Then
                 Return ImmediateParentForm.Resizable
@@ -445,7 +445,7 @@ Public Class DString
         End Set
     End Property
 
-    Public Property SystemMenu() As String() Implements IDialog.SystemMenu
+    Public Property SystemMenu() As String() Implements IDialogAttributes.SystemMenu
         Get
             If ImmediateParentForm IsNot Nothing Then
                 Return ImmediateParentForm.SystemMenu
@@ -463,7 +463,7 @@ Public Class DString
     ''' <summary>
     ''' Reads the first menu entry, or an empty string when the menu is empty.
     ''' </summary>
-    Public Property S_SYS_MENU() As String Implements IDialog.S_SYS_MENU
+    Public Property S_SYS_MENU() As String Implements IDialogAttributes.S_SYS_MENU
         Get
             'I need to do this because the dic file may not contain this.
             If Me.SystemMenu.Length = 0 Then Return String.Empty
@@ -479,7 +479,7 @@ Public Class DString
         End Set
     End Property
 
-    Public Property A_SYS_MENU() As String() Implements IDialog.A_SYS_MENU
+    Public Property A_SYS_MENU() As String() Implements IDialogAttributes.A_SYS_MENU
         Get
             Return SystemMenu
         End Get
@@ -488,7 +488,7 @@ Public Class DString
         End Set
     End Property
 
-    Public ReadOnly Property SystemMenuCount() As Integer Implements IDialog.SystemMenuCount
+    Public ReadOnly Property SystemMenuCount() As Integer Implements IDialogAttributes.SystemMenuCount
         Get
             If ImmediateParentForm IsNot Nothing Then
                 Return ImmediateParentForm.SystemMenuCount
@@ -498,7 +498,7 @@ Public Class DString
         End Get
     End Property
 
-    Public ReadOnly Property SystemMenuEvent() As Integer Implements IDialog.SystemMenuEvent
+    Public ReadOnly Property SystemMenuEvent() As Integer Implements IDialogAttributes.SystemMenuEvent
         Get
             If ImmediateParentForm IsNot Nothing Then
                 Return ImmediateParentForm.SystemMenuEvent
@@ -508,7 +508,7 @@ Public Class DString
         End Get
     End Property
 
-    Public Property Title() As String Implements IDialog.Title
+    Public Property Title() As String Implements IDialogAttributes.Title
         Get
             If ImmediateParentForm IsNot Nothing Then
                 Return ImmediateParentForm.Title
@@ -544,7 +544,7 @@ Public Class DString
         Me.PerformLayout()
     End Sub
 
-    Public Property Attribute(ByVal name As String) As Object Implements IDialogAttributes.Attribute
+    Public Property Attribute(ByVal name As String) As Object Implements IDialog.Attribute
         Get
             Return WidgetControl.WidgetSharedLibrary.Attribute(Me, name)
         End Get
@@ -578,13 +578,13 @@ Public Class DString
         Me.ImmediateParentForm.AdjustBPSize()
     End Sub
 
-    Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements IDialogAttributes.AttributeType
+    Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements IDialog.AttributeType
         Get
             Return WidgetControl.WidgetSharedLibrary.AttributeType(Me, name)
         End Get
     End Property
 
-    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements IDialogAttributes.HasAttribute
+    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements IDialog.HasAttribute
         Get
             Return WidgetControl.WidgetSharedLibrary.HasAttribute(Me, name)
         End Get

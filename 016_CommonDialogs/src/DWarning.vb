@@ -128,7 +128,7 @@ Public Class DWarning
         promptRect = m_Label.Bounds
 
         ' Justification is read back from the label's TextAlign.
-        If Me.Justification = DialogJustification.Centre Then
+        If Me.Justification = DialogJustification.Center Then
             CenterPrompt()
         Else
             LeftJustPrompt()
@@ -171,7 +171,7 @@ Public Class DWarning
         If imageTopwardAdjust + labelRect.Height < imageRect.Bottom + 5 Then imageTopwardAdjust += imageRect.Bottom + 5 - (imageTopwardAdjust + labelRect.Height)
         m_Label.Location = New Point(labelRect.X, imageTopwardAdjust)
         labelRect = m_Label.Bounds
-        If Me.Justification = DialogJustification.Centre Then
+        If Me.Justification = DialogJustification.Center Then
             CenterPrompt()
         Else
             LeftJustPrompt()
@@ -255,7 +255,7 @@ Public Class DWarning
     '
     ' --------------------------------------------------------------------------------
     ' Shared Properties
-    Private ReadOnly Property ImmediateParentForm() As WidgetDialog Implements IDialog.ImmediateParentForm
+    Private ReadOnly Property ImmediateParentForm() As WidgetDialog
         Get
             ' This returns Nothing when the control is not on a form or the form is not a
             ' WidgetDialog. Members that do not check for Nothing need a WidgetDialog host.
@@ -263,7 +263,7 @@ Public Class DWarning
         End Get
     End Property
 
-    Public Property Maximizable() As Boolean Implements IDialog.Maximizable
+    Public Property Maximizable() As Boolean Implements IDialogAttributes.Maximizable
         Get
             Return Me.ImmediateParentForm IsNot Nothing AndAlso Me.ImmediateParentForm.Maximizable
         End Get
@@ -272,7 +272,7 @@ Public Class DWarning
         End Set
     End Property
 
-    Public Property Minimizable() As Boolean Implements IDialog.Minimizable
+    Public Property Minimizable() As Boolean Implements IDialogAttributes.Minimizable
         Get
             Return Me.ImmediateParentForm IsNot Nothing AndAlso Me.ImmediateParentForm.Minimizable
         End Get
@@ -281,7 +281,7 @@ Public Class DWarning
         End Set
     End Property
 
-    Public Property Movable() As Boolean Implements IDialog.Movable
+    Public Property Movable() As Boolean Implements IDialogAttributes.Movable
         Get
             Return Me.ImmediateParentForm IsNot Nothing AndAlso Me.ImmediateParentForm.Movable
         End Get
@@ -290,7 +290,7 @@ Public Class DWarning
         End Set
     End Property
 
-    Public Property Resizable() As Boolean Implements IDialog.Resizable
+    Public Property Resizable() As Boolean Implements IDialogAttributes.Resizable
         Get
             Return Me.ImmediateParentForm IsNot Nothing AndAlso Me.ImmediateParentForm.Resizable
         End Get
@@ -299,7 +299,7 @@ Public Class DWarning
         End Set
     End Property
 
-    Public Property SystemMenu() As String() Implements IDialog.SystemMenu
+    Public Property SystemMenu() As String() Implements IDialogAttributes.SystemMenu
         Get
             If Me.ImmediateParentForm IsNot Nothing Then
                 Return Me.ImmediateParentForm.SystemMenu
@@ -312,7 +312,7 @@ Public Class DWarning
         End Set
     End Property
     '
-    Public Property S_SYS_MENU() As String Implements IDialog.S_SYS_MENU
+    Public Property S_SYS_MENU() As String Implements IDialogAttributes.S_SYS_MENU
         Get
             ' This needs a host with a non-Nothing SystemMenu. An empty menu reads as
             ' String.Empty, and otherwise only the first entry is returned.
@@ -330,7 +330,7 @@ Public Class DWarning
         End Set
     End Property
     '
-    Public Property A_SYS_MENU() As String() Implements IDialog.A_SYS_MENU
+    Public Property A_SYS_MENU() As String() Implements IDialogAttributes.A_SYS_MENU
         Get
             Return Me.SystemMenu
         End Get
@@ -339,7 +339,7 @@ Public Class DWarning
         End Set
     End Property
     '
-    Public ReadOnly Property SystemMenuCount() As Integer Implements IDialog.SystemMenuCount
+    Public ReadOnly Property SystemMenuCount() As Integer Implements IDialogAttributes.SystemMenuCount
         Get
             If Me.ImmediateParentForm IsNot Nothing Then
                 Return Me.ImmediateParentForm.SystemMenuCount
@@ -349,7 +349,7 @@ Public Class DWarning
         End Get
     End Property
     '
-    Public ReadOnly Property SystemMenuEvent() As Integer Implements IDialog.SystemMenuEvent
+    Public ReadOnly Property SystemMenuEvent() As Integer Implements IDialogAttributes.SystemMenuEvent
         Get
             If Me.ImmediateParentForm IsNot Nothing Then
                 Return Me.ImmediateParentForm.SystemMenuEvent
@@ -360,7 +360,7 @@ Public Class DWarning
         End Get
     End Property
     '
-    Public Property Title() As String Implements IDialog.Title
+    Public Property Title() As String Implements IDialogAttributes.Title
         Get
             If Me.ImmediateParentForm IsNot Nothing Then
                 Return Me.ImmediateParentForm.Title
@@ -481,7 +481,7 @@ Public Class DWarning
     '
     ' Shared Properties
     '
-    Public Property Background() As System.Drawing.Color Implements IDialog.Background
+    Public Property Background() As System.Drawing.Color
         Get
             Return Me.ImmediateParentForm.BackColor
         End Get
@@ -490,7 +490,7 @@ Public Class DWarning
         End Set
     End Property
     '
-    Public Property Closeable() As Boolean Implements IDialog.Closeable
+    Public Property Closeable() As Boolean
         Get
             Return Me.ImmediateParentForm.Closeable
         End Get
@@ -499,7 +499,7 @@ Public Class DWarning
         End Set
     End Property
     '
-    Public Property FONTS() As String Implements IDialog.FONTS
+    Public Property FONTS() As String
         Get
             ' This reports only a font set through FONTS. A font applied through Attribute("FONT")
             ' does not update m_hFont.
@@ -514,18 +514,18 @@ Public Class DWarning
         End Set
     End Property
     '
-    Public Property Justification() As WidgetControl.DialogJustification Implements WidgetControl.IDialog.Justification
+    Public Property Justification() As WidgetControl.DialogJustification
         Get
             ' Any alignment other than TopLeft reads as Centre.
             If m_Label.TextAlign = ContentAlignment.TopLeft Then
                 Return DialogJustification.Left
             Else
-                Return DialogJustification.Centre
+                Return DialogJustification.Center
             End If
         End Get
         Set(ByVal value As WidgetControl.DialogJustification)
             Select Case value
-                Case DialogJustification.Centre
+                Case DialogJustification.Center
                     m_Label.TextAlign = ContentAlignment.TopCenter
                 Case DialogJustification.Left
                     m_Label.TextAlign = ContentAlignment.TopLeft
@@ -535,7 +535,7 @@ Public Class DWarning
         End Set
     End Property
     '
-    Public Property Pen() As System.Drawing.Color Implements IDialog.Pen
+    Public Property Pen() As System.Drawing.Color
         Get
             Return Me.ForeColor
         End Get
@@ -544,7 +544,7 @@ Public Class DWarning
         End Set
     End Property
     '
-    Public ReadOnly Property InsideHeight() As Integer Implements IDialog.InsideHeight
+    Public ReadOnly Property InsideHeight() As Integer
         Get
             ' This uses the control's own size and padding, whereas Width and Height report the
             ' host form's size.
@@ -552,13 +552,13 @@ Public Class DWarning
         End Get
     End Property
     '
-    Public ReadOnly Property InsideWidth() As Integer Implements IDialog.InsideWidth
+    Public ReadOnly Property InsideWidth() As Integer
         Get
             Return (Me.Width - Me.Padding.Horizontal)
         End Get
     End Property
     '
-    Public Property UserData() As String Implements IDialog.UserData
+    Public Property UserData() As String
         Get
             Return m_userData
         End Get
@@ -567,7 +567,7 @@ Public Class DWarning
         End Set
     End Property
     '
-    Public Overloads Property Width() As Integer Implements IDialog.Width
+    Public Overloads Property Width() As Integer
         Get
             If Me.ImmediateParentForm IsNot Nothing Then
                 Return Me.ImmediateParentForm.Width
@@ -587,7 +587,7 @@ Public Class DWarning
         End Set
     End Property
     '
-    Public Overloads Property Height() As Integer Implements IDialog.Height
+    Public Overloads Property Height() As Integer
         Get
             If Me.ImmediateParentForm IsNot Nothing Then
                 Return Me.ImmediateParentForm.Height
@@ -605,7 +605,7 @@ Public Class DWarning
         End Set
     End Property
     '
-    Public Property X() As Integer Implements IDialog.X
+    Public Property X() As Integer
         Get
             If Me.ImmediateParentForm IsNot Nothing Then
                 Return Me.ImmediateParentForm.Location.X
@@ -623,7 +623,7 @@ Public Class DWarning
         End Set
     End Property
     '
-    Public Property Y() As Integer Implements IDialog.Y
+    Public Property Y() As Integer
         Get
             If Me.ImmediateParentForm IsNot Nothing Then
                 Return Me.ImmediateParentForm.Location.Y
