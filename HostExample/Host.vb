@@ -10,6 +10,7 @@ Imports System.Threading
 ''' drives the widgets by lines read from standard input:
 '''   attr=value   sets an attribute through the system widget ("*" addresses the system widget)
 '''   attr?        prints the attribute's value
+'''   dialog TYPE attr=value ...   shows a common dialog and prints its result
 '''   quit         closes the program (as does the end of input)
 ''' Each logged event is printed as "EVENT widget event", each reported error as
 ''' "ERROR number name".
@@ -49,7 +50,9 @@ Public Module Host
     ''' </summary>
     Public Sub Command(ByVal text As String)
         Try
-            If text.EndsWith("?") Then
+            If text.StartsWith("dialog ") Then
+                ShowCommonDialog(text.Substring(7))
+            ElseIf text.EndsWith("?") Then
                 Dim name As String = text.Substring(0, text.Length - 1).Trim()
                 If Not s_system.HasAttribute(name) Then
                     WidgetManagement.Report_Error(Errors.UndefinedWidgetAttribute)
@@ -74,6 +77,53 @@ Public Module Host
             End While
             Console.Error.WriteLine("failed: " & ex.Message)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Shows the common dialog whose WidgetName is TYPE, in the order the dialogs require: the
+    ''' dialog, its WidgetDialog, the buttons, the given attributes, FinalizeLayout, ShowDialog. Then
+    ''' prints the button chosen and the dialog's result attributes.
+    ''' </summary>
+    Private Sub ShowCommonDialog(ByVal text As String)
+        Dim words() As String = text.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+        Dim dialogType As Type = GetType(CommonDialogs.DError).Assembly.GetTypes().FirstOrDefault(
+            Function(t) GetType(IDialog).IsAssignableFrom(t) AndAlso
+                String.Equals(CStr(t.GetProperty("WidgetName").GetValue(Nothing, Nothing)), words(0), StringComparison.OrdinalIgnoreCase))
+        If dialogType Is Nothing Then
+            WidgetManagement.Report_Error(Errors.UndefinedDialogType)
+            Return
+        End If
+        Dim given As New List(Of KeyValuePair(Of String, String))
+        For Each word As String In words.Skip(1)
+            If word.Contains("=") OrElse given.Count = 0 Then
+                given.Add(New KeyValuePair(Of String, String)(word.Substring(0, Math.Max(0, word.IndexOf("="c))), word.Substring(word.IndexOf("="c) + 1)))
+            Else
+                given(given.Count - 1) = New KeyValuePair(Of String, String)(given(given.Count - 1).Key, given(given.Count - 1).Value & " " & word)
+            End If
+        Next
+        Dim d As IDialog = CType(Activator.CreateInstance(dialogType), IDialog)
+        Using frame As New WidgetDialog()
+            frame.AddDDialogControl(CType(d, Control))
+            d.DialogButtons = d.DefaultButtons
+            d.DefaultButton = d.DefaultButton
+            For Each attr As KeyValuePair(Of String, String) In given
+                d(attr.Key) = ToType(attr.Value, d.AttributeType(attr.Key))
+            Next
+            d.FinalizeLayout()
+            frame.ShowDialog()
+            Console.WriteLine(frame.GetSelectedButton())
+            Dim results() As String = {"Value"}
+            Select Case words(0).ToUpperInvariant()
+                Case "COMBO" : results = {"Selection", "Text"}
+                Case "FILE" : results = {"Selection"}
+                Case "LIST" : results = {"Selection", If(CBool(d("MultiSelect")), "SELECTEDITEMS", "SELECTEDITEM")}
+                Case "NUMBER", "KEYPAD", "STRING"
+                Case Else : results = {}
+            End Select
+            For Each name As String In results
+                Console.WriteLine(name & " " & Show(d(name)))
+            Next
+        End Using
     End Sub
 
     ''' <summary>
