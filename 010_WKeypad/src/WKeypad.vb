@@ -15,6 +15,39 @@ Partial Public Class WKeypad
     '   (when you set up a like property - the items don't destroy the users choice)
     Private m_Initializing As Boolean
 
+    Public Sub New()
+        MyBase.New()
+        InitializeComponent()
+        m_PassEvents = True
+        VisibleProperties = New String() {"Background", "Border", "CheckForDone", "Closeable", "Columns", _
+            "ErrorState", "Focus", "FONTS", "Format", "FormatLength", "Height", "HelpFile", "HelpTopic", _
+            "Increment", "InsideHeight", "InsideWidth", "KeyBackground", "KeyPen", "LastGoodValue", _
+            "Maximizable", "Maximum", "MaximumLength", "Minimizable", "Minimum", "Modified", "Movable", _
+            "NVALUE", "Pen", "RealNotation", "RealResolution", "Resizable", "RestoreScreen", "ShowEdit", _
+            "StackingOrder", "SVALUE", "SystemMenu", "SystemMenuCount", "SystemMenuEvent", "TextLength", _
+            "Title", "UserData", "Value", "Version", "Visible", "Width", "X", "Y"}
+        ' A fresh control is RealScientific (numTypes 0), so it validates with that pattern.
+        m_RegExString = m_RegExRealScientific
+        ' SetText fills {0} with FormatLength (the width) and {1} with RealResolution. A custom
+        ' exponent format is used for the real notations because the standard "E" one writes
+        ' "E+003", which the real patterns refuse; it cannot take RealResolution as a digit count.
+        ' Integers are zero-filled by "D" (SetText does not turn their padding into zeros).
+        m_FormatRealScientific = "{{0,{0}:0.################E0}}"
+        m_DefaultRealScientific = m_FormatRealScientific
+        m_FormatRealEngineering = m_FormatRealScientific
+        m_FormatRealFixed = "{{0,{0}:F{1}}}"
+        m_FormatShortInteger = "{{0:D{0}}}"
+        m_FormatInteger = "{{0:D{0}}}"
+        m_FormatBinary = "{{0,{0}}}"
+        m_FormatOctal = "{{0,{0}}}"
+        m_FormatHexadecimal = "{{0,{0}}}"
+    End Sub
+
+    Public Sub New(ByVal DoEvents As Boolean)
+        Me.New()
+        m_PassEvents = DoEvents
+    End Sub
+
 
     Public Sub Initialize() Implements IWidget.Initialize
         ' The title defaults to the class name, "WKeypad".
@@ -52,7 +85,7 @@ Partial Public Class WKeypad
     '--------------------------------------------------------------------------------
     Private VisibleProperties As String()
 
-    Property Attribute(ByVal name As String) As Object Implements IGenericAttributes.Attribute
+    Property Attribute(ByVal name As String) As Object Implements IWidget.Attribute
         Get
             Return WidgetSharedLibrary.Attribute(Me, name)
         End Get
@@ -61,13 +94,13 @@ Partial Public Class WKeypad
         End Set
     End Property
 
-    ReadOnly Property AttributeType(ByVal name As String) As Type Implements IGenericAttributes.AttributeType
+    ReadOnly Property AttributeType(ByVal name As String) As Type Implements IWidget.AttributeType
         Get
             Return WidgetSharedLibrary.AttributeType(Me, name)
         End Get
     End Property
 
-    ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements IGenericAttributes.HasAttribute
+    ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements IWidget.HasAttribute
         Get
             Return WidgetSharedLibrary.HasAttribute(Me, name)
         End Get
@@ -80,7 +113,7 @@ Partial Public Class WKeypad
     End Property
 
     Public Function AddToParent(ByVal parent As Object) As Errors Implements IWidget.AddToParent
-        Return Errors.NOT_IMPLEMENTED
+        Return Errors.ParentWidgetDoesNotSupportChild
     End Function
 
     ' The names of the properties shown in the property sheet.
@@ -171,7 +204,7 @@ Partial Public Class WKeypad
 
 
     ' The background color of the control.
-    Public Property Background() As System.Drawing.Color Implements WidgetControl.IDialogAttributes.Background
+    Public Property Background() As System.Drawing.Color Implements WidgetControl.IGenericAttributes.Background
         Get
             Return Me.BackColor
         End Get
@@ -180,24 +213,22 @@ Partial Public Class WKeypad
         End Set
     End Property
 
-    ' Reads whether the control has a single border. Setting it gives the containing form
-    ' application focus.
-    Public Property Border() As Boolean Implements WidgetControl.IDialogAttributes.Border
+    ' Whether the control has a single border.
+    Public Property Border() As Boolean Implements WidgetControl.IGenericAttributes.Border
         Get
             Return Me.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         End Get
         Set(ByVal Value As Boolean)
-            Dim cf As ContainedForm = TryCast(Me.ImmediateParentForm, ContainedForm)
-            If cf IsNot Nothing Then
-                cf.ApplicationFocus = Value
-            ElseIf Value Then
-                Me.ImmediateParentForm.Focus()
+            If Value Then
+                Me.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+            Else
+                Me.BorderStyle = System.Windows.Forms.BorderStyle.None
             End If
         End Set
     End Property
 
     ' True if the control currently has the focus.
-    Public Property Focus() As Boolean Implements WidgetControl.IDialogAttributes.Focus
+    Public Property Focus() As Boolean Implements WidgetControl.IGenericAttributes.Focus
         Get
             Return MyBase.Focused
         End Get
@@ -213,7 +244,7 @@ Partial Public Class WKeypad
     End Property
 
     ' The control's full height.
-    Public Property Height() As Integer Implements WidgetControl.IDialogAttributes.Height
+    Public Property Height() As Integer Implements WidgetControl.IGenericAttributes.Height
         Get
             Return WidgetSharedLibrary.DialogHeight(Me)
         End Get
@@ -224,7 +255,7 @@ Partial Public Class WKeypad
 
     ' The name of the Windows help file (including its path) that is to be associated with the control.
     Private m_helpFile As String
-    Public Property HelpFile() As String Implements WidgetControl.IDialogAttributes.HelpFile
+    Public Property HelpFile() As String Implements WidgetControl.IGenericAttributes.HelpFile
         Get
             Return m_helpFile
         End Get
@@ -235,7 +266,7 @@ Partial Public Class WKeypad
 
     ' The help file keyword associated with the control.
     Private m_helpTopic As String
-    Public Property HelpTopic() As String Implements WidgetControl.IDialogAttributes.HelpTopic
+    Public Property HelpTopic() As String Implements WidgetControl.IGenericAttributes.HelpTopic
         Get
             Return Me.m_helpTopic
         End Get
@@ -245,7 +276,7 @@ Partial Public Class WKeypad
     End Property
 
     ' The inside height of the control's client area.
-    Public ReadOnly Property InsideHeight() As Integer Implements WidgetControl.IDialogAttributes.InsideHeight
+    Public ReadOnly Property InsideHeight() As Integer Implements WidgetControl.IGenericAttributes.InsideHeight
         Get
             ' For a level 0 widget, return height of the parent form
             InsideHeight = Me.ClientSize.Height
@@ -256,7 +287,7 @@ Partial Public Class WKeypad
     End Property
 
     ' The inside width of the control's client area.
-    Public ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IDialogAttributes.InsideWidth
+    Public ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IGenericAttributes.InsideWidth
         Get
             ' For a level 0 widget, return width of the parent form
             InsideWidth = Me.ClientSize.Width
@@ -267,7 +298,7 @@ Partial Public Class WKeypad
     End Property
 
     ' Restoring the background on moves is not supported.
-    Public Property RestoreScreen() As Boolean Implements WidgetControl.IDialogAttributes.RestoreScreen
+    Public Property RestoreScreen() As Boolean Implements WidgetControl.IGenericAttributes.RestoreScreen
         Get
             Return False
         End Get
@@ -276,7 +307,7 @@ Partial Public Class WKeypad
     End Property
 
     ' The control's position in the z-order of its parent's controls.
-    Public Property StackingOrder() As Integer Implements WidgetControl.IDialogAttributes.StackingOrder
+    Public Property StackingOrder() As Integer Implements WidgetControl.IGenericAttributes.StackingOrder
         Get
             ' Without a parent, the getter falls through and returns 0, the Integer default, which
             ' is also the front-most index.
@@ -291,7 +322,7 @@ Partial Public Class WKeypad
 
     ' This property allows the user to save and restore data in the control.
     Private m_userData As String
-    Public Property UserData() As String Implements WidgetControl.IDialogAttributes.UserData
+    Public Property UserData() As String Implements WidgetControl.IGenericAttributes.UserData
         Get
             Return Me.m_userData
         End Get
@@ -302,14 +333,14 @@ Partial Public Class WKeypad
 
     ' The version string of the control.
     Private Const m_Version As String = "10.0"
-    Public ReadOnly Property Version() As String Implements WidgetControl.IDialogAttributes.Version
+    Public ReadOnly Property Version() As String Implements WidgetControl.IGenericAttributes.Version
         Get
             Return m_Version
         End Get
     End Property
 
     ' When True, the control is currently visible; otherwise the window is not displayed.
-    Public Property Visible() As Boolean Implements WidgetControl.IDialogAttributes.Visible
+    Public Property Visible() As Boolean Implements WidgetControl.IGenericAttributes.Visible
         Get
             Return MyBase.Visible
         End Get
@@ -319,7 +350,7 @@ Partial Public Class WKeypad
     End Property
 
     ' The control's full width.
-    Public Property Width() As Integer Implements WidgetControl.IDialogAttributes.Width
+    Public Property Width() As Integer Implements WidgetControl.IGenericAttributes.Width
         Get
             Return WidgetSharedLibrary.DialogWidth(Me)
         End Get
@@ -329,7 +360,7 @@ Partial Public Class WKeypad
     End Property
 
     ' The horizontal location of the upper-left corner of the control.
-    Public Property X() As Integer Implements WidgetControl.IDialogAttributes.X
+    Public Property X() As Integer Implements WidgetControl.IGenericAttributes.X
         Get
             Return WidgetSharedLibrary.DialogX(Me)
         End Get
@@ -339,7 +370,7 @@ Partial Public Class WKeypad
     End Property
 
     ' The vertical location of the upper-left corner of the control.
-    Public Property Y() As Integer Implements WidgetControl.IDialogAttributes.Y
+    Public Property Y() As Integer Implements WidgetControl.IGenericAttributes.Y
         Get
             Return WidgetSharedLibrary.DialogY(Me)
         End Get
@@ -399,7 +430,7 @@ Partial Public Class WKeypad
     End Property
 
     ' Gets the first system menu item; setting it replaces the menu with a single item
-    Public Property S_SYS_MENU() As String
+    Public Property S_SYS_MENU() As String Implements WidgetControl.IDialogAttributes.S_SYS_MENU
         Get
             If SystemMenu.Length = 0 Then Return String.Empty
             Return SystemMenu(0)
@@ -412,7 +443,7 @@ Partial Public Class WKeypad
     End Property
 
     ' Gets/sets the system menu items as an array
-    Public Property A_SYS_MENU() As String()
+    Public Property A_SYS_MENU() As String() Implements WidgetControl.IDialogAttributes.A_SYS_MENU
         Get
             Return SystemMenu
         End Get
@@ -644,7 +675,7 @@ Partial Public Class WKeypad
                 ' When the name is not recognized and SysID is above 0, Value is taken as an index
                 ' into m_FORMAT. GetFormat returns an empty string for a bad index or an unset
                 ' table, and SetNumberFormat rejects the empty string, so that path also ends in
-                ' ERR_INVALID_DATA.
+                ' InvalidValue.
                 If SysID > 0 Then
                     'legacy method
                     Dim sVal As String = String.Empty
@@ -656,11 +687,11 @@ Partial Public Class WKeypad
                     bSetOk = SetNumberFormat(sVal)
                     If Not bSetOk Then
                         'new method
-                        WidgetManagement.Report_Error(Errors.ERR_INVALID_DATA)
+                        WidgetManagement.Report_Error(Errors.InvalidValue)
                         Exit Property
                     End If
                 Else
-                    WidgetManagement.Report_Error(Errors.ERR_INVALID_DATA)
+                    WidgetManagement.Report_Error(Errors.InvalidValue)
                     Exit Property
                 End If
             End If
@@ -746,7 +777,7 @@ Partial Public Class WKeypad
         Set(ByVal Value As Integer)
             If Value < 0 Or Value > m_RealFormatLenMax Then
                 'ERROR!
-                WidgetManagement.Report_Error(Errors.ERR_INVALID_DATA)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
             End If
 
             m_FormatLength = Value
@@ -876,7 +907,7 @@ Partial Public Class WKeypad
             If Me.IsNumInMaxRange(Value) Then
                 m_Maximum = Value
             Else
-                WidgetManagement.Report_Error(Errors.ERR_INVALID_DATA)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
             End If
         End Set
     End Property
@@ -912,7 +943,7 @@ Partial Public Class WKeypad
         Set(ByVal Value As Integer)
             If Value < 0 Or Value > m_RealFormatLenMax Then
                 'ERROR!
-                WidgetManagement.Report_Error(Errors.ERR_INVALID_DATA)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
             End If
 
             m_MaximumLength = Value
@@ -933,7 +964,7 @@ Partial Public Class WKeypad
             If Me.IsNumInMinRange(Value) Then
                 m_Minimum = Value
             Else
-                WidgetManagement.Report_Error(Errors.ERR_INVALID_DATA)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
             End If
         End Set
     End Property
@@ -973,7 +1004,7 @@ Partial Public Class WKeypad
 
     Public Property Pen() As Color
         Get
-            Return Me.ForeColor
+            Return m_ValueText.ForeColor
         End Get
         Set(ByVal Value As Color)
             m_ValueText.ForeColor = Value
@@ -1001,7 +1032,7 @@ Partial Public Class WKeypad
                         m_RegExString = m_RegExRealFixed
                         m_numType = WKeypad.numTypes.RealFixed
                     Case Else
-                        WidgetManagement.Report_Error(Errors.ERR_INVALID_DATA)
+                        WidgetManagement.Report_Error(Errors.InvalidValue)
                 End Select
                 If Not (m_Initializing) Then
                     SetText(Val)
@@ -1019,7 +1050,7 @@ Partial Public Class WKeypad
             ' Only 0 to 16 is accepted; outside that range the old value stays.
             If Value < 0 Or Value > 16 Then
                 'ERROR!
-                WidgetManagement.Report_Error(Errors.ERR_INVALID_DATA)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
                 Exit Property
             End If
             m_RealResolution = Value
@@ -1086,7 +1117,7 @@ Partial Public Class WKeypad
             ' confused with an older one. On failure, Value is left unchanged.
             WidgetManagement.ClearLastError()
             Dim num As New Number(CType(value, Object))
-            If WidgetManagement.GetLastError <> Errors.NO_ERROR_SET Then
+            If WidgetManagement.GetLastError <> Errors.Success Then
                 Exit Property
             End If
             ' Out-of-range values are reported and not stored; in-range ones go through Value,
@@ -1094,7 +1125,7 @@ Partial Public Class WKeypad
             If Me.IsNumInMinMaxRange(num.d) Then
                 Me.Value = num
             Else
-                WidgetManagement.Report_Error(Errors.ERR_INVALID_DATA)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
             End If
 
         End Set
@@ -1111,13 +1142,13 @@ Partial Public Class WKeypad
         Set(ByVal value As String)
             WidgetManagement.ClearLastError()
             Dim Num As New Number(CType(value, Object))
-            If WidgetManagement.GetLastError <> Errors.NO_ERROR_SET Then
+            If WidgetManagement.GetLastError <> Errors.Success Then
                 Exit Property
             End If
             If Me.IsNumInMinMaxRange(Num.d) Then
                 Me.Value = Num
             Else
-                WidgetManagement.Report_Error(Errors.ERR_INVALID_DATA)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
             End If
         End Set
     End Property
@@ -1204,7 +1235,7 @@ Partial Public Class WKeypad
                 ' shows as "1A".
                 m_ValueText.Text = String.Format(Format, Convert.ToString(iNum, 16)).ToUpper.Replace(" "c, "0"c)
             Case Else
-                WidgetManagement.Report_Error(Errors.ERR_INVALID_DATA)
+                WidgetManagement.Report_Error(Errors.InvalidValue)
         End Select
 
     End Sub
@@ -1522,7 +1553,7 @@ Partial Public Class WKeypad
         End Select
     End Sub
 
-    Private Sub WKeypad_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub WKeypad_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Configure the keys for the current numeric type
         Me.ConfigureButtonPanel(m_numType)
         'Focus on the m_ValueText text box
@@ -1640,7 +1671,7 @@ Partial Public Class WKeypad
         End If
     End Sub
 
-    Private Sub WKeypad_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub WKeypad_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseClick
         If e.Button = Windows.Forms.MouseButtons.Right AndAlso WidgetManagement.ShowContextHelpOnRightClick() Then
             Call WidgetSharedLibrary.ShowContextHelp(Me, WidgetName)
         End If
@@ -1695,7 +1726,7 @@ Partial Public Class WKeypad
         End If
     End Sub
 
-    Private Sub WKeypad_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub WKeypad_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.LostFocus
         If CheckForDone Then
             Select Case ValidateNumber()
                 Case ValidateReturnTypes.ValidNumber
@@ -1710,7 +1741,7 @@ Partial Public Class WKeypad
         End If
     End Sub
 
-    Private Sub WKeypad_Enter(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub WKeypad_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Enter
         ' Selecting everything means the first key pressed replaces the old entry.
         m_ValueText.SelectAll()
         m_ValueText.Focus()
