@@ -537,7 +537,7 @@ Public Class DCombo
     ''' The getter returns only the first entry; the setter replaces the whole menu with a one-item
     ''' array.
     ''' </summary>
-    Public Property S_SYS_MENU() As String
+    Public Property S_SYS_MENU() As String Implements IDialogAttributes.S_SYS_MENU
         Get
             ' shortcut
             If SystemMenu.Length = 0 Then
@@ -552,7 +552,7 @@ Public Class DCombo
             SystemMenu = strings.ToArray
         End Set
     End Property
-    Public Property A_SYS_MENU() As String()
+    Public Property A_SYS_MENU() As String() Implements IDialogAttributes.A_SYS_MENU
         Get
             ' shortcut
             Return SystemMenu

@@ -441,7 +441,7 @@ Public Class DError
         End Set
     End Property
 
-    Public Property S_SYS_MENU() As String
+    Public Property S_SYS_MENU() As String Implements IDialogAttributes.S_SYS_MENU
         Get
             If SystemMenu.Length = 0 Then
                 Return String.Empty
@@ -457,7 +457,7 @@ Public Class DError
         End Set
     End Property
 
-    Public Property A_SYS_MENU() As String()
+    Public Property A_SYS_MENU() As String() Implements IDialogAttributes.A_SYS_MENU
         Get
             Return SystemMenu
         End Get

@@ -313,7 +313,7 @@ Public Class DFile
     End Property
 
     Public Property S_SYS_MENU() As String _
-        Implements WidgetControl.IDialog.S_SYS_MENU
+        Implements WidgetControl.IDialogAttributes.S_SYS_MENU
         Get
             ' An empty menu reads as an empty string; otherwise the first entry is returned.
             If (SystemMenu.Length = 0) Then Return String.Empty
@@ -328,7 +328,7 @@ Public Class DFile
     End Property
 
     Public Property A_SYS_MENU() As String() _
-    Implements WidgetControl.IDialog.A_SYS_MENU
+    Implements WidgetControl.IDialogAttributes.A_SYS_MENU
         Get
             Return SystemMenu
         End Get

@@ -349,7 +349,7 @@ Public Class DInformation
             End If
         End Set
     End Property
-    Public Property S_SYS_MENU() As String
+    Public Property S_SYS_MENU() As String Implements IDialogAttributes.S_SYS_MENU
         Get
             ' This reads the host's menu, so a host is required here.
             If SystemMenu.Length = 0 Then Return String.Empty
@@ -362,7 +362,7 @@ Public Class DInformation
             SystemMenu = array.ToArray
         End Set
     End Property
-    Public Property A_SYS_MENU() As String()
+    Public Property A_SYS_MENU() As String() Implements IDialogAttributes.A_SYS_MENU
         Get
             Return SystemMenu
         End Get
@@ -391,7 +391,7 @@ Public Class DInformation
             End If
         End Set
     End Property
-    Public Overloads Property Attribute(ByVal name As String) As Object
+    Public Overloads Property Attribute(ByVal name As String) As Object Implements IBPlusBase.Attribute
         Get
             Attribute = WidgetSharedLibrary.Attribute(Me, name)
         End Get
@@ -421,12 +421,12 @@ Public Class DInformation
         m_Label.Location = New Point(68, 15)
         ImmediateParentForm.AdjustBPSize()
     End Sub
-    Public Overloads ReadOnly Property AttributeType(ByVal name As String) As Type
+    Public Overloads ReadOnly Property AttributeType(ByVal name As String) As Type Implements IBPlusBase.AttributeType
         Get
             AttributeType = WidgetSharedLibrary.AttributeType(Me, name)
         End Get
     End Property
-    Public Overloads ReadOnly Property HasAttribute(ByVal name As String) As Boolean
+    Public Overloads ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements IBPlusBase.HasAttribute
         Get
             HasAttribute = WidgetSharedLibrary.HasAttribute(Me, name)
         End Get

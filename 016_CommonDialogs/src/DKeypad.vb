@@ -563,7 +563,7 @@ Public Class DKeypad
     ''' <summary>
     ''' Layout is suspended so all the moves apply in one layout pass.
     ''' </summary>
-    Public Sub FinalizeLayout()
+    Public Sub FinalizeLayout() Implements WidgetControl.IDialog.FinalizeLayout
         Me.SuspendLayout()
 
         ' The host's AutoSize picks the path. Setting Width or Height turns AutoSize off, which

@@ -590,7 +590,7 @@ Public Class DNumber
 
 #Region " Members Specific to Widgets "
 
-    Public Sub FinalizeLayout()
+    Public Sub FinalizeLayout() Implements IDialog.FinalizeLayout
 
         ' Layout is suspended while both controls are repositioned, then applied once.
         Me.SuspendLayout()

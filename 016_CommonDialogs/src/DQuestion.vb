@@ -387,7 +387,7 @@ Public Class DQuestion
     End Property
 
     'dynamic properties
-    Public Property S_SYS_MENU() As String
+    Public Property S_SYS_MENU() As String Implements IDialogAttributes.S_SYS_MENU
         Get
             ' Only the first menu entry is returned, and an empty menu gives an empty string.
             If SystemMenu.Length = 0 Then
@@ -404,7 +404,7 @@ Public Class DQuestion
         End Set
     End Property
 
-    Public Property A_SYS_MENU() As String()
+    Public Property A_SYS_MENU() As String() Implements IDialogAttributes.A_SYS_MENU
         Get
             Return SystemMenu
         End Get
@@ -452,7 +452,7 @@ Public Class DQuestion
 #End Region
 
 #Region "ICustomTypeDescriptor"
-    Public Property Attribute(ByVal name As String) As Object
+    Public Property Attribute(ByVal name As String) As Object Implements IBPlusBase.Attribute
         Get
             Return WidgetControl.WidgetSharedLibrary.Attribute(Me, name)
         End Get
@@ -483,13 +483,13 @@ Public Class DQuestion
         ImmediateParentForm.AdjustBPSize()
 
     End Sub
-    Public ReadOnly Property AttributeType(ByVal name As String) As System.Type
+    Public ReadOnly Property AttributeType(ByVal name As String) As System.Type Implements IBPlusBase.AttributeType
         Get
             Return WidgetControl.WidgetSharedLibrary.AttributeType(Me, name)
         End Get
     End Property
 
-    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean
+    Public ReadOnly Property HasAttribute(ByVal name As String) As Boolean Implements IBPlusBase.HasAttribute
         Get
             Return WidgetControl.WidgetSharedLibrary.HasAttribute(Me, name)
         End Get
@@ -536,7 +536,7 @@ Public Class DQuestion
     ''' <summary>
     ''' Fixed Yes/No pair. It does not read or change DialogButtons on the form.
     ''' </summary>
-    Public ReadOnly Property DefaultButtons() As String()
+    Public ReadOnly Property DefaultButtons() As String() Implements IDialog.DefaultButtons
         Get
             Return New String() {"Yes", "No"}
         End Get
