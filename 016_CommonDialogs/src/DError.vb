@@ -682,14 +682,14 @@ Public Class DError
 
     Public Property Justification() As WidgetControl.DialogJustification
         Get
-            ' Only TopLeft reads as Left; any other alignment reads as Centered.
+            ' Only TopLeft reads as Left; any other alignment reads as Center.
             If m_Label.TextAlign = ContentAlignment.TopLeft Then
                 Return DialogJustification.Left
             End If
             Return DialogJustification.Center
         End Get
         Set(ByVal value As WidgetControl.DialogJustification)
-            ' Values other than Centered and Left leave the alignment unchanged.
+            ' Values other than Center and Left leave the alignment unchanged.
             Select Case value
                 Case DialogJustification.Center
                     m_Label.TextAlign = ContentAlignment.TopCenter

@@ -669,7 +669,7 @@ Public Class DKeypad
 
     Public Property Justification() As WidgetControl.DialogJustification
         Get
-            ' Only TopLeft reads as DlgLeft; any other alignment reports DlgCenter. The setter
+            ' Only TopLeft reads as Left; any other alignment reports Center. The setter
             ' ignores values other than the two it handles.
             If Me.m_Label.TextAlign = ContentAlignment.TopLeft Then
                 Return WidgetControl.DialogJustification.Left

@@ -711,8 +711,8 @@ Public Class DNumber
 
     Public Property Justification() As DialogJustification
         Get
-            ' Any alignment other than TopLeft reads as Centered. The setter ignores values other
-            ' than Centered and Left.
+            ' Any alignment other than TopLeft reads as Center. The setter ignores values other
+            ' than Center and Left.
             If m_Label.TextAlign = System.Drawing.ContentAlignment.TopLeft Then
                 Return DialogJustification.Left
             Else

@@ -516,7 +516,7 @@ Public Class DWarning
     '
     Public Property Justification() As WidgetControl.DialogJustification
         Get
-            ' Any alignment other than TopLeft reads as Centre.
+            ' Any alignment other than TopLeft reads as Center.
             If m_Label.TextAlign = ContentAlignment.TopLeft Then
                 Return DialogJustification.Left
             Else
@@ -529,7 +529,7 @@ Public Class DWarning
                     m_Label.TextAlign = ContentAlignment.TopCenter
                 Case DialogJustification.Left
                     m_Label.TextAlign = ContentAlignment.TopLeft
-                ' Values other than Centre and Left leave the alignment unchanged.
+                ' Values other than Center and Left leave the alignment unchanged.
                 Case Else
             End Select
         End Set
