@@ -33,6 +33,47 @@ Public Class WNumber
     End Enum
 
 #Region "Widget interface"
+    Public Sub New()
+        MyBase.New()
+        m_PassEvents = True
+        VisibleProperties = New String() {"Background", "Border", "CheckForDone", "Closeable", "Columns", _
+            "ErrorState", "Focus", "FONTS", "Format", "FormatLength", "Height", "HelpFile", "HelpTopic", _
+            "Increment", "InsideHeight", "InsideWidth", "LastGoodValue", "Maximizable", "Maximum", _
+            "MaximumLength", "Minimizable", "Minimum", "Modified", "Movable", "NVALUE", "Pen", _
+            "RealNotation", "RealResolution", "Resizable", "RestoreScreen", "StackingOrder", "SVALUE", _
+            "SystemMenu", "SystemMenuCount", "SystemMenuEvent", "TextLength", "Title", "UserData", _
+            "Value", "Version", "Visible", "Width", "X", "Y"}
+        ' The real patterns need a digit before and after any point and take only "E" or "E-" in
+        ' the exponent; hex takes uppercase A-F only, as the keypress filter writes them.
+        m_RegExRealScientific = "(^-?(\d+)(\.\d+)?(E-?\d+)?$)|(^$)"
+        m_RegExRealEngineering = "(^-?(\d+)(\.\d+)?(E-?\d+)?$)|(^$)"
+        m_RegExRealFixed = "(^-?\d+(\.\d+)?$)|(^$)"
+        m_RegExInteger = "(^-?(\d+)?$)|(^$)"
+        m_RegExBinary = "(^(0|1)*$)|(^$)"
+        m_RegExHexadecimal = "(^[\dABCDEF]+$)|(^$)"
+        m_RegExOctal = "(^[01234567]*$)|(^$)"
+        ' A fresh control is RealScientific (numTypes 0), so it validates with that pattern.
+        m_RegExString = m_RegExRealScientific
+        ' SetText fills {0} with FormatLength (the width) and {1} with RealResolution. A custom
+        ' exponent format is used for the real notations because the standard "E" one writes
+        ' "E+003", which the real patterns refuse; it cannot take RealResolution as a digit count.
+        ' Integers are zero-filled by "D" (SetText does not turn their padding into zeros).
+        m_FormatRealScientific = "{{0,{0}:0.################E0}}"
+        m_DefaultRealScientific = m_FormatRealScientific
+        m_FormatRealEngineering = m_FormatRealScientific
+        m_FormatRealFixed = "{{0,{0}:F{1}}}"
+        m_FormatShortInteger = "{{0:D{0}}}"
+        m_FormatInteger = "{{0:D{0}}}"
+        m_FormatBinary = "{{0,{0}}}"
+        m_FormatOctal = "{{0,{0}}}"
+        m_FormatHexadecimal = "{{0,{0}}}"
+    End Sub
+
+    Public Sub New(ByVal DoEvents As Boolean)
+        Me.New()
+        m_PassEvents = DoEvents
+    End Sub
+
     Public Sub Initialize() Implements IWidget.Initialize
         Me.Title = "Number"
     End Sub
@@ -90,7 +131,7 @@ Public Class WNumber
 
     'Add to parent interface
     Public Function AddToParent(ByVal parent As Object) As Errors Implements IWidget.AddToParent
-        Return Errors.NotImplemented
+        Return Errors.ParentWidgetDoesNotSupportChild
     End Function
 
     Public ReadOnly Property PropertyNames() As String() Implements IWidget.PropertyNames
@@ -454,7 +495,7 @@ Public Class WNumber
         End Set
     End Property
 
-    Public Property S_SYS_MENU() As String
+    Public Property S_SYS_MENU() As String Implements IDialogAttributes.S_SYS_MENU
         Get
             If Me.SystemMenu.Length = 0 Then
                 Return String.Empty
@@ -470,7 +511,7 @@ Public Class WNumber
         End Set
     End Property
 
-    Public Property A_SYS_MENU() As String()
+    Public Property A_SYS_MENU() As String() Implements IDialogAttributes.A_SYS_MENU
         Get
             Return Me.SystemMenu()
         End Get
@@ -595,11 +636,11 @@ Public Class WNumber
 
                     res = SetNumberFormat(formatvalue)
                     If res = False Then
-                        Report_Error(Errors.InvalidPropertyValue)
+                        Report_Error(Errors.InvalidValue)
                         Exit Property
                     End If
                 Else
-                    Report_Error(Errors.InvalidPropertyValue)
+                    Report_Error(Errors.InvalidValue)
                     Exit Property
                 End If
             End If
@@ -670,7 +711,7 @@ Public Class WNumber
         End Get
         Set(ByVal Value As Integer)
             If Value < 0 Or Value > m_RealFormatLenMax Then
-                Report_Error(Errors.InvalidPropertyValue)
+                Report_Error(Errors.InvalidValue)
             End If
             m_FormatLength = Value
             Dim oldNbr As Double = ConvertCurrentTextToDouble()
@@ -720,7 +761,7 @@ Public Class WNumber
             If res = True Then
                 m_Maximum = Value
             Else
-                Report_Error(Errors.InvalidPropertyValue)
+                Report_Error(Errors.InvalidValue)
             End If
         End Set
     End Property
@@ -752,7 +793,7 @@ Public Class WNumber
         End Get
         Set(ByVal Value As Integer)
             If Value < 0 Or Value > m_RealFormatLenMax Then
-                Report_Error(Errors.InvalidPropertyValue)
+                Report_Error(Errors.InvalidValue)
             End If
             m_MaximumLength = Value
             MyBase.MaxLength = Value
@@ -768,7 +809,7 @@ Public Class WNumber
             If res = True Then
                 m_Minimum = Value
             Else
-                Report_Error(Errors.InvalidPropertyValue)
+                Report_Error(Errors.InvalidValue)
             End If
         End Set
     End Property
@@ -832,7 +873,7 @@ Public Class WNumber
                         m_RegExString = m_RegExRealFixed
                         m_numType = numTypes.RealFixed
                     Case Else
-                        Report_Error(Errors.InvalidPropertyValue)
+                        Report_Error(Errors.InvalidValue)
                 End Select
 
                 SetText(oldNbr)
@@ -846,7 +887,7 @@ Public Class WNumber
         End Get
         Set(ByVal Value As Integer)
             If Value < 0 Or Value > 16 Then
-                Report_Error(Errors.InvalidPropertyValue)
+                Report_Error(Errors.InvalidValue)
             Else
                 m_RealResolution = Value
                 If m_numType <= numTypes.RealFixed Then
@@ -895,12 +936,12 @@ Public Class WNumber
         Set(ByVal Value As Double)
             WidgetControl.WidgetManagement.ClearLastError()
             Dim ObjectToConvert As New Number(Value)
-            If WidgetControl.WidgetManagement.GetLastError() <> Errors.None Then
+            If WidgetControl.WidgetManagement.GetLastError() <> Errors.Success Then
                 Exit Property
             End If
             'Check if it is in range, scientific notation can have many digits.
             If Not (IsNumInMinMaxRange(ObjectToConvert.d)) Then
-                Report_Error(Errors.InvalidPropertyValue)
+                Report_Error(Errors.InvalidValue)
                 Exit Property
             End If
             Me.Value() = ObjectToConvert
@@ -917,12 +958,12 @@ Public Class WNumber
         Set(ByVal Value As String)
             WidgetControl.WidgetManagement.ClearLastError()
             Dim ObjectToConvert As New Number(Value)
-            If WidgetControl.WidgetManagement.GetLastError() <> Errors.None Then
+            If WidgetControl.WidgetManagement.GetLastError() <> Errors.Success Then
                 Exit Property
             End If
             'Check if it is in range, scientific notation can have many digits.
             If Not (IsNumInMinMaxRange(ObjectToConvert.d)) Then
-                Report_Error(Errors.InvalidPropertyValue)
+                Report_Error(Errors.InvalidValue)
                 Exit Property
             End If
             Me.Value() = ObjectToConvert
@@ -1002,7 +1043,7 @@ Public Class WNumber
                 End Try
                 Me.Text = String.Format(formatstr, Convert.ToString(tNum, 16)).ToUpper().Replace(" "C, "0"C)
             Case Else
-                Report_Error(Errors.InvalidPropertyValue)
+                Report_Error(Errors.InvalidValue)
         End Select
     End Sub
 
@@ -1066,7 +1107,7 @@ Public Class WNumber
                 End Try
                 Me.Text = String.Format(formatstr, Convert.ToString(tNum, 16)).ToUpper().Replace(" "C, "0"C)
             Case Else
-                Report_Error(Errors.InvalidPropertyValue)
+                Report_Error(Errors.InvalidValue)
         End Select
     End Sub
 
@@ -1182,7 +1223,7 @@ Public Class WNumber
         Return False
     End Function
 
-    Private Sub m_DockChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub m_DockChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.DockChanged
         If Me.Dock = DockStyle.Fill Then
             Me.Height = MyBase.Height + WidgetControl.WidgetSharedLibrary.GetTitlebarHeight(Me.Parent)
         End If
