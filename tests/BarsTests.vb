@@ -70,18 +70,6 @@ Friend NotInheritable Class Gauges
         Return n
     End Function
 
-    Friend Shared Function Events(ByVal action As Action) As List(Of String)
-        Dim seen As New List(Of String)
-        Dim handler As WidgetManagement.EventLoggedEventHandler = Sub(w, n, e) seen.Add(w & " " & e)
-        AddHandler WidgetManagement.EventLogged, handler
-        Try
-            action()
-        Finally
-            RemoveHandler WidgetManagement.EventLogged, handler
-        End Try
-        Return seen
-    End Function
-
     ''' <summary>
     ''' A private field, or the property VB makes of a WithEvents field.
     ''' </summary>
@@ -246,10 +234,10 @@ Public Class MeterTests
         Dim m As IWidget = Dial()
         m("AlarmRanges") = "HIGH"
         m("AlarmType") = WMeter.WMeter.MeterAlarmType.Event
-        Assert.Empty(Gauges.Events(Sub() m("RVALUE") = 50.0))
-        Assert.Equal(New String() {CType(m, Control).Name & " ALARM"}, Gauges.Events(Sub() m("SVALUE") = "90").ToArray())
+        Assert.Empty(StartTests.Events(Sub() m("RVALUE") = 50.0))
+        Assert.Equal(New String() {CType(m, Control).Name & " ALARM"}, StartTests.Events(Sub() m("SVALUE") = "90").ToArray())
         m("AlarmRanges") = "low, middle"
-        Assert.Single(Gauges.Events(Sub() m("RVALUE") = 50.0))
+        Assert.Single(StartTests.Events(Sub() m("RVALUE") = 50.0))
         WidgetManagement.ClearLastError()
         m("AlarmRanges") = "high sideways"
         Assert.Equal(Errors.InvalidValue, WidgetManagement.GetLastError())
@@ -351,8 +339,8 @@ Public Class BarTests
         Dim w As IWidget = Bar()
         w("AlarmRanges") = "HIGH"
         w("AlarmType") = WBar.WBar.BarAlarmType.Event
-        Assert.Empty(Gauges.Events(Sub() w("Value") = 50.0))
-        Assert.Equal(New String() {CType(w, Control).Name & " ALARM"}, Gauges.Events(Sub() w("Value") = 75.0).ToArray())
+        Assert.Empty(StartTests.Events(Sub() w("Value") = 50.0))
+        Assert.Equal(New String() {CType(w, Control).Name & " ALARM"}, StartTests.Events(Sub() w("Value") = 75.0).ToArray())
         Gauges.Close(w)
     End Sub
 
@@ -539,10 +527,10 @@ Public Class BarsTests
         w("HighLimit") = 70.0
         w("AlarmRanges") = "HIGH"
         w("AlarmType") = WBars.WBars.BarsAlarmType.Event
-        Assert.Empty(Gauges.Events(Sub() w("RVALUE") = 50.0))
-        Assert.Equal(New String() {CType(w, Control).Name & " ALARM"}, Gauges.Events(Sub() w("RVALUE") = 80.0).ToArray())
+        Assert.Empty(StartTests.Events(Sub() w("RVALUE") = 50.0))
+        Assert.Equal(New String() {CType(w, Control).Name & " ALARM"}, StartTests.Events(Sub() w("RVALUE") = 80.0).ToArray())
         w("CurrentBar") = 1
-        Assert.Empty(Gauges.Events(Sub() w("RVALUE") = 95.0))
+        Assert.Empty(StartTests.Events(Sub() w("RVALUE") = 95.0))
         WidgetManagement.ClearLastError()
         w("AlarmRanges") = "HIGH, sideways"
         Assert.Equal(Errors.InvalidValue, WidgetManagement.GetLastError())

@@ -29,13 +29,6 @@ Public Class NumbersTests
         Return seen
     End Function
 
-    ''' <summary>
-    ''' Calls a protected Control handler (OnKeyPress, OnKeyDown) as a typed key would.
-    ''' </summary>
-    Private Shared Sub Raise(ByVal c As Control, ByVal name As String, ByVal e As EventArgs)
-        GetType(Control).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, New Object() {e})
-    End Sub
-
     Private Shared Function Key(ByVal pad As Control, ByVal name As String) As Button
         Return CType(pad.Controls.Find(name, True)(0), Button)
     End Function

@@ -37,13 +37,15 @@ Public Class StartTests
         Return prefix & Guid.NewGuid().ToString("N").Substring(0, 8)
     End Function
 
-    Private Shared Function Events(ByVal action As Action) As List(Of String)
+    ''' <summary>
+    ''' The events ("widget event") that the action logs.
+    ''' </summary>
+    Friend Shared Function Events(ByVal action As Action) As List(Of String)
         Dim seen As New List(Of String)
         Dim handler As WidgetManagement.EventLoggedEventHandler = Sub(w, n, e) seen.Add(w & " " & e)
         AddHandler WidgetManagement.EventLogged, handler
         Try
             action()
-            Application.DoEvents()
         Finally
             RemoveHandler WidgetManagement.EventLogged, handler
         End Try

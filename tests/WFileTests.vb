@@ -27,30 +27,11 @@ Public Class WFileTests
         Return Part(Of TreeView)("m_fileList").Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).OrderBy(Function(n) n).ToArray()
     End Function
 
-    ''' <summary>
-    ''' Raises a control's own event (OnKeyUp, OnDoubleClick) as a user's key or click would.
-    ''' </summary>
-    Private Shared Sub Raise(ByVal c As Control, ByVal method As String, ByVal e As EventArgs)
-        c.GetType().GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, New Object() {e})
-    End Sub
-
     Private Sub TypeAndEnter(ByVal text As String)
         Dim box = Part(Of TextBox)("m_FileNameBox")
         box.Text = text
         Raise(box, "OnKeyUp", New KeyEventArgs(Keys.Enter))
     End Sub
-
-    Private Function Events(ByVal action As Action) As List(Of String)
-        Dim seen As New List(Of String)
-        Dim handler As WidgetManagement.EventLoggedEventHandler = Sub(w, n, e) seen.Add(w & " " & e)
-        AddHandler WidgetManagement.EventLogged, handler
-        Try
-            action()
-        Finally
-            RemoveHandler WidgetManagement.EventLogged, handler
-        End Try
-        Return seen
-    End Function
 
     Private Sub Close()
         chooser.FindForm().Close()
@@ -123,12 +104,12 @@ Public Class WFileTests
     Public Sub DoubleClickOrEnterOnAFileLogsSelectionWithItsFullPath()
         Dim files = Part(Of TreeView)("m_fileList")
         files.SelectedNode = files.Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text = "a.txt")
-        Dim seen = Events(Sub() Raise(files, "OnDoubleClick", EventArgs.Empty))
+        Dim seen = StartTests.Events(Sub() Raise(files, "OnDoubleClick", EventArgs.Empty))
         Assert.Equal({chooser.Name & " SELECTION"}, seen.ToArray())
         Assert.Equal(Path.Combine(dir, "a.txt"), s("Selection"))
-        seen = Events(Sub() Raise(files, "OnKeyUp", New KeyEventArgs(Keys.Enter)))
+        seen = StartTests.Events(Sub() Raise(files, "OnKeyUp", New KeyEventArgs(Keys.Enter)))
         Assert.Equal({chooser.Name & " SELECTION"}, seen.ToArray())
-        seen = Events(Sub() TypeAndEnter("b.bas"))
+        seen = StartTests.Events(Sub() TypeAndEnter("b.bas"))
         Assert.Equal({chooser.Name & " SELECTION"}, seen.ToArray())
         Assert.Equal(Path.Combine(dir, "b.bas"), s("Selection"))
         Close()

@@ -1408,8 +1408,6 @@ Public NotInheritable Class WidgetSharedLibrary
                     HelpTopic = Attribute(widg, "HELP TOPIC").ToString
                 End If
 
-                Dim navigatortype As HelpNavigator = HelpNavigator.Topic
-
                 ' A relative file name is resolved against the current working directory. When the
                 ' default file is missing, nothing is shown and no message appears.
                 If My.Computer.FileSystem.FileExists(helpFile) Then
