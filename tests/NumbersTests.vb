@@ -85,6 +85,20 @@ Public Class NumbersTests
     End Sub
 
     <Fact>
+    Public Sub AFreshWidgetTakesAnyRealNumber()
+        For Each part As String In Parts
+            Dim s = StartTests.NewSystem()
+            Dim w As Control = Make(s, part)
+            WidgetManagement.ClearLastError()
+            s("SVALUE") = "42"
+            Assert.Equal(Errors.Success, WidgetManagement.GetLastError())
+            Assert.Equal(42.0, s("NVALUE"))
+            Assert.Equal("REAL", s("Format"))
+            w.FindForm().Close()
+        Next
+    End Sub
+
+    <Fact>
     Public Sub RangeRefusesValuesOutsideItAndIncrementSnaps()
         For Each part As String In Parts
             Dim s = StartTests.NewSystem()

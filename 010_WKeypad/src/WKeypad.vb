@@ -26,8 +26,8 @@ Partial Public Class WKeypad
             "NVALUE", "Pen", "RealNotation", "RealResolution", "Resizable", "RestoreScreen", "ShowEdit", _
             "StackingOrder", "SVALUE", "SystemMenu", "SystemMenuCount", "SystemMenuEvent", "TextLength", _
             "Title", "UserData", "Value", "Version", "Visible", "Width", "X", "Y"}
-        ' A fresh control is RealScientific (numTypes 0), so it validates with that pattern.
-        m_RegExString = m_RegExRealScientific
+        ' A fresh control starts as the REAL format leaves it: scientific pattern, full range.
+        SetNumberFormat("REAL")
         ' SetText fills {0} with FormatLength (the width) and {1} with RealResolution. A custom
         ' exponent format is used for the real notations because the standard "E" one writes
         ' "E+003", which the real patterns refuse; it cannot take RealResolution as a digit count.

@@ -52,8 +52,8 @@ Public Class WNumber
         m_RegExBinary = "(^(0|1)*$)|(^$)"
         m_RegExHexadecimal = "(^[\dABCDEF]+$)|(^$)"
         m_RegExOctal = "(^[01234567]*$)|(^$)"
-        ' A fresh control is RealScientific (numTypes 0), so it validates with that pattern.
-        m_RegExString = m_RegExRealScientific
+        ' A fresh control starts as the REAL format leaves it: scientific pattern, full range.
+        SetNumberFormat("REAL")
         ' SetText fills {0} with FormatLength (the width) and {1} with RealResolution. A custom
         ' exponent format is used for the real notations because the standard "E" one writes
         ' "E+003", which the real patterns refuse; it cannot take RealResolution as a digit count.
