@@ -49,6 +49,7 @@ Public Module Host
     ''' Carries out one typed command on the window's thread.
     ''' </summary>
     Public Sub Command(ByVal text As String)
+        WidgetManagement.ClearLastError()
         Try
             If text.StartsWith("dialog ") Then
                 ShowCommonDialog(text.Substring(7))
@@ -107,7 +108,11 @@ Public Module Host
             d.DialogButtons = d.DefaultButtons
             d.DefaultButton = d.DefaultButton
             For Each attr As KeyValuePair(Of String, String) In given
-                d(attr.Key) = ToType(attr.Value, d.AttributeType(attr.Key))
+                If d.AttributeType(attr.Key) Is Nothing Then
+                    WidgetManagement.Report_Error(Errors.UndefinedWidgetAttribute)
+                Else
+                    d(attr.Key) = ToType(attr.Value, d.AttributeType(attr.Key))
+                End If
             Next
             d.FinalizeLayout()
             frame.ShowDialog()

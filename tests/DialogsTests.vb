@@ -140,4 +140,26 @@ Public Class DialogsTests
         frame.Dispose()
     End Sub
 
+    <Fact>
+    Public Sub HostDialogCommandSkipsAnUnknownAttributeAndClearsAnEarlierError()
+        Dim out As New StringWriter()
+        Dim console As TextWriter = System.Console.Out
+        Dim clickOk As New Timer() With {.Interval = 100}
+        AddHandler clickOk.Tick, Sub()
+                                     Dim shown = Application.OpenForms.OfType(Of WidgetDialog)().FirstOrDefault()
+                                     If shown IsNot Nothing Then clickOk.Stop() : Click(shown, "OK")
+                                 End Sub
+        WidgetManagement.Report_Error(Errors.InvalidValue)
+        System.Console.SetOut(out)
+        Try
+            clickOk.Start()
+            HostExample.Host.Command("dialog NUMBER Format=INTEGER Value=5 Colour=red")
+        Finally
+            System.Console.SetOut(console)
+            clickOk.Dispose()
+        End Try
+        Assert.Contains("Value s=5 ", out.ToString())
+        Assert.Equal(Errors.UndefinedWidgetAttribute, WidgetManagement.GetLastError())
+    End Sub
+
 End Class
