@@ -115,7 +115,7 @@ Public Class PrinterTests
     End Sub
 
     <Fact>
-    Public Sub HighlightTopLineAndLineWrap()
+    Public Sub HighlightAndLineWrap()
         Dim s As WSystemWidget.WSystemWidget = Nothing
         Dim p = NewPrinter(s)
         s("SETSTRINGARRAY") = Enumerable.Range(1, 60).Select(Function(i) "line " & i).ToArray()
@@ -126,11 +126,24 @@ Public Class PrinterTests
         s("HighlightCurrent") = False
         p.Select(p.GetFirstCharIndexFromLine(1), 1)
         Assert.NotEqual(Color.RoyalBlue, p.SelectionBackColor)
-        s("TopLine") = 40
-        Application.DoEvents()
-        Assert.True(CInt(s("TopLine")) > 1)
         s("LineWrap") = True
         Assert.True(p.WordWrap)
+        p.FindForm().Close()
+    End Sub
+
+    <Fact>
+    Public Sub TopLinePutsTheLineAtTheTop()
+        Dim s As WSystemWidget.WSystemWidget = Nothing
+        Dim p = NewPrinter(s)
+        s("AppendText") = New StringOrStringArray(Enumerable.Range(1, 40).Select(Function(i) "l" & i).ToArray())
+        For Each line As Integer In {12, 15, 3}
+            s("TopLine") = line
+            Application.DoEvents()
+            Assert.Equal(line, s("TopLine"))
+        Next
+        WidgetManagement.ClearLastError()
+        s("TopLine") = 99
+        Assert.Equal(Errors.ValueOutOfRange, WidgetManagement.GetLastError())
         p.FindForm().Close()
     End Sub
 

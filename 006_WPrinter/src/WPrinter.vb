@@ -1242,10 +1242,11 @@ Public Class WPrinter
                 ' to put at the top
                 m_TopLine = Value
 
-                ' To force the richtextbox to scroll to the desired line,
-                ' you must do the following: Assign the char idx of your
-                ' line to the Selection start property, then followed by
-                ' a call to Scroll to caret
+                ' ScrollToCaret only brings the caret into view, so the view
+                ' first goes to the end of the text: scrolling back up to the
+                ' desired line then puts that line at the top.
+                Me.SelectionStart = Me.TextLength
+                Me.ScrollToCaret()
                 Me.SelectionStart = PrinterTextBoxAPIHelper.GetLineIndex(Me, m_TopLine - 1)
                 Me.ScrollToCaret()
             End If
