@@ -120,6 +120,38 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub AFailedCreateLeavesLaterCreatesWorking()
+        Dim s = NewSystem()
+        s("*Name") = Unique("w")
+        s("*Create") = "NO SUCH WIDGET"
+        Dim top As String = Unique("w")
+        Dim panel As Control = Create(s, top, "PANEL")
+        Assert.True(panel.FindForm().Visible)
+        Assert.Same(panel, Create(s, top & "/ok", "PUSHBUTTON").Parent)
+        Assert.Equal(2, s("*Widgets"))
+        panel.FindForm().Close()
+    End Sub
+
+    <Fact>
+    Public Sub ALayoutLineOfAnUnknownTypeFailsAlone()
+        Dim file As String = Path.GetTempFileName()
+        IO.File.WriteAllLines(file, {
+            "WIDGET 5:PANEL4:main -1 100 100 300 200 1", "4::END",
+            "WIDGET 6:NOSUCH1:x 0 110 110 50 20 1", "5:Title1:x", "4::END",
+            "WIDGET 10:PUSHBUTTON2:ok 0 110 140 100 30 1", "4::END"})
+        Dim s = NewSystem()
+        Dim reported As New List(Of Errors)
+        Dim handler As WidgetManagement.ErrorReportedEventHandler = Sub(e) reported.Add(e)
+        AddHandler WidgetManagement.ErrorReported, handler
+        s("*Load") = file
+        RemoveHandler WidgetManagement.ErrorReported, handler
+        IO.File.Delete(file)
+        Assert.Equal({Errors.CannotLoadObjectFile}, reported.ToArray())
+        Assert.Equal(New String() {"main", "main/ok"}, CType(s("*WidgetNames"), String()))
+        Find("main/ok").FindForm().Close()
+    End Sub
+
+    <Fact>
     Public Sub AttributesGoToTheSelectedWidgetAndStarAddressesTheSystemWidget()
         Dim s = NewSystem()
         Dim top As String = Unique("w")
@@ -237,6 +269,69 @@ Public Class StartTests
         Assert.Equal(2, s("SystemMenuCount"))
         Assert.True(CBool(s("Closeable")))
         f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ASystemMenuChoiceReachesTheHostAsAnEventOfTheWindowsWidget()
+        Dim s = NewSystem()
+        Dim top As String = Unique("w")
+        Dim f As Form = Create(s, top, "PANEL").FindForm()
+        s("SystemMenu") = New String() {"Open", "Move"}
+        Dim menu = CType(GetType(WidgetForm).GetProperty("m_contextMenuStrip", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f), ContextMenuStrip)
+        Dim seen = Events(Sub() GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(menu, New Object() {New ToolStripItemClickedEventArgs(menu.Items(1))}))
+        Assert.Equal({top & " SYSTEM MENU"}, seen.ToArray())
+        Assert.Equal(1, s("SystemMenuEvent"))
+        f.Close()
+    End Sub
+
+    <Runtime.InteropServices.DllImport("libX11.so.6")>
+    Private Shared Function XOpenDisplay(ByVal name As IntPtr) As IntPtr
+    End Function
+    <Runtime.InteropServices.DllImport("libX11.so.6")>
+    Private Shared Function XInternAtom(ByVal display As IntPtr, ByVal name As String, ByVal onlyIfExists As Boolean) As Long
+    End Function
+    <Runtime.InteropServices.DllImport("libX11.so.6")>
+    Private Shared Function XSendEvent(ByVal display As IntPtr, ByVal window As IntPtr, ByVal propagate As Boolean, ByVal mask As Long, ByVal xevent() As Long) As Integer
+    End Function
+    <Runtime.InteropServices.DllImport("libX11.so.6")>
+    Private Shared Function XCloseDisplay(ByVal display As IntPtr) As Integer
+    End Function
+
+    ''' <summary>
+    ''' Sends the form a window manager's close request (a WM_DELETE_WINDOW client message).
+    ''' </summary>
+    Private Shared Sub RequestClose(ByVal f As Form)
+        Dim display As IntPtr = XOpenDisplay(IntPtr.Zero)
+        ' XClientMessageEvent on 64 bits: type, serial, send_event, display, window, message_type,
+        ' format, data.l(0..4), in an XEvent of 24 longs.
+        Dim xevent(23) As Long
+        xevent(0) = 33
+        xevent(4) = f.Handle.ToInt64()
+        xevent(5) = XInternAtom(display, "WM_PROTOCOLS", False)
+        xevent(6) = 32
+        xevent(7) = XInternAtom(display, "WM_DELETE_WINDOW", False)
+        XSendEvent(display, f.Handle, False, 0, xevent)
+        XCloseDisplay(display)
+        For i As Integer = 1 To 5
+            Threading.Thread.Sleep(40)
+            Application.DoEvents()
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ACloseRequestNotifiesOnlyWhenCloseableAndTheWindowStays()
+        Dim s = NewSystem()
+        Dim top As String = Unique("w")
+        Dim f As Form = Create(s, top, "PANEL").FindForm()
+        s("Closeable") = True
+        Assert.Equal({top & " CLOSE"}, Events(Sub() RequestClose(f)).ToArray())
+        s("Closeable") = False
+        Assert.Empty(Events(Sub() RequestClose(f)))
+        s("Title") = "Still here"
+        Assert.True(f.Visible)
+        Assert.Equal("Still here", s("Title"))
+        f.Close()
+        Assert.True(f.IsDisposed)
     End Sub
 
     <Fact>

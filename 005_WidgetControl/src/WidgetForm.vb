@@ -51,6 +51,7 @@ Public Class WidgetForm
             WM_NCRBUTTONUP = &HA5
             WM_NCLBUTTONDOWN = &HA1
             WM_SYSCOMMAND = &H112
+            WM_CLOSE = &H10
             WM_GETMINMAXINFO = &H24
             WM_WINDOWPOSCHANGING = &H46
         End Enum
@@ -162,6 +163,7 @@ Public Class WidgetForm
     Private m_selectedMenuItem As Integer = -1
 
     Private m_movable As Boolean = True
+    Private m_closeRefused As Boolean = False
     Private m_Resizable As Boolean = True
 
     ''' <summary>
@@ -198,6 +200,10 @@ Public Class WidgetForm
     ''' Exit Sub swallows a message; everything else reaches the base handler.
     ''' </summary>
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
+        ' Under Mono a window manager's close request arrives as SC_CLOSE followed at once by
+        ' WM_CLOSE, so the WM_CLOSE right after a refused SC_CLOSE is refused too.
+        Dim closeRefused As Boolean = m_closeRefused
+        m_closeRefused = False
         Select Case m.Msg
             Case Win32.Msgs.WM_SYSCOMMAND
                 If CType(m.WParam, Integer) = Win32.SC_CLOSE Then
@@ -209,11 +215,14 @@ Public Class WidgetForm
                             WidgetManagement.SystemCloseEvent(Me)
                         End If
                         m.Result = IntPtr.Zero
+                        m_closeRefused = True
                         Exit Sub
                     End If
                 ElseIf Not m_movable Then
                     If CType(m.WParam, Integer) = Win32.SC_MOVE Then Exit Sub
                 End If
+            Case Win32.Msgs.WM_CLOSE
+                If closeRefused Then Exit Sub
             Case Win32.Msgs.WM_NCLBUTTONDOWN
                 ' Screen Coordinates
                 If IsInSystemMenu(m.LParam) Then

@@ -113,6 +113,14 @@ Public NotInheritable Class WidgetManagement
       If form.Controls.Count > 0 Then BPW_log_event(form.Controls(0), 0, "CLOSE")
    End Sub
 
+   ''' <summary>
+   ''' The user chose an item of a level-0 window's system menu: the host hears it as a SYSTEM MENU
+   ''' event of that window's widget and reads the item from SystemMenuEvent.
+   ''' </summary>
+   Public Shared Sub SystemMenuEvent(ByVal widget As IWidget)
+      BPW_log_event(widget, 0, "SYSTEM MENU")
+   End Sub
+
 #End Region
 
 #Region "Widgets"
@@ -200,10 +208,13 @@ Public NotInheritable Class WidgetManagement
    End Sub
 
    ''' <summary>
-   ''' A new top-level window for the widget with this ID, not yet shown.
+   ''' A new top-level window for the widget with this ID, not yet shown; its system menu choices
+   ''' reach the host (SystemMenuEvent).
    ''' </summary>
    Public Shared Function SysCreateDialog(ByVal id As Short) As ContainedForm
-      Return New ContainedForm()
+      Dim form As New ContainedForm()
+      AddHandler form.SystemMenuClicked, AddressOf SystemMenuEvent
+      Return form
    End Function
 
    Private Delegate Sub ShowDialogDelegate(ByVal form As WidgetForm, ByVal visible As Boolean)

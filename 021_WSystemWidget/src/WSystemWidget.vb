@@ -309,10 +309,9 @@ Public Class WSystemWidget
 
             Dim myPForm As ContainedForm = Nothing
 
-            ' Incremented before creation so it equals the new entry's index in m_myWidgetList and
-            ' its key in m_Forms. The lookup below depends on every earlier create having added
-            ' exactly one list entry.
-            m_widgetCreateCount += 1
+            ' The new entry's index in m_myWidgetList and its key in m_Forms. A create that failed
+            ' added no list entry, so its number is taken again by the next create.
+            m_widgetCreateCount = m_myWidgetList.Count
 
             'Find parent widget ID...
             parentSysID = GetParentWidgetID(parentName)
@@ -326,7 +325,7 @@ Public Class WSystemWidget
                 'the new widget has win_id as it's parent... i.e. a new window
                 myPForm = WidgetManagement.SysCreateDialog(renderedFormWidgetID)
                 WidgetManagement.ShowDialog(myPForm, False)
-                m_Forms.Add(m_widgetCreateCount, myPForm)
+                m_Forms(m_widgetCreateCount) = myPForm
                 m_currentForm = myPForm
             End If
 
@@ -653,6 +652,9 @@ Public Class WSystemWidget
                         If nextValueToRead.StartsWith("WIDGET") Then
                             m_widgetCreateCount += 1
                             processingWidget = ProcessWidget(nextValueToRead, m_widgetCreateCount)
+                            ' A line that made no widget keeps its number, so the parent numbers of
+                            ' later lines still match their list entries.
+                            If m_myWidgetList.Count = m_widgetCreateCount Then m_myWidgetList.Add(String.Empty)
                         Else
                             Dim pVal As Integer = 0
                             If Integer.TryParse(nextValueToRead, pVal) Then
@@ -755,6 +757,8 @@ Public Class WSystemWidget
                     End If
 
                     newWidget = createWidget(parentName, parentWidgetName, widgNumber, CreationExpression)
+                    ' createWidget has reported why it made no widget.
+                    If newWidget Is Nothing Then Return Nothing
 
                     'Set the font from the Window's font definition
                     Dim font As Font = WidgetManagement.GetSystemFont()
