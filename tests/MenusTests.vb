@@ -55,9 +55,26 @@ Public Class MenusTests
         Dim button As New WMenuButton.WMenuButton()
         Assert.Equal(Errors.MenuNotAllowedInChildWidget, button.AddToParent(panel))
         Assert.Null(button.Owner)
+        WidgetManagement.ClearLastError()
         s("*Name") = top & "/stray" : s("*Create") = "MENU BUTTON"
+        Assert.Equal(Errors.MenuNotAllowedInChildWidget, WidgetManagement.GetLastError())
+        Assert.Equal(1, s("*Widgets"))
         Assert.Empty(panel.Controls.OfType(Of MenuStrip)())
         Assert.Equal(0, panel.Controls.Count)
+        Assert.Same(panel, StartTests.Create(s, top & "/ok", "PUSHBUTTON").Parent)
+        panel.FindForm().Close()
+    End Sub
+
+    <Fact>
+    Public Sub YUnderAMenuBarReadsBackAndCountsFromBelowTheBar()
+        Dim s = StartTests.NewSystem()
+        Dim top As String = StartTests.Unique("w")
+        Dim panel As Control = StartTests.Create(s, top, "PANEL")
+        s("*Name") = top & "/file" : s("*Create") = "PULLDOWN MENU"
+        Dim b As Control = StartTests.Create(s, top & "/ok", "PUSHBUTTON")
+        s("Y") = 120
+        Assert.Equal(120, s("Y"))
+        Assert.Equal(120 + panel.Controls.OfType(Of MenuStrip)().Single().Height, b.Top)
         panel.FindForm().Close()
     End Sub
 

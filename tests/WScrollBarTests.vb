@@ -26,11 +26,11 @@ Public Class WScrollBarTests
             b.Attribute("Minimum") = 50.0
             b.Attribute("Value") = 150.0
             Assert.Equal(150.0, b.Attribute("Value"))
-            Assert.Equal(Inner(b).Maximum, Inner(b).Value)
+            Assert.Equal(Inner(b).Maximum - Inner(b).LargeChange + 1, Inner(b).Value)
             b.Attribute("Value") = 50.0
             Assert.Equal(0, Inner(b).Value)
             b.Attribute("Value") = 100.0
-            Assert.Equal(Inner(b).Maximum \ 2, Inner(b).Value)
+            Assert.Equal((Inner(b).Maximum - Inner(b).LargeChange + 1) \ 2, Inner(b).Value)
 
             b.Attribute("Height") = 20
             b.Attribute("Height") = 300
@@ -60,6 +60,27 @@ Public Class WScrollBarTests
             Assert.Equal(60, Inner(b).LargeChange)
             Assert.Equal(20.0, b.Attribute("MajorIncrement"))
             Assert.Equal(2.0, b.Attribute("MinorIncrement"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ArrowAndPageClicksReachTheMaximum()
+        Dim b As WScrollBar.WScrollBar = NewBar()
+        Using b.FindForm()
+            Dim click = Sub(y As Integer)
+                            LabelsHost.Raise(Inner(b), "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 5, y, 0))
+                            LabelsHost.Raise(Inner(b), "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 5, y, 0))
+                        End Sub
+            b.Attribute("Value") = 80.0
+            For i As Integer = 1 To 25
+                click(b.Height - 3)
+            Next
+            Assert.Equal(100.0, b.Attribute("Value"))
+            b.Attribute("Value") = 80.0
+            For i As Integer = 1 To 5
+                click(b.Height - 30)
+            Next
+            Assert.Equal(100.0, b.Attribute("Value"))
         End Using
     End Sub
 

@@ -812,13 +812,13 @@ Public NotInheritable Class WidgetSharedLibrary
 
                         For Each ctrl As Control In cont.Parent.Controls
 
-                            ' If the form has a menubar, add the MenuHeight value
+                            ' If the form has a menubar, take off the MenuHeight value
                             If ctrl.GetType() Is GetType(MenuStrip) Then
 
-                                ' The height of the first sibling whose exact type is MenuStrip is
-                                ' added to the reported Y. A control on a form without one reports
-                                ' its Location.Y as is.
-                                Return CInt(y + ctrl.Height)
+                                ' The height of the first sibling whose exact type is MenuStrip,
+                                ' which the setter added, is taken off the reported Y. A control on
+                                ' a form without one reports its Location.Y as is.
+                                Return CInt(y - ctrl.Height)
 
                             End If
 

@@ -31,7 +31,7 @@ Public Class HVScrollBar
                 ' The replacement bar takes over only LargeChange, SmallChange and Value, in Value
                 ' units, so it starts with DirectMove False.
                 scrollbarNew = New HorizontalScrollBar
-                scrollbarNew.Maximum = Me.ClientRectangle.Width
+                scrollbarNew.Maximum = Me.ClientRectangle.Width + scrollbarNew.LargeChange - 1
                 scrollbarNew.Minimum = 0
 
                 Me.m_scrollbar = Nothing
@@ -54,7 +54,7 @@ Public Class HVScrollBar
                 Dim scrollbarNew As ScrollBar
 
                 scrollbarNew = New VerticalScrollBar
-                scrollbarNew.Maximum = Me.ClientRectangle.Height
+                scrollbarNew.Maximum = Me.ClientRectangle.Height + scrollbarNew.LargeChange - 1
                 scrollbarNew.Minimum = 0
 
                 Me.m_scrollbar = Nothing
@@ -116,6 +116,10 @@ Public Class HVScrollBar
 
         Set(ByVal LargeChangeSet As Double)
             Me.m_largeChange = LargeChangeSet
+            ' A scroll bar stops at Maximum - LargeChange + 1, so the inner Maximum moves with the
+            ' step and that stop stays where the Value Maximum maps to.
+            Dim reach As Integer = Me.m_scrollbar.Maximum - Me.m_scrollbar.LargeChange + 1
+            Me.m_scrollbar.Maximum = reach + CInt(LargeChangeSet * Me.Ratio()) - 1
             Me.m_scrollbar.LargeChange = CInt(LargeChangeSet * Me.Ratio())
 
         End Set
@@ -259,7 +263,7 @@ Public Class HVScrollBar
         Set(ByVal RatioSet As Double)
 
             If Me.Range <> 0 Then
-                Me.m_ratio = Me.m_scrollbar.Maximum / Me.Range
+                Me.m_ratio = (Me.m_scrollbar.Maximum - Me.m_scrollbar.LargeChange + 1) / Me.Range
             Else
                 Me.m_ratio = 1
             End If
@@ -316,16 +320,16 @@ Public Class HVScrollBar
     End Sub
 
     ''' <summary>
-    ''' The inner Maximum follows the pixel length along the current orientation. Ratio must be
-    ''' recomputed after it changes, or Value maps to the old length.
+    ''' The inner bar's stop (see LargeChange) follows the pixel length along the current
+    ''' orientation. Ratio must be recomputed after it changes, or Value maps to the old length.
     ''' </summary>
     Private Sub HVScrollBar_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Resize
         Dim oldValue As Double = Me.Value
         If Me.m_orientation = Orientation.Horizontal AndAlso Not Me.m_scrollbar Is Nothing Then
-            Me.m_scrollbar.Maximum = Me.ClientRectangle.Width
+            Me.m_scrollbar.Maximum = Me.ClientRectangle.Width + Me.m_scrollbar.LargeChange - 1
             Me.m_scrollbar.Minimum = 0
         ElseIf Not Me.m_scrollbar Is Nothing Then
-            Me.m_scrollbar.Maximum = Me.ClientRectangle.Height
+            Me.m_scrollbar.Maximum = Me.ClientRectangle.Height + Me.m_scrollbar.LargeChange - 1
             Me.m_scrollbar.Minimum = 0
         End If
         Me.Ratio = 2

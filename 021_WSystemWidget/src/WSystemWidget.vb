@@ -451,8 +451,17 @@ Public Class WSystemWidget
                     m_myWidgetList.Add(fullyQualifiedName)
 
                     ' PARENT_NOT_SET means the widget did not attach itself, so it is embedded as
-                    ' a plain control. CType throws if the parent is not a Control.
-                    If myWidget.AddToParent(parent) = Errors.ParentWidgetDoesNotSupportChild Then
+                    ' a plain control. CType throws if the parent is not a Control. Any other
+                    ' answer but Success is a parent the widget refuses: the host hears it, and
+                    ' the widget is left out.
+                    Dim attached As Errors = myWidget.AddToParent(parent)
+                    If attached <> Errors.Success AndAlso attached <> Errors.ParentWidgetDoesNotSupportChild Then
+                        WidgetManagement.Report_Error(attached)
+                        m_myWidgets.Remove(fullyQualifiedName)
+                        m_myWidgetList.Remove(fullyQualifiedName)
+                        Return Nothing
+                    End If
+                    If attached = Errors.ParentWidgetDoesNotSupportChild Then
                         Dim cntParent As Control = CType(parent, Control)
 
                         'Simple control embedding ... just add the parent to the child control's Controls collection
