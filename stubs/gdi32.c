@@ -33,6 +33,12 @@ GpStatus GdipMeasureString(GpGraphics *graphics, const uint16_t *string, int len
                            const GpFont *font, const RectF *layoutRect,
                            const GpStringFormat *format, RectF *boundingBox,
                            int *codepointsFitted, int *linesFilled);
+GpStatus GdipCreateFromHDC(void *hdc, GpGraphics **graphics);
+GpStatus GdipDeleteGraphics(GpGraphics *graphics);
+GpStatus GdipDrawImageRectRectI(GpGraphics *graphics, void *image, int dstx, int dsty,
+                                int dstwidth, int dstheight, int srcx, int srcy, int srcwidth,
+                                int srcheight, int srcUnit, const void *imageAttributes,
+                                void *callback, void *callbackData);
 
 enum { FontStyleBold = 1, FontStyleItalic = 2, FontStyleUnderline = 4, FontStyleStrikeout = 8 };
 enum { UnitWorld = 0, UnitPixel = 2 };
@@ -169,12 +175,19 @@ int GetTextMetrics(void *hdc, TEXTMETRICA *tm)
     return 1;
 }
 
-/* A window's pixels would come from its device context, and the user32 stand-in gives out none
- * (GetWindowDC is NULL): with no source nothing is copied and the destination stays as it is. */
+/* Copies (SRCCOPY, the only operation asked for) the rectangle at xSrc,ySrc of a window's device
+ * context to x,y of hdcDest. The source is what the user32 stand-in's GetWindowDC gives: a
+ * libgdiplus bitmap of the window's pixels. hdcDest is a GpGraphics handed out by GetHdc, which
+ * libgdiplus keeps busy until ReleaseHdc, so the drawing goes through a Graphics made from the
+ * HDC (as Graphics.FromHdc makes one), which draws on the same surface. */
 int BitBlt(void *hdcDest, int x, int y, int width, int height, void *hdcSrc, int xSrc, int ySrc,
            uint32_t rop)
 {
-    (void)hdcDest; (void)x; (void)y; (void)width; (void)height; (void)hdcSrc; (void)xSrc;
-    (void)ySrc; (void)rop;
-    return 0;
+    GpGraphics *g;
+    (void)rop;
+    if (!hdcDest || !hdcSrc || GdipCreateFromHDC(hdcDest, &g) != 0) return 0;
+    GpStatus status = GdipDrawImageRectRectI(g, hdcSrc, x, y, width, height, xSrc, ySrc, width,
+                                             height, UnitPixel, NULL, NULL, NULL);
+    GdipDeleteGraphics(g);
+    return status == 0;
 }

@@ -8,7 +8,8 @@
  * Mono's windows are X11 windows drawn by managed code, so there is no native system menu,
  * caret or scroll bar to act on. This file keeps, per window handle, the state those calls set
  * and report: a system menu (the Windows default items), the caret hide count and which scroll
- * bars are shown.
+ * bars are shown. A window's device context is a libgdiplus bitmap of its pixels from the X
+ * server (GetWindowDC), which the gdi32 stand-in's BitBlt copies from.
  */
 #include <pthread.h>
 #include <stdint.h>
@@ -202,9 +203,9 @@ int ShowScrollBar(void *hWnd, int wBar, int bShow)
     return w != NULL;
 }
 
-/* WBitmap's window capture. Mono's window handles are X11 window ids, so WindowFromPoint and
- * GetWindowRect ask the X server (a connection of this library's own). There is no global mouse
- * hook and no GDI device context of a window here: see SetWindowsHookEx and GetWindowDC. */
+/* WBitmap's window capture. Mono's window handles are X11 window ids, so WindowFromPoint,
+ * GetWindowRect and GetWindowDC ask the X server (a connection of this library's own). There is
+ * no global mouse hook here: see SetWindowsHookEx. */
 typedef unsigned long XWindow;
 typedef struct _XDisplay Display;
 Display *XOpenDisplay(const char *name);
@@ -215,6 +216,19 @@ int XGetGeometry(Display *display, XWindow d, XWindow *root, int *x, int *y, uns
                  unsigned *height, unsigned *border, unsigned *depth);
 int XQueryPointer(Display *display, XWindow w, XWindow *root, XWindow *child, int *root_x,
                   int *root_y, int *win_x, int *win_y, unsigned *mask);
+typedef struct _XImage XImage;
+XImage *XGetImage(Display *display, XWindow d, int x, int y, unsigned width, unsigned height,
+                  unsigned long plane_mask, int format);
+unsigned long XGetPixel(XImage *image, int x, int y);
+int XDestroyImage(XImage *image);
+enum { ZPixmap = 2 };
+
+/* libgdiplus flat API (libgdiplus.so.0, the instance Mono's System.Drawing already loaded) */
+int GdipCreateBitmapFromScan0(int width, int height, int stride, int format, void *scan0,
+                              void **bitmap);
+int GdipBitmapSetPixel(void *bitmap, int x, int y, uint32_t argb);
+int GdipDisposeImage(void *image);
+enum { PixelFormat32bppRGB = 0x00022009 };
 
 enum { WH_MOUSE_LL = 14, HC_ACTION = 0, WM_LBUTTONDOWN = 0x0201 };
 typedef struct { int32_t x, y; } POINT;
@@ -288,18 +302,37 @@ int GetWindowRect(void *hWnd, RECT *lpRect)
     return 1;
 }
 
-/* An X window has no GDI device context: NULL, so nothing is drawn on or copied from it (the
- * gdi32 BitBlt stand-in leaves the destination as it is). */
+/* The window's device context: a libgdiplus bitmap holding the window's current pixels, read
+ * from the X server, with 0,0 at the window's top-left corner (Mono's windows have no X border).
+ * A pixel value is taken as 0xRRGGBB, as on a 24-bit TrueColor screen. NULL when the window
+ * can't be read (not mapped, or not all on the screen). */
 void *GetWindowDC(void *hWnd)
 {
-    (void)hWnd;
-    return NULL;
+    Display *d = x_display();
+    XWindow root;
+    int x, y;
+    unsigned width, height, border, depth;
+    void *bitmap = NULL;
+    if (!d || !hWnd
+        || !XGetGeometry(d, (XWindow)hWnd, &root, &x, &y, &width, &height, &border, &depth))
+        return NULL;
+    XImage *image = XGetImage(d, (XWindow)hWnd, 0, 0, width, height, ~0UL, ZPixmap);
+    if (!image) return NULL;
+    if (GdipCreateBitmapFromScan0((int)width, (int)height, 0, PixelFormat32bppRGB, NULL,
+                                  &bitmap) == 0)
+        for (unsigned row = 0; row < height; row++)
+            for (unsigned col = 0; col < width; col++)
+                GdipBitmapSetPixel(bitmap, (int)col, (int)row,
+                                   0xFF000000u | (uint32_t)XGetPixel(image, (int)col, (int)row));
+    XDestroyImage(image);
+    return bitmap;
 }
 
+/* Frees the bitmap GetWindowDC gave. */
 int ReleaseDC(void *hWnd, void *hDC)
 {
     (void)hWnd;
-    return hDC != NULL;
+    return hDC != NULL && GdipDisposeImage(hDC) == 0;
 }
 
 /* Since nothing is drawn on a window through GetWindowDC, there is nothing to repaint. */

@@ -101,6 +101,21 @@ Public Class WBitmapTests
     End Sub
 
     <Fact>
+    Public Sub ANonPictureBitmapFileKeepsTheShownPicture()
+        Dim c As Control = Make()
+        s("BitmapFile") = Picture("p.bmp", ImageFormat.Bmp)
+        Dim text As String = Path.Combine(dir, "note.txt")
+        System.IO.File.WriteAllText(text, "not a picture")
+        s("BitmapFile") = text
+        Assert.Equal({40, 30}, {s("BitmapWidth"), s("BitmapHeight")})
+        ' Repainting still draws the picture (a disposed one would throw in OnPaint).
+        Using shot As Bitmap = Snap(c)
+            Assert.Equal(Color.Red.ToArgb(), shot.GetPixel(100, 100).ToArgb())
+        End Using
+        c.FindForm().Close()
+    End Sub
+
+    <Fact>
     Public Sub AutoSizeFitsTheWidgetToTheImageWithAndWithoutFrame()
         Dim c As Control = Make()
         s("BitmapFile") = Picture("p.bmp", ImageFormat.Bmp)
@@ -202,6 +217,16 @@ Public Class WBitmapTests
         s("DumpFormat") = "XWD"
         Dim file As String = Path.Combine(dir, "area.xwd")
         DragDump(file)
+        ' Each colour map entry (12 bytes from offset 100) holds its index as a 32-bit value and
+        ' 16-bit colour values (v * 257: high byte equals low byte).
+        Dim b() As Byte = System.IO.File.ReadAllBytes(file)
+        Dim ncolors As Integer = CInt(Header(file, 19))
+        Assert.InRange(ncolors, 2, 256)
+        For i As Integer = 0 To ncolors - 1
+            Dim e As Integer = 100 + 12 * i
+            Assert.Equal(CLng(i), CLng(b(e)) << 24 Or CLng(b(e + 1)) << 16 Or CLng(b(e + 2)) << 8 Or b(e + 3))
+            Assert.Equal({b(e + 4), b(e + 6), b(e + 8)}, {b(e + 5), b(e + 7), b(e + 9)})
+        Next
         s("BitmapFile") = file
         Assert.Equal({50, 25}, {s("BitmapWidth"), s("BitmapHeight")})
         c.FindForm().Close()
@@ -210,6 +235,8 @@ Public Class WBitmapTests
     <Fact>
     Public Sub DumpWindowSavesTheWindowUnderThePointer()
         Dim c As Control = Make()
+        s("BitmapFile") = Picture("p.bmp", ImageFormat.Bmp)
+        c.Refresh()
         Application.DoEvents()
         Cursor.Position = c.PointToScreen(New Point(100, 75))
         s("DumpFormat") = "BMP"
@@ -221,6 +248,9 @@ Public Class WBitmapTests
         End While
         Using saved As New Bitmap(file)
             Assert.Equal(c.Size, saved.Size)
+            ' The window's pixels as shown: the red picture with its blue top row.
+            Assert.True(Near(Color.Red, saved.GetPixel(100, 100)))
+            Assert.True(Near(Color.Blue, saved.GetPixel(20, 3)))
         End Using
         c.FindForm().Close()
     End Sub

@@ -594,23 +594,25 @@ Partial Public Class WBitmap
             m_bitmapFile = value
 
             ' The name is kept even when the file does not exist, and in that case the current
-            ' image stays as it was. Any load error is swallowed.
+            ' image stays as it was. A load that throws is swallowed and keeps the image too.
             If System.IO.File.Exists(m_bitmapFile) Then
 
                 Try
-                    If (m_image IsNot Nothing) Then
-                        m_image.Dispose()
-                    End If
-
+                    Dim loaded As Image
                     ' Any name ending in "xwd", in any case, goes to the XWD reader. No dot is
                     ' required, so the suffix alone decides.
                     If m_bitmapFile.ToLower.EndsWith("xwd") Then
-                        m_image = XWDLibrary.read_xwd_file(m_bitmapFile)
+                        loaded = XWDLibrary.read_xwd_file(m_bitmapFile)
                     Else
                         Dim fs As New FileStream(m_bitmapFile, FileMode.Open)
-                        m_image = Image.FromStream(fs)
+                        loaded = Image.FromStream(fs)
                         fs.Close()
                     End If
+
+                    If (m_image IsNot Nothing) Then
+                        m_image.Dispose()
+                    End If
+                    m_image = loaded
 
                     If AutoSize AndAlso m_image IsNot Nothing Then
                         If m_Frame Then

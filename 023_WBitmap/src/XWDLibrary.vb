@@ -318,10 +318,12 @@ Public Class XWDLibrary
           Dim col32 As Color = myColors(CInt(loopIndex32))
           Dim ent As XWDColor = Nothing
           With ent
-            .EntryNumber = swapBitShift(System.Convert.ToUInt16(loopIndex32))
-            .Blue = swapBitShift(System.Convert.ToUInt16(col32.B))
-            .Red = swapBitShift(System.Convert.ToUInt16(col32.R))
-            .Green = swapBitShift(System.Convert.ToUInt16(col32.G))
+            ' The format's colour values are 16-bit (0..65535): v * 257 scales 0..255 to them,
+            ' and the reader's And 255 still gives v back.
+            .EntryNumber = swapBitShift(System.Convert.ToUInt32(loopIndex32))
+            .Blue = swapBitShift(System.Convert.ToUInt16(col32.B * 257))
+            .Red = swapBitShift(System.Convert.ToUInt16(col32.R * 257))
+            .Green = swapBitShift(System.Convert.ToUInt16(col32.G * 257))
             .Flags = 7
             .Padding = 0
           End With
