@@ -88,22 +88,14 @@ End Class
 Public Class MeterTests
 
     ''' <summary>
-    ''' A 180-degree dial from 0 to 100 with bands at 30 and 70, in colours of its own.
+    ''' The starting dial (180 degrees from 0 to 100, lime green, yellow and red bands) with limits
+    ''' at 30 and 70, on white, with a blue needle and magenta ticks.
     ''' </summary>
     Friend Shared Function Dial() As IWidget
         Dim m As IWidget = Gauges.Make("METER", 220, 180)
         m("MeterBackground") = Color.White
-        m("LowPen") = Color.Lime
-        m("MiddlePen") = Color.Yellow
-        m("HighPen") = Color.Red
         m("NeedlePen") = Color.Blue
         m("TickPen") = Color.Magenta
-        m("SweepAngle") = 180
-        m("ArcWidth") = 6
-        m("NeedleWidth") = 3
-        m("TickLength") = 10
-        m("RMINIMUM") = 0.0
-        m("RMAXIMUM") = 100.0
         m("LowLimit") = 30.0
         m("HighLimit") = 70.0
         m("RVALUE") = 50.0
@@ -117,13 +109,13 @@ Public Class MeterTests
         m("RVALUE") = 180.0
         Dim b As Bitmap = Gauges.Render(m)
         Assert.True(Gauges.MeanX(b, Color.Blue) > b.Width / 2)
-        Assert.True(Gauges.Count(b, Color.Lime) > 0 AndAlso Gauges.Count(b, Color.Red) > 0)
+        Assert.True(Gauges.Count(b, Color.LimeGreen) > 0 AndAlso Gauges.Count(b, Color.Red) > 0)
         m("SVALUE") = "20"
         Assert.True(Gauges.MeanX(Gauges.Render(m), Color.Blue) < b.Width / 2)
         m("LowLimit") = 0.0
         m("HighLimit") = 200.0
         b = Gauges.Render(m)
-        Assert.Equal(0, Gauges.Count(b, Color.Lime) + Gauges.Count(b, Color.Red))
+        Assert.Equal(0, Gauges.Count(b, Color.LimeGreen) + Gauges.Count(b, Color.Red))
         Gauges.Close(m)
     End Sub
 
@@ -352,7 +344,8 @@ End Class
 Public Class BarsTests
 
     ''' <summary>
-    ''' n solid bars on 0..100, bar width 20, limits at 20 and 90, without label or value panels.
+    ''' n solid bars on 0..100 in their starting pens, bar width 20, limits at 20 and 90, without
+    ''' label or value panels.
     ''' </summary>
     Private Shared Function Bars(ByVal n As Integer) As IWidget
         Dim w As IWidget = Gauges.Make("BARS", 300, 300)
@@ -367,9 +360,6 @@ Public Class BarsTests
             w("CurrentBar") = i
             w("LowLimit") = 20.0
             w("HighLimit") = 90.0
-            w("LowPen") = Color.Lime
-            w("MiddlePen") = Color.Yellow
-            w("HighPen") = Color.Red
         Next
         w("CurrentBar") = 1
         Return w
@@ -505,7 +495,7 @@ Public Class BarsTests
         w("RVALUES") = New Double() {100, 10}
         w("Logarithmic") = True
         w("BarCount") = 3
-        Assert.InRange(Length(w, 2, "Lime"), 0.47, 0.53)
+        Assert.InRange(Length(w, 2, "LimeGreen"), 0.47, 0.53)
         Assert.True(CBool(Gauges.Field(Bar(w, 3), "m_Logarithmic")))
         w("CurrentBar") = 3
         WidgetManagement.ClearLastError()

@@ -977,7 +977,7 @@ Imports System.ComponentModel
 		End Set
 	End Property
 
-	Private m_arcWidth As Integer
+	Private m_arcWidth As Integer = 6
 	<CategoryAttribute("Appearance")> Public Property ArcWidth() As Integer
 		Get
 			Return Me.m_arcWidth
@@ -1049,7 +1049,7 @@ Imports System.ComponentModel
 			Me.Invalidate()
 		End Set
 	End Property
-	Private m_highPen As Color
+	Private m_highPen As Color = Color.Red
 	<CategoryAttribute("Appearance")> Public Property HighPen() As Color
 		Get
 			Return Me.m_highPen
@@ -1071,7 +1071,7 @@ Imports System.ComponentModel
 		End Set
 	End Property
 
-	Private m_limitsPen As Color
+	Private m_limitsPen As Color = Color.Black
 	<CategoryAttribute("Appearance")> Public Property LimitsPen() As Color
 		Get
 			Return Me.m_limitsPen
@@ -1106,7 +1106,7 @@ Imports System.ComponentModel
 	End Property
 
 
-	Private m_lowPen As Color
+	Private m_lowPen As Color = Color.LimeGreen
 	<CategoryAttribute("Appearance")> Public Property LowPen() As Color
 		Get
 			Return Me.m_lowPen
@@ -1117,7 +1117,7 @@ Imports System.ComponentModel
 		End Set
 	End Property
 
-	Private m_maximum As WidgetControl.NumberOrString
+	Private m_maximum As WidgetControl.NumberOrString = New WidgetControl.NumberOrString(100)
 	<CategoryAttribute("Data")> Public Property Maximum() As WidgetControl.NumberOrString
 		Get
 			Return Me.m_maximum
@@ -1168,7 +1168,7 @@ Imports System.ComponentModel
 			Me.Invalidate()
 		End Set
 	End Property
-	Private m_middlePen As Color
+	Private m_middlePen As Color = Color.Yellow
 	<CategoryAttribute("Appearance")> Public Property MiddlePen() As Color
 		Get
 			Return Me.m_middlePen
@@ -1179,7 +1179,7 @@ Imports System.ComponentModel
 		End Set
 	End Property
 
-	Private m_minimum As WidgetControl.NumberOrString
+	Private m_minimum As WidgetControl.NumberOrString = New WidgetControl.NumberOrString(0)
 	<CategoryAttribute("Data")> Public Property Minimum() As WidgetControl.NumberOrString
 		Get
 			Return Me.m_minimum
@@ -1217,7 +1217,7 @@ Imports System.ComponentModel
 		End Set
 	End Property
 
-	Private m_needlePen As Color
+	Private m_needlePen As Color = Color.Black
 	<CategoryAttribute("Appearance")> Public Property NeedlePen() As Color
 		Get
 			Return Me.m_needlePen
@@ -1228,7 +1228,7 @@ Imports System.ComponentModel
 		End Set
 	End Property
 
-	Private m_needleWidth As Integer
+	Private m_needleWidth As Integer = 3
 	<CategoryAttribute("Appearance")> Public Property NeedleWidth() As Integer
 		Get
 			Return Me.m_needleWidth
@@ -1272,7 +1272,7 @@ Imports System.ComponentModel
 		End Set
 	End Property
 
-	Private m_sweepAngle As Integer
+	Private m_sweepAngle As Integer = 180
 	<CategoryAttribute("Data")> Public Property SweepAngle() As Integer
 		Get
 			Return Me.m_sweepAngle
@@ -1288,7 +1288,7 @@ Imports System.ComponentModel
 		End Set
 	End Property
 
-	Private m_tickLength As Integer
+	Private m_tickLength As Integer = 10
 	<CategoryAttribute("Appearance")> Public Property TickLength() As Integer
 		Get
 			Return Me.m_tickLength
@@ -1314,7 +1314,7 @@ Imports System.ComponentModel
 			Me.Invalidate()
 		End Set
 	End Property
-	Private m_tickPen As Color
+	Private m_tickPen As Color = Color.Black
 	<CategoryAttribute("Appearance")> Public Property TickPen() As Color
 		Get
 			Return Me.m_tickPen
@@ -1369,7 +1369,7 @@ Imports System.ComponentModel
 		End Set
 	End Property
 
-	Private m_valuePen As Color
+	Private m_valuePen As Color = Color.Black
 	<CategoryAttribute("Appearance")> Public Property ValuePen() As Color
 		Get
 			Return Me.m_valuePen

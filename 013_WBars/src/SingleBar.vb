@@ -18,7 +18,7 @@ Partial Public Class SingleBar
         Appearance As WidgetControl.Appearance = WidgetControl.Appearance.Standard, LabelBackground As Color = SystemColors.Window, ValueBackground As Color = SystemColors.Window, _
         LabelPen As Color = SystemColors.WindowText, ValuePen As Color = SystemColors.WindowText
     Friend AlarmRanges As String = String.Empty, AlarmType As WBars.BarsAlarmType, BarLabel As String, HighLimit As Double, _
-        HighPen As Color, LowLimit As Double, LowPen As Color, MiddlePen As Color, Origin As Double, OriginPen As Color
+        HighPen As Color = Color.Red, LowLimit As Double, LowPen As Color = Color.LimeGreen, MiddlePen As Color = Color.Yellow, Origin As Double, OriginPen As Color
 
     Friend m_Logarithmic As Boolean
 

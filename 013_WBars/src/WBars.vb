@@ -1241,7 +1241,7 @@ Partial Public Class WBars
     ''' </summary>
     Private m_currentBar As SingleBar
     Public m_showLimits As Boolean
-    Public m_barWidth As Integer
+    Public m_barWidth As Integer = 25
 
     Private m_appearance As WidgetControl.Appearance
     Private m_autoPosition As Boolean
