@@ -116,6 +116,26 @@ Public Class WFileTests
     End Sub
 
     <Fact>
+    Public Sub ChoosingThisMachinesDriveInTheListShowsItsFolder()
+        File.WriteAllText(Path.Combine(dir, "c.txt"), "c")
+        Dim drives = Part(Of ComboBox)("m_DriveListBox")
+        GetType(ComboBox).GetMethod("OnSelectedIndexChanged", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(drives, New Object() {EventArgs.Empty})
+        Assert.Equal(dir, s("Directory"))
+        Assert.Equal({"a.txt", "b.bas", "c.txt"}, Listed())
+        Close()
+    End Sub
+
+    <Fact>
+    Public Sub AFolderChangeKeepsTheChosenFileNotTheLastOneListed()
+        Dim files = Part(Of TreeView)("m_fileList")
+        files.SelectedNode = files.Nodes(0)
+        Dim chosen As String = files.Nodes(0).Text
+        s("Directory") = Path.Combine(dir, "sub")
+        Assert.Equal(Path.Combine(dir, "sub", chosen), s("Selection"))
+        Close()
+    End Sub
+
+    <Fact>
     Public Sub AttributesReachTheChooserAndItsParts()
         s("Selection") = "b.bas"
         Assert.Equal(Path.Combine(dir, "b.bas"), s("Selection"))

@@ -1085,8 +1085,11 @@ Public Class WFile
 
         Dim file As FileInfo
 
-        ' Clear file list
+        ' Clear file list. Mono raises AfterSelect for the nodes being removed, which would put
+        ' a file nobody chose in the name box, so the handler is off while the list is cleared.
+        RemoveHandler m_fileList.AfterSelect, AddressOf m_fileList_AfterSelect
         m_fileList.Nodes.Clear()
+        AddHandler m_fileList.AfterSelect, AddressOf m_fileList_AfterSelect
 
         If dirInfo IsNot Nothing Then
             For Each file In GetFiles(dirInfo)
@@ -1181,9 +1184,9 @@ Public Class WFile
 
         For Each drive As System.IO.DriveInfo In My.Computer.FileSystem.Drives
 
-            ' drive.Name is lower-cased and compared with the first two characters of the list
-            ' entry plus "\", for example "c:\".
-            If drive.Name.ToLower = (Me.m_DriveListBox.Drive.Substring(0, 2) & "\") Then
+            ' drive.Name is lower-cased without its trailing "\" and compared with the list entry
+            ' up to its " [label]", for example "c:" or this machine's "/".
+            If drive.Name.ToLower.TrimEnd("\"c) = Me.m_DriveListBox.Drive.Split("["c)(0).TrimEnd Then
                 Dim newDrive As New DriveInfo(m_DriveListBox.Drive)
 
                 If Not newDrive.IsReady Then
@@ -1494,9 +1497,9 @@ Public Class WFile
         ' DriveInfo cannot act as directory object. Get path from DriveInfo.
         ' Update Drivelist & DirectoryObj
         Dim cntr As Int32 = 0
-        ' The drive list entries start with a lower-case letter and colon, for example "d:". The
-        ' comparison uses only those two characters.
-        Dim newDrvLetter As String = newDrive.Name.Substring(0, 2).ToLower
+        ' The drive list entries are the lower-case drive name without its trailing "\", for
+        ' example "d:" or "/", then " [label]" if the drive has one. Only the name is compared.
+        Dim newDrvLetter As String = newDrive.Name.TrimEnd("\"c).ToLower
         Dim driveVar As String
         Dim currentDriveLetter As String
 
@@ -1504,12 +1507,12 @@ Public Class WFile
         For cntr = 0 To m_DriveListBox.Items.Count - 1
             driveVar = m_DriveListBox.Items(cntr)
 
-            If newDrvLetter = driveVar.Substring(0, 2) Then
-                currentDriveLetter = m_DriveListBox.Drive.Substring(0, 2)
+            If newDrvLetter = driveVar.Split("["c)(0).TrimEnd Then
+                currentDriveLetter = m_DriveListBox.Drive.Split("["c)(0).TrimEnd
 
                 ' Selecting the drive that is already selected raises no change in the list, so
                 ' the directory is set directly instead.
-                If driveVar.Substring(0, 2) = currentDriveLetter Then
+                If driveVar.Split("["c)(0).TrimEnd = currentDriveLetter Then
                     ' The new path might be on the current drive, therefore set
                     ' the directoryObj to the path associated with the new Drive
                     ' name.
