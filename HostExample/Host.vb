@@ -108,10 +108,11 @@ Public Module Host
             d.DialogButtons = d.DefaultButtons
             d.DefaultButton = d.DefaultButton
             For Each attr As KeyValuePair(Of String, String) In given
-                If d.AttributeType(attr.Key) Is Nothing Then
+                Dim t As Type = d.AttributeType(attr.Key)
+                If t Is Nothing Then
                     WidgetManagement.Report_Error(Errors.UndefinedWidgetAttribute)
                 Else
-                    d(attr.Key) = ToType(attr.Value, d.AttributeType(attr.Key))
+                    d(attr.Key) = ToType(attr.Value, t)
                 End If
             Next
             d.FinalizeLayout()

@@ -119,8 +119,9 @@ Public Class HVScrollBar
             ' A scroll bar stops at Maximum - LargeChange + 1, so the inner Maximum moves with the
             ' step and that stop stays where the Value Maximum maps to.
             Dim reach As Integer = Me.m_scrollbar.Maximum - Me.m_scrollbar.LargeChange + 1
-            Me.m_scrollbar.Maximum = reach + CInt(LargeChangeSet * Me.Ratio()) - 1
-            Me.m_scrollbar.LargeChange = CInt(LargeChangeSet * Me.Ratio())
+            Dim largeChange As Integer = CInt(LargeChangeSet * Me.Ratio())
+            Me.m_scrollbar.Maximum = reach + largeChange - 1
+            Me.m_scrollbar.LargeChange = largeChange
 
         End Set
 
