@@ -506,7 +506,9 @@ Public Class WPanel
                 If My.Computer.FileSystem.FileExists(value) Then
                     m_backgroundImage = value
                     Dim image As Image = System.Drawing.Image.FromFile(m_backgroundImage)
+                    Dim oldImage As Image = BackgroundImage
                     BackgroundImage = image
+                    If oldImage IsNot Nothing AndAlso oldImage IsNot image Then oldImage.Dispose()
                     ' Refresh triggers a repaint, which also logs a REPAINT event.
                     Refresh()
                 Else
