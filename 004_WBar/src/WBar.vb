@@ -72,7 +72,7 @@ Imports WidgetControl
     Private m_highPen As Color = Color.Red
     Private m_limitsLine As Boolean = False
     Private m_logarithmic As Boolean = False
-    Private m_lowLimit As Double = 32767
+    Private m_lowLimit As Double = -32768
     Private m_lowPen As Color = Color.LimeGreen
     Private m_maximum As Double = 100
     Private m_middlePen As Color = Color.Yellow
@@ -974,6 +974,7 @@ Imports WidgetControl
         Dim Width As Integer = ClientRectangle.Width - 2, Height As Integer = ClientRectangle.Height - 2
         'Paint background brush color
         g.FillRectangle(SolidBrush, New Rectangle(0, 0, MyBase.Width, MyBase.Height))
+        SolidBrush.Dispose()
 
         'Determine if logarithmic.  If so and if the minimum, maximum, limits, origin or value is
         '   less than or equal to 0, report an error.
@@ -1462,9 +1463,7 @@ Property Value() As Double
                 ' Alarm checks run on every assignment, not only when the value crosses into a
                 ' range, so setting the same in-range value again raises the alarm again. The
                 ' raw value is compared even on a logarithmic scale. A value equal to a limit
-                ' counts as high or low, never middle. While both limits hold the same number,
-                ' as with the starting 32767, a value of exactly that number matches both high
-                ' and low and raises two alarms.
+                ' counts as high or low, never middle.
                 If AlarmRanges.Length > 0 Then
                     'Set the value of the alarm
                     If AlarmRanges.ToLower.Contains("high") AndAlso value >= HighLimit Then RaiseAlarm()
