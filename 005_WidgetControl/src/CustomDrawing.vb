@@ -432,7 +432,7 @@ Public NotInheritable Class CustomDrawing
         If appearance = appearance.Standard Then
 
           ' Right bars shade top to bottom, all other orientations left to right.
-          Using br As LinearGradientBrush = CType(IIf(orientation = BarOrientation.Right, New LinearGradientBrush(rect, Windows.Forms.ControlPaint.Dark(c, 0.1F), Light(c, 0.01F), LinearGradientMode.Vertical), New LinearGradientBrush(rect, Windows.Forms.ControlPaint.Dark(c, 0.1F), Light(c, 0.01F), LinearGradientMode.Horizontal)), LinearGradientBrush)
+          Using br As LinearGradientBrush = If(orientation = BarOrientation.Right, New LinearGradientBrush(rect, Windows.Forms.ControlPaint.Dark(c, 0.1F), Light(c, 0.01F), LinearGradientMode.Vertical), New LinearGradientBrush(rect, Windows.Forms.ControlPaint.Dark(c, 0.1F), Light(c, 0.01F), LinearGradientMode.Horizontal))
             ' The bell puts the lighter color at the middle of the bar, with 0.6 of it reached
             ' there, and the darker color at both edges.
             br.SetSigmaBellShape(0.5F, 0.6F)
@@ -516,7 +516,7 @@ Public NotInheritable Class CustomDrawing
       br.Inflate(2, 2)
       br.Offset(-1, -1)
 
-      Using lineBrush As LinearGradientBrush = CType(IIf(orientation = BarOrientation.Right, New LinearGradientBrush(br, Color.FromArgb(0, 255, 255, 255), Color.FromArgb(200, 255, 255, 255), LinearGradientMode.Horizontal), New LinearGradientBrush(br, Color.FromArgb(220, 255, 255, 255), Color.FromArgb(0, 255, 255, 255), LinearGradientMode.Vertical)), LinearGradientBrush)
+      Using lineBrush As LinearGradientBrush = If(orientation = BarOrientation.Right, New LinearGradientBrush(br, Color.FromArgb(0, 255, 255, 255), Color.FromArgb(200, 255, 255, 255), LinearGradientMode.Horizontal), New LinearGradientBrush(br, Color.FromArgb(220, 255, 255, 255), Color.FromArgb(0, 255, 255, 255), LinearGradientMode.Vertical))
         g.FillRectangle(lineBrush, r)
       End Using
 
