@@ -102,6 +102,10 @@ Public Class WidgetDialog
             Dim oldDefButton As Integer = DefaultButton
             m_dialogButtons = Value
 
+            For iIndex As Integer = m_buttonPanel.Controls.Count - 1 To 0 Step -1
+                RemoveHandler m_buttonPanel.Controls(iIndex).Click, AddressOf Button_Click
+                m_buttonPanel.Controls(iIndex).Dispose()
+            Next
             m_buttonPanel.Controls.Clear()
             m_buttonPanel.SuspendLayout()
             ' Estimate is 5 plus each width plus its 5+5 margin; two buttons 75 wide give 5 + 85 +
