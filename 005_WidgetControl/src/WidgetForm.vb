@@ -242,7 +242,8 @@ Public Class WidgetForm
                 ' Screen Coordinates
                 If IsInCaptionBar(m.LParam) Then
                     ' The packed lParam gives x in the low 16 bits and y in the high 16 bits.
-                    m_contextMenuStrip.Show(New Point(m.LParam.ToInt32()))
+                    Dim lp As Long = m.LParam.ToInt64()
+                    m_contextMenuStrip.Show(New Point(CInt((lp And &HFFFFL) Xor &H8000L) - &H8000, CInt(((lp >> 16) And &HFFFFL) Xor &H8000L) - &H8000))
                     Exit Sub
                 End If
             ' Skips the base handler, so the minimum track size is always 20 by 20 and Form's
