@@ -18,10 +18,10 @@ Public Class WStripChartDesigner
 
         ' Cleared after the base filter so the designer's grid leaves out these dialog-library
         ' properties.
-        properties("X") = Nothing
-        properties("Height") = Nothing
-        properties("Width") = Nothing
-        properties("Y") = Nothing
+        properties.Remove("X")
+        properties.Remove("Height")
+        properties.Remove("Width")
+        properties.Remove("Y")
     End Sub
 
 End Class
