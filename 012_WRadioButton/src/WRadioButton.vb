@@ -34,6 +34,8 @@ Public Class WRadioButton
 
     Public Sub New()
         MyBase.AutoSize = False
+        ' Checking is done in the Click handler, so a checked button stays checked when clicked.
+        AutoCheck = False
         ' UserPaint with AllPaintingInWmPaint makes OnPaint the only painter, so the system style
         ' never overdraws the toolkit style. DoubleBuffered avoids flicker from the full repaint.
         SetStyle(ControlStyles.UserPaint Or ControlStyles.AllPaintingInWmPaint, True)
@@ -111,7 +113,7 @@ Public Class WRadioButton
 
         ' paint border
         If Border Then
-            pevent.Graphics.DrawRectangle(CustomDrawing.SystemBorderPen, ClientRectangle)
+            pevent.Graphics.DrawRectangle(CustomDrawing.SystemBorderPen, New Rectangle(ClientRectangle.X, ClientRectangle.Y, ClientRectangle.Width - 1, ClientRectangle.Height - 1))
         End If
 
 
@@ -637,6 +639,7 @@ Public Class WRadioButton
     ''' Logs every Click as CHANGED.
     ''' </summary>
     Private Sub WRadioButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Click
+        Checked = True
         WidgetManagement.BPW_log_event(Me, 0S, "CHANGED")
     End Sub
 
