@@ -743,11 +743,11 @@ Partial Public Class WBars
             Return Me.m_bars.Count
         End Get
         Set(ByVal value As Integer)
-            ' Counts of zero or less are reported and then skip the resize below.
+            ' Counts outside 1 to 2000 are reported and then skip the resize below.
             If value <= 0 Or value > 2000 Then
                 WidgetManagement.Report_Error(Errors.ValueOutOfRange)
             End If
-            If value > 0 Then
+            If value > 0 AndAlso value <= 2000 Then
                 ' Layout is suspended so that adding or removing many bars re-docks only once, at
                 ' ResumeLayout.
                 Me.BarsContainer.SuspendLayout()
@@ -776,6 +776,8 @@ Partial Public Class WBars
                         Dim ctrl As System.Windows.Forms.Control = Me.m_bars.Item(Me.m_bars.Count - 1)
                         Me.m_bars.RemoveAt((Me.m_bars.Count - 1))
                         Me.BarsContainer.Controls.Remove(ctrl)
+                        If ctrl Is Me.m_currentBar Then Me.m_currentBar = Me.m_bars.Item(0)
+                        ctrl.Dispose()
                     End While
                 End If
                 If Me.AutoPosition Then
