@@ -2,9 +2,11 @@ Partial Class WClock
     Inherits System.Windows.Forms.UserControl
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then
+            RemoveHandler m_timer.Elapsed, AddressOf WClock_Update
+            m_timer.Dispose()
+        End If
         MyBase.Dispose(disposing)
-        RemoveHandler m_timer.Elapsed, AddressOf WClock_Update
-        m_timer.Dispose()
     End Sub
 
     Private components As System.ComponentModel.IContainer
