@@ -775,7 +775,9 @@ Partial Public Class WClock
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         ' The whole background is filled here because AllPaintingInWmPaint and UserPaint leave
         ' background erasing to this method.
-        e.Graphics.FillRectangle(New SolidBrush(Me.Background), Me.DisplayRectangle)
+        Using bgBrush As New SolidBrush(Me.Background)
+            e.Graphics.FillRectangle(bgBrush, Me.DisplayRectangle)
+        End Using
 
         If m_border Then
             ' One pixel is taken off the width and height so the border's right and bottom edges
@@ -802,6 +804,7 @@ Partial Public Class WClock
                 g.SmoothingMode = SmoothingMode.AntiAlias
 
                 DrawClock(g, GetSquareBounds(bounds))
+                g.Dispose()
                 e.Graphics.DrawImageUnscaled(bmp, New Point(0, 0))
                 bmp.Dispose()
             End If
@@ -1032,6 +1035,7 @@ Partial Public Class WClock
         End Get
         Set(ByVal value As Color)
             MyBase.ForeColor = value
+            Me.m_DigitalPanel.ForeColor = value
         End Set
     End Property
 
