@@ -443,7 +443,7 @@ Public Class DError
 
     Public Property S_SYS_MENU() As String Implements IDialogAttributes.S_SYS_MENU
         Get
-            If SystemMenu.Length = 0 Then
+            If SystemMenu Is Nothing OrElse SystemMenu.Length = 0 Then
                 Return String.Empty
             Else
                 Return SystemMenu(0)
