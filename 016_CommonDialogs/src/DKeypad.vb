@@ -408,10 +408,11 @@ Public Class DKeypad
     Public Property S_SYS_MENU() As String Implements WidgetControl.IDialogAttributes.S_SYS_MENU
         Get
             ' Only the first entry is returned, or an empty string when there are none.
-            If Me.SystemMenu.Length = 0 Then
+            Dim menu As String() = Me.SystemMenu
+            If menu Is Nothing OrElse menu.Length = 0 Then
                 Return String.Empty
             End If
-            Return Me.SystemMenu(0)
+            Return menu(0)
         End Get
         Set(ByVal value As String)
             ' Setting replaces the whole menu with a single entry.
