@@ -430,7 +430,7 @@ Public Class DList
         Get
             ' Reads only the first menu entry. The setter replaces the whole menu with a
             ' one-element array.
-            If SystemMenu.Length = 0 Then
+            If SystemMenu Is Nothing OrElse SystemMenu.Length = 0 Then
                 Return Nothing
             End If
             Return SystemMenu(0)
