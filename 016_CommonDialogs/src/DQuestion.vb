@@ -143,9 +143,9 @@ Public Class DQuestion
         ' right boundry will not present a problem, however, if 
         ' the prompt is indeed lenghty, the display area must be
         ' expanded to meet the message
-        If controlRect.Right > dbounds.Right Then
+        If controlRect.Right > dbounds.Width Then
             Dim itrim As Integer
-            itrim = controlRect.Right - dbounds.Right
+            itrim = controlRect.Right - dbounds.Width
             ImmediateParentForm.AutoSizeInflate(itrim, 0)
             containerRect = ImmediateParentForm.Bounds
             dbounds = Bounds
@@ -390,7 +390,7 @@ Public Class DQuestion
     Public Property S_SYS_MENU() As String Implements IDialogAttributes.S_SYS_MENU
         Get
             ' Only the first menu entry is returned, and an empty menu gives an empty string.
-            If SystemMenu.Length = 0 Then
+            If SystemMenu Is Nothing OrElse SystemMenu.Length = 0 Then
                 Return String.Empty
             End If
             Return Me.SystemMenu(0)
