@@ -466,7 +466,7 @@ Public Class DString
     Public Property S_SYS_MENU() As String Implements IDialogAttributes.S_SYS_MENU
         Get
             'I need to do this because the dic file may not contain this.
-            If Me.SystemMenu.Length = 0 Then Return String.Empty
+            If Me.SystemMenu Is Nothing OrElse Me.SystemMenu.Length = 0 Then Return String.Empty
             Return Me.SystemMenu.GetValue(0)
         End Get
         Set(ByVal value As String)
@@ -925,8 +925,10 @@ Public Class DString
             If ImmediateParentForm IsNot Nothing Then
                 CType(Me.ImmediateParentForm, Form).AutoSize = False
                 ImmediateParentForm.Width = value
-            Else
+            ElseIf ParentForm IsNot Nothing Then
                 ParentForm.Width = value
+            Else
+                MyBase.Width = value
             End If
         End Set
     End Property
@@ -943,8 +945,10 @@ Public Class DString
             If ImmediateParentForm IsNot Nothing Then
                 CType(Me.ImmediateParentForm, Form).AutoSize = False
                 ImmediateParentForm.Height = value
-            Else
+            ElseIf ParentForm IsNot Nothing Then
                 ParentForm.Height = value
+            Else
+                MyBase.Height = value
             End If
         End Set
     End Property
