@@ -796,6 +796,10 @@ Partial Public Class WXYGraph
                 End If
             Next
 
+            If m_currentTrace IsNot Nothing AndAlso Not existingTraces.Contains(m_currentTrace) Then
+                m_currentTrace = Nothing
+            End If
+
             m_traces.Clear()
             m_traces.AddRange(existingTraces)
         End Set
@@ -908,7 +912,6 @@ Partial Public Class WXYGraph
                 Next
             End If
 
-            Dim wtf As New Region
             Invalidate()
         End Set
     End Property
@@ -1263,6 +1266,9 @@ Partial Public Class WXYGraph
         Get
             Dim values As New List(Of Integer)
             Dim data As Single() = XData
+            If data Is Nothing Then
+                Return Nothing
+            End If
             For Each dataValue As Single In data
                 ' CInt rounds with ties going to even, so 3.5 becomes 4 and 2.5 becomes 2.
                 values.Add(CInt(dataValue))
@@ -1331,6 +1337,9 @@ Partial Public Class WXYGraph
     Public Property IYDATA() As Integer()
         Get
             Dim values As New List(Of Integer)
+            If YData Is Nothing Then
+                Return Nothing
+            End If
             For Each dataValue As Single In YData
                 values.Add(CInt(dataValue))
             Next
@@ -1431,6 +1440,7 @@ Partial Public Class WXYGraph
                 m_tickOrigin = 0
 
                 UpdateRatio()
+                UpdateTicks()
             End Set
         End Property
         Public Property MinorTicks() As Short
@@ -1859,6 +1869,10 @@ Partial Public Class WXYGraph
                 Return m_value.Count
             End Get
             Set(ByVal value As Integer)
+                If value > m_value.Count Then
+                    WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ValueOutOfRange)
+                    Exit Property
+                End If
 
                 Dim newList As New List(Of PointF)
 
