@@ -439,7 +439,7 @@ Public Class WScrollBar
     End Get
     Set(ByVal value As Boolean)
       ' FindForm returns Nothing when the widget is not on a form. In that case TryCast also
-      ' yields Nothing and the ElseIf branch runs.
+      ' yields Nothing and the ElseIf test is evaluated.
       Dim frmContained As WidgetControl.ContainedForm = TryCast(Me.ImmediateParentForm, WidgetControl.ContainedForm)
       ' On a ContainedForm both True and False are passed on as ApplicationFocus. On any other
       ' form only True has an effect, and False is ignored.
@@ -454,7 +454,7 @@ Public Class WScrollBar
         'Activates the button's containing window if it was not active, but
         ' does not set the focus to the button receiving the click.
         frmContained.ApplicationFocus = value
-      ElseIf value Then
+      ElseIf value AndAlso Me.ImmediateParentForm IsNot Nothing Then
         'Added To promote a user-defined widget's container form to have
         'the Focus when the widget received focus.  Earlier this parent
         'form was undeservedly losing its Focus after showing BPWFloatMessage
