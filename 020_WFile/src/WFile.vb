@@ -698,6 +698,8 @@ Public Class WFile
     Private m_ErrorProcessing As Boolean = False
     Private m_LastDriveSelected As Integer = 0
 
+    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
+
 #Region "ICustomTypeDescriptor implementation instance helper functions"
 
     ''' <summary>
@@ -1165,8 +1167,10 @@ Public Class WFile
 
                 ' A zero handle means no icon was extracted, so the generic image is used.
                 If Not iconHandle.Equals(IntPtr.Zero) Then
-                    Dim fileIcon As Icon = Icon.FromHandle(iconHandle)
-                    m_imageList.Images.Add(fileType, fileIcon.ToBitmap)
+                    Using fileIcon As Icon = Icon.FromHandle(iconHandle)
+                        m_imageList.Images.Add(fileType, fileIcon.ToBitmap)
+                    End Using
+                    DestroyIcon(iconHandle)
                 Else
                     m_imageList.Images.Add(fileType, m_imageList.Images("m_Generic"))
                 End If
