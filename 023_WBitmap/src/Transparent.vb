@@ -46,6 +46,7 @@ Public Partial Class Transparent : Inherits Form
 		' Drawing with this pen paints the original screen pixels, so redrawing an old rectangle
 		' erases it.
 		bitmapPen = New Pen(textureBrush, 3)
+		textureBrush.Dispose()
 		temp.Dispose()
 		'
 		' create a negative color matrix
@@ -61,9 +62,11 @@ Public Partial Class Transparent : Inherits Form
         ' This local shadows the field, so ResultRectangle is unaffected.
         Dim rect As Rectangle = New Rectangle(0, 0, Width, Height)
         temp.DrawImage(screenshot, rect, 0, 0, Width, Height, GraphicsUnit.Pixel, attributes)
+        screenshot.Dispose()
         temp.Dispose()
 
         textureBrush = New TextureBrush(inverse)
+        inverse.Dispose()
         ' A dashed line in inverted colours stays visible over any background.
         inversePen = New Pen(textureBrush, 1)
         inversePen.DashStyle = DashStyle.Dash
