@@ -399,7 +399,7 @@ Public Class WSeparator
 
            ' Draw the border of the control.
            If m_border = True Then
-               e.Graphics.DrawRectangle(CustomDrawing.SystemBorderPen, Me.ClientRectangle)
+               e.Graphics.DrawRectangle(CustomDrawing.SystemBorderPen, New Rectangle(Me.ClientRectangle.X, Me.ClientRectangle.Y, Me.ClientRectangle.Width - 1, Me.ClientRectangle.Height - 1))
            End If
            ' Fill the inner portion of the separator.
            Dim headRegion As Rectangle
