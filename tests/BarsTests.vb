@@ -280,6 +280,11 @@ Public Class BarTests
         w("Value") = 10.0
         Assert.True(Gauges.Count(Gauges.Render(w), Color.LimeGreen, 190) > 0)
         Gauges.Close(w)
+        ' A new bar takes a high limit set before its low limit.
+        w = Gauges.Make("BAR", 100, 200)
+        w("HighLimit") = 70.0
+        Assert.Equal(70.0, w("HighLimit"))
+        Gauges.Close(w)
     End Sub
 
     <Fact>
@@ -393,6 +398,8 @@ Public Class BarsTests
         WidgetManagement.ClearLastError()
         w("BarCount") = 0
         Assert.Equal(Errors.ValueOutOfRange, WidgetManagement.GetLastError())
+        Assert.Equal(3, w("BarCount"))
+        w("BarCount") = 2001
         Assert.Equal(3, w("BarCount"))
         Gauges.Close(w)
     End Sub

@@ -124,11 +124,19 @@ Public Class ChartsTests
         w("RYDATA") = New Single() {1.5F, 2.5F, 3.5F}
         Assert.Equal(New Integer() {2, 2, 4}, w("IYDATA"))
         Assert.Equal(3, w("ValidPoints"))
+        WidgetManagement.ClearLastError()
+        w("ValidPoints") = 4
+        Assert.Equal(Errors.ValueOutOfRange, WidgetManagement.GetLastError())
+        Assert.Equal(3, w("ValidPoints"))
         w("SharedX") = True
         w("CurrentTrace") = 2
         w("YData") = New Single() {7, 8, 9}
         Dim pts As List(Of PointF) = CType(Field(CType(Field(w, "m_traces"), IList)(1), "m_value"), List(Of PointF))
         Assert.Equal(New PointF(2, 8), pts(1))
+        ' Dropping the current trace leaves no current trace, so the pen goes to every trace left.
+        w("TraceCount") = 1
+        w("TracePen") = Color.Blue
+        Assert.Equal(Color.Blue, Field(CType(Field(w, "m_traces"), IList)(0), "m_TracePen"))
         Close(w)
     End Sub
 

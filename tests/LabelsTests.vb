@@ -244,6 +244,9 @@ Public Class RadioButtonTests
         RemoveHandler WidgetManagement.EventLogged, handler
         Assert.Equal(New String() {r.Name & " CHANGED"}, seen.ToArray())
         Assert.Equal(True, s("Value"))
+        ' A click on the checked button leaves it checked.
+        Raise(r, "OnClick", EventArgs.Empty)
+        Assert.Equal(True, s("Value"))
         r.FindForm().Close()
     End Sub
 

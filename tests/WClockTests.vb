@@ -92,6 +92,7 @@ Public Class WClockTests
             c.Attribute("Type") = WClock.WClock.ClockType.Analog
             c.Attribute("FacePen") = Color.FromArgb(0, 0, 255)
             c.Attribute("Pen") = Color.FromArgb(255, 0, 0)
+            Assert.Equal(Color.FromArgb(255, 0, 0), Readout(c).ForeColor)
             Dim face As Bitmap = Render(c)
             Assert.True(Pixels(face, Function(p) p.B > 150 AndAlso p.R < 100 AndAlso p.G < 100) > 5000)
             Assert.True(Pixels(face, Function(p) p.R > 200 AndAlso p.G < 50 AndAlso p.B < 50) > 50)
