@@ -224,7 +224,7 @@ Public Class WPanel
             Dim form As ContainedForm = TryCast(ImmediateParentForm, ContainedForm)
             If Not form Is Nothing Then
                 form.ApplicationFocus = value
-            ElseIf value Then
+            ElseIf value AndAlso ImmediateParentForm IsNot Nothing Then
                 ImmediateParentForm.Focus()
             End If
         End Set

@@ -215,7 +215,7 @@ Public Class WSeparator
                If parentForm IsNot Nothing Then
                    parentForm.ApplicationFocus = value
                Else
-                   If value Then Me.ImmediateParentForm.Focus()
+                   If value AndAlso Me.ImmediateParentForm IsNot Nothing Then Me.ImmediateParentForm.Focus()
                End If
            End Set
        End Property

@@ -178,7 +178,7 @@ Imports System.ComponentModel
 
 			If myContainedForm IsNot Nothing Then
 				myContainedForm.ApplicationFocus = Value
-			ElseIf Value = True Then
+			ElseIf Value = True AndAlso Me.ImmediateParentForm IsNot Nothing Then
 				Me.ImmediateParentForm.Focus()
 			Else
 				'nop

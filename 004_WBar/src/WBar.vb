@@ -551,7 +551,7 @@ Imports WidgetControl
             Dim ContainedScreen As ContainedForm = TryCast(ImmediateParentForm, ContainedForm)
             If Not ContainedScreen Is Nothing Then
                 ContainedScreen.ApplicationFocus = value
-            ElseIf value Then
+            ElseIf value AndAlso ImmediateParentForm IsNot Nothing Then
                 ImmediateParentForm.Focus()
             End If
         End Set

@@ -289,7 +289,7 @@ Public Class WPrinter
             Dim cf As ContainedForm = TryCast(Me.ImmediateParentForm, ContainedForm)
             If cf IsNot Nothing Then
                 cf.ApplicationFocus = value
-            ElseIf value Then
+            ElseIf value AndAlso ImmediateParentForm IsNot Nothing Then
                 ImmediateParentForm.Focus()
             End If
 

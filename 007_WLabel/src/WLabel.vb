@@ -257,12 +257,12 @@ Public Class WLabel
 
             ' Only a ContainedForm takes both True and False. On any other form, False does
             ' nothing and True focuses the form, not the label. If the label is not on a form,
-            ' setting True fails.
+            ' setting True does nothing.
             cf = TryCast(Me.ImmediateParentForm, ContainedForm)
             If (Not cf Is Nothing) Then
                 cf.ApplicationFocus = value
             Else
-                If (value) Then
+                If (value AndAlso Me.ImmediateParentForm IsNot Nothing) Then
                     Me.ImmediateParentForm.Focus()
                 End If
             End If

@@ -231,7 +231,7 @@ Public Class WList
             Dim cf As ContainedForm = TryCast(ImmediateParentForm, ContainedForm)
             If cf IsNot Nothing Then
                 cf.ApplicationFocus = value
-            ElseIf value Then
+            ElseIf value AndAlso ImmediateParentForm IsNot Nothing Then
                 ImmediateParentForm.Focus()
             End If
         End Set

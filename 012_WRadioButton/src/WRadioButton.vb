@@ -270,7 +270,7 @@ Public Class WRadioButton
     End Property
     ''' <summary>
     ''' Inside a ContainedForm, both True and False go to ApplicationFocus. Otherwise only True
-    ''' acts, focusing the whole form, and False is ignored. This path requires the control to be on
+    ''' acts, focusing the whole form, and False is ignored. This path acts only when the control is on
     ''' a form.
     ''' </summary>
     Public Property Focus() As Boolean Implements IGenericAttributes.Focus
@@ -281,7 +281,7 @@ Public Class WRadioButton
             Dim containedForm As ContainedForm = TryCast(ImmediateParentForm, ContainedForm)
             If containedForm IsNot Nothing Then
                 containedForm.ApplicationFocus = value
-            ElseIf value Then
+            ElseIf value AndAlso ImmediateParentForm IsNot Nothing Then
                 ImmediateParentForm.Focus()
             End If
         End Set

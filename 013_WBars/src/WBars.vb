@@ -261,12 +261,12 @@ Partial Public Class WBars
         End Get
         Set(ByVal Value As Boolean)
             ' Inside a ContainedForm both true and false go to ApplicationFocus, while on any
-            ' other form only true acts. The control must be on a form, because FindForm returns
-            ' Nothing otherwise.
+            ' other form only true acts. Off any form nothing is done, as FindForm returns
+            ' Nothing there.
             Dim cf As WidgetControl.ContainedForm = TryCast(Me.ImmediateParentForm, WidgetControl.ContainedForm)
             If cf IsNot Nothing Then
                 cf.ApplicationFocus = Value
-            ElseIf Value = True Then
+            ElseIf Value = True AndAlso Me.ImmediateParentForm IsNot Nothing Then
                 Me.ImmediateParentForm.Focus()
             End If
         End Set

@@ -327,7 +327,7 @@ Public Class WSlider
             If TypeOf Me.ImmediateParentForm Is WidgetControl.ContainedForm Then
                 CType(Me.ImmediateParentForm, WidgetControl.ContainedForm).ApplicationFocus = value
             Else
-                If value Then
+                If value AndAlso Me.ImmediateParentForm IsNot Nothing Then
                     Me.ImmediateParentForm.Focus()
                 End If
             End If

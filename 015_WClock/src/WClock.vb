@@ -293,10 +293,10 @@ Partial Public Class WClock
             If Not cf Is Nothing Then
                 'this is a lvl0 widget
                 cf.ApplicationFocus = value
-            ElseIf value Then
+            ElseIf value AndAlso Me.ImmediateParentForm IsNot Nothing Then
                 Me.ImmediateParentForm.Focus()
             Else
-                'setting the focus false on a non-focusable widget,
+                'setting the focus false on a non-focusable widget, or no form,
                 'so do nothing.
             End If
         End Set

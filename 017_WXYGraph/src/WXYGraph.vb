@@ -234,7 +234,7 @@ Partial Public Class WXYGraph
             If contained IsNot Nothing Then
                 contained.ApplicationFocus = value
             Else
-                If value Then
+                If value AndAlso ImmediateParentForm IsNot Nothing Then
                     ImmediateParentForm.Focus()
                 End If
             End If

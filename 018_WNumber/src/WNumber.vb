@@ -320,7 +320,7 @@ Public Class WNumber
             Dim containedForm As ContainedForm = TryCast(Me.ImmediateParentForm, ContainedForm)
             If containedForm IsNot Nothing Then
                 containedForm.ApplicationFocus = Value
-            ElseIf Value = True Then
+            ElseIf Value = True AndAlso Me.ImmediateParentForm IsNot Nothing Then
                 Me.ImmediateParentForm.Focus()
             End If
         End Set

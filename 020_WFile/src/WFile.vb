@@ -321,7 +321,7 @@ Public Class WFile
             If fm IsNot Nothing Then
                 fm.ApplicationFocus = Value
             Else
-                If Value Then
+                If Value AndAlso ImmediateParentForm IsNot Nothing Then
                     ImmediateParentForm.Focus()
                 End If
             End If

@@ -280,7 +280,7 @@ Public Class WPushButton
             Dim f As ContainedForm = TryCast(ImmediateParentForm, ContainedForm)
             If Not f Is Nothing Then
                 f.ApplicationFocus = value
-            ElseIf value Then
+            ElseIf value AndAlso ImmediateParentForm IsNot Nothing Then
                 ImmediateParentForm.Focus()
             End If
         End Set

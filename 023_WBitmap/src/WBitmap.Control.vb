@@ -299,7 +299,7 @@ Partial Public Class WBitmap
             Dim bwf As WidgetControl.ContainedForm = TryCast(ImmediateParentForm, WidgetControl.ContainedForm)
             If bwf IsNot Nothing Then
                 bwf.ApplicationFocus = value
-            ElseIf value Then
+            ElseIf value AndAlso ImmediateParentForm IsNot Nothing Then
                 ImmediateParentForm.Focus()
             End If
         End Set

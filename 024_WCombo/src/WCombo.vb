@@ -358,7 +358,7 @@ Public Class WCombo
             If Not containedForm Is Nothing Then
                 containedForm.ApplicationFocus = value
             Else
-                If value Then Me.ImmediateParentForm.Focus()
+                If value AndAlso Me.ImmediateParentForm IsNot Nothing Then Me.ImmediateParentForm.Focus()
             End If
         End Set
     End Property

@@ -236,7 +236,7 @@ Public Class WString
             If wnd IsNot Nothing Then
                 wnd.ApplicationFocus = Value
             Else
-                If Value Then
+                If Value AndAlso ImmediateParentForm IsNot Nothing Then
                     ImmediateParentForm.Focus()
                 End If
             End If
