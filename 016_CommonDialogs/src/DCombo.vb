@@ -540,7 +540,7 @@ Public Class DCombo
     Public Property S_SYS_MENU() As String Implements IDialogAttributes.S_SYS_MENU
         Get
             ' shortcut
-            If SystemMenu.Length = 0 Then
+            If SystemMenu Is Nothing OrElse SystemMenu.Length = 0 Then
                 Return String.Empty
             End If
             Return SystemMenu(0)

@@ -290,7 +290,7 @@ Public Class DInformation
     End Function
     ''' <summary>
     ''' This is Nothing when the control is not on a form or the form is not a WidgetDialog. Most
-    ''' members check for that, but Background, Closeable, FinalizeLayout, SetFont and S_SYS_MENU
+    ''' members check for that, but Background, Closeable, FinalizeLayout and SetFont
     ''' require a host.
     ''' </summary>
     Private ReadOnly Property ImmediateParentForm() As WidgetDialog
@@ -351,8 +351,8 @@ Public Class DInformation
     End Property
     Public Property S_SYS_MENU() As String Implements IDialogAttributes.S_SYS_MENU
         Get
-            ' This reads the host's menu, so a host is required here.
-            If SystemMenu.Length = 0 Then Return String.Empty
+            ' This reads the host's menu, so with no host it reads as empty.
+            If SystemMenu Is Nothing OrElse SystemMenu.Length = 0 Then Return String.Empty
             Return SystemMenu(0)
         End Get
         Set(ByVal value As String)

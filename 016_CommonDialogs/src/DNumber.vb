@@ -437,7 +437,7 @@ Public Class DNumber
     Public Property S_SYS_MENU() As String Implements WidgetControl.IDialogAttributes.S_SYS_MENU
         Get
             ' Only the first menu entry is exposed. An empty menu gives String.Empty.
-            If SystemMenu.Length = 0 Then
+            If SystemMenu Is Nothing OrElse SystemMenu.Length = 0 Then
                 Return String.Empty
             Else
                 Return SystemMenu(0)

@@ -314,9 +314,9 @@ Public Class DWarning
     '
     Public Property S_SYS_MENU() As String Implements IDialogAttributes.S_SYS_MENU
         Get
-            ' This needs a host with a non-Nothing SystemMenu. An empty menu reads as
+            ' No host (a Nothing SystemMenu) or an empty menu reads as
             ' String.Empty, and otherwise only the first entry is returned.
-            If Me.SystemMenu.Length = 0 Then
+            If Me.SystemMenu Is Nothing OrElse Me.SystemMenu.Length = 0 Then
                 Return String.Empty
             Else
                 Return Me.SystemMenu(0)
