@@ -296,9 +296,9 @@ Public Class DCombo
         Dim availableHeight As Integer
 
         ' make sure we have enough horizontal space
-        If promptRect.Right > widgRect.Right Then
+        If promptRect.Right > widgRect.Width Then
             ' don't resize the widget, just the dialog
-            horinflate = promptRect.Right - widgRect.Right
+            horinflate = promptRect.Right - widgRect.Width
             ' Only the dialog grows, by exactly the prompt's overflow past the widget's right
             ' edge; the rectangles are re-read after.
             ImmediateParentForm.AutoSizeInflate(horinflate, 0)
@@ -324,9 +324,9 @@ Public Class DCombo
             finalheight -= delta
         End If
 
-        If widgCombo.Right > widgRect.Right Then
+        If widgCombo.Right > widgRect.Width Then
             ' don't resize the widget, just the dialog
-            horinflate = widgCombo.Right - widgRect.Right
+            horinflate = widgCombo.Right - widgRect.Width
             ImmediateParentForm.AutoSizeInflate(horinflate, 0)
 
             ' refresh the rectangles on the layout

@@ -195,8 +195,8 @@ Public Class DError
 
         'First, consider the case of exceeding the right side, just at
         'most MAX_TRACK
-        If LabelSize.Right > MyRect.Right Then
-            Dim BigExtra As Integer = LabelSize.Right - MyRect.Right
+        If LabelSize.Right > MyRect.Width Then
+            Dim BigExtra As Integer = LabelSize.Right - MyRect.Width
             ImmediateParentForm.AutoSizeInflate(BigExtra, 0)
             ParentRect = ImmediateParentForm.Bounds
             MyRect = Bounds

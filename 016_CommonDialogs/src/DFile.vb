@@ -154,8 +154,8 @@ Public Class DFile
         Dim ip = m_ImageBox.Bounds
         ' Only the width overflow is passed to the inflate call. The height is never grown on this
         ' path.
-        If (LabelBounds.Right > cs.Right) Then
-            Dim wre As Integer = LabelBounds.Right - cs.Right
+        If (LabelBounds.Right > cs.Width) Then
+            Dim wre As Integer = LabelBounds.Right - cs.Width
             ImmediateParentForm.AutoSizeInflate(wre, 0)
             wf = ImmediateParentForm.Bounds
             cs = Me.Bounds

@@ -205,9 +205,9 @@ Public Class DKeypad
         imgR = Me.m_ImageBox.Bounds
 
         ' Only the overhang is added to the parent's width; this path never narrows the form.
-        If promptR.Right > widgBnds.Right Then
+        If promptR.Right > widgBnds.Width Then
             'enlarge parent form if keypad is not wide enough
-            iBorderSize = promptR.Right - widgBnds.Right
+            iBorderSize = promptR.Right - widgBnds.Width
             Me.ImmediateParentForm.AutoSizeInflate(iBorderSize, 0)
 
             parentBnds = Me.ImmediateParentForm.Bounds

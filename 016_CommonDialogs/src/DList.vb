@@ -207,10 +207,10 @@ Public Class DList
         Dim imageBounds As Rectangle = m_ImageBox.Bounds
 
         ' Adjust
-        If promptBounds.Right > BPBounds.Right Then
+        If promptBounds.Right > BPBounds.Width Then
             ' The prompt label is too wide for the parent form.
             Dim widthExtra As Integer
-            widthExtra = promptBounds.Right - BPBounds.Right
+            widthExtra = promptBounds.Right - BPBounds.Width
             ImmediateParentForm.AutoSizeInflate(widthExtra, 0)
             parentBounds = ImmediateParentForm.Bounds
             BPBounds = Me.Bounds

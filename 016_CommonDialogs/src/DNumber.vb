@@ -209,8 +209,8 @@ Public Class DNumber
 
         ' A prompt wider than this control widens the host by the overflow, and the bounds are
         ' re-read.
-        If lBounds.Right > tBounds.Right Then
-            wdiff = lBounds.Right - tBounds.Right
+        If lBounds.Right > tBounds.Width Then
+            wdiff = lBounds.Right - tBounds.Width
             ImmediateParentForm.AutoSizeInflate(wdiff, 0)
             pBounds = ImmediateParentForm.Bounds
             tBounds = Me.Bounds
@@ -227,8 +227,8 @@ Public Class DNumber
             ptHeight -= hdiff
         End If
 
-        If wBounds.Right > tBounds.Right Then
-            wdiff = wBounds.Right - tBounds.Right
+        If wBounds.Right > tBounds.Width Then
+            wdiff = wBounds.Right - tBounds.Width
             ImmediateParentForm.AutoSizeInflate(wdiff, 0)
             pBounds = ImmediateParentForm.Bounds
             tBounds = Me.Bounds

@@ -231,8 +231,8 @@ Public Class DString
         Dim H As Integer
 
         'CHECKING FOR WIDTH EXPANSION TO FIT THE WIDGET 
-        If LabelBounds.Right > WidgetBounds.Right Then
-            Dim HorizDiff As Integer = LabelBounds.Right - WidgetBounds.Right
+        If LabelBounds.Right > WidgetBounds.Width Then
+            Dim HorizDiff As Integer = LabelBounds.Right - WidgetBounds.Width
             ImmediateParentForm.AutoSizeInflate(HorizDiff, 0)
 
             FormBounds = Me.ImmediateParentForm.Bounds
@@ -254,8 +254,8 @@ Public Class DString
         End If
 
         'CHECKING FOR WIDTH EXPANSION TO FIT THE WIDGET 
-        If TextBounds.Right > WidgetBounds.Right Then
-            Dim HorizDiff As Integer = TextBounds.Right - WidgetBounds.Right
+        If TextBounds.Right > WidgetBounds.Width Then
+            Dim HorizDiff As Integer = TextBounds.Right - WidgetBounds.Width
             ImmediateParentForm.AutoSizeInflate(HorizDiff, 0)
 
             FormBounds = Me.ImmediateParentForm.Bounds

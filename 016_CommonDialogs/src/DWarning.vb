@@ -147,8 +147,8 @@ Public Class DWarning
         Dim growBy As Integer
         ' A fixed-size form is only widened, by exactly the label's overflow past the widget's
         ' right edge. It is never made taller here.
-        If labelRect.Right > WidgetRect.Right Then
-            growBy = labelRect.Right - WidgetRect.Right
+        If labelRect.Right > WidgetRect.Width Then
+            growBy = labelRect.Right - WidgetRect.Width
             Me.ImmediateParentForm.AutoSizeInflate(growBy, 0)
             FormRect = Me.ImmediateParentForm.Bounds
             WidgetRect = Me.Bounds
