@@ -925,9 +925,11 @@ Public Class DCombo
                 ' path instead of shrinking back to fit.
                 ImmediateParentForm.AutoSize = False
                 ImmediateParentForm.Width = value
-            Else
+            ElseIf ParentForm IsNot Nothing Then
                 ' Reached when the form isn't a WidgetDialog; AutoSize is left alone then.
                 ParentForm.Width = value
+            Else
+                MyBase.Width = value
             End If
         End Set
     End Property
@@ -944,8 +946,10 @@ Public Class DCombo
                 ' Same as Width: the next FinalizeLayout then fits into this fixed size.
                 ImmediateParentForm.AutoSize = False
                 ImmediateParentForm.Height = value
-            Else
+            ElseIf ParentForm IsNot Nothing Then
                 ParentForm.Height = value
+            Else
+                MyBase.Height = value
             End If
         End Set
     End Property

@@ -582,8 +582,10 @@ Public Class DFile
                 ' AutoSize is cleared so this width survives the next FinalizeLayout.
                 ImmediateParentForm.AutoSize = False
                 CType(ImmediateParentForm, WidgetControl.WidgetForm).Width = value
-            Else
+            ElseIf (Me.ParentForm IsNot Nothing) Then
                 Me.ParentForm.Width = value
+            Else
+                MyBase.Width = value
             End If
         End Set
     End Property
@@ -602,8 +604,10 @@ Public Class DFile
                 ' AutoSize is cleared so this height survives the next FinalizeLayout.
                 ImmediateParentForm.AutoSize = False
                 CType(ImmediateParentForm, WidgetControl.WidgetForm).Height = value
-            Else
+            ElseIf (Me.ParentForm IsNot Nothing) Then
                 Me.ParentForm.Height = value
+            Else
+                MyBase.Height = value
             End If
         End Set
     End Property

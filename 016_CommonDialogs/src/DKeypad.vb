@@ -822,8 +822,10 @@ Public Class DKeypad
                 'stop autosizing form
                 Me.ImmediateParentForm.AutoSize = False
                 CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Width = value
-            Else
+            ElseIf Not Me.ParentForm Is Nothing Then
                 Me.ParentForm.Width = value
+            Else
+                MyBase.Width = value
             End If
         End Set
     End Property
@@ -840,8 +842,10 @@ Public Class DKeypad
                 'stop autosizing form
                 Me.ImmediateParentForm.AutoSize = False
                 CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Height = value
-            Else
+            ElseIf Not Me.ParentForm Is Nothing Then
                 Me.ParentForm.Height = value
+            Else
+                MyBase.Height = value
             End If
         End Set
     End Property

@@ -790,8 +790,10 @@ Public Class DList
                 ' takes FixedSizeAdjust instead of AutoSizeAdjust.
                 ImmediateParentForm.AutoSize = False
                 ImmediateParentForm.Width = value
-            Else
+            ElseIf Me.ParentForm IsNot Nothing Then
                 Me.ParentForm.Width = value
+            Else
+                MyBase.Width = value
             End If
         End Set
     End Property
@@ -807,8 +809,10 @@ Public Class DList
             If ImmediateParentForm IsNot Nothing Then
                 ImmediateParentForm.AutoSize = False
                 ImmediateParentForm.Height = value
-            Else
+            ElseIf Me.ParentForm IsNot Nothing Then
                 Me.ParentForm.Height = value
+            Else
+                MyBase.Height = value
             End If
         End Set
     End Property

@@ -823,8 +823,10 @@ Public Class DNumber
                 ' autosize layout.
                 ImmediateParentForm.AutoSize = False
                 ImmediateParentForm.Width = value
-            Else
+            ElseIf Me.ParentForm IsNot Nothing Then
                 Me.ParentForm.Width = value
+            Else
+                MyBase.Width = value
             End If
         End Set
     End Property
@@ -842,8 +844,10 @@ Public Class DNumber
             If ImmediateParentForm IsNot Nothing Then
                 ImmediateParentForm.AutoSize = False
                 ImmediateParentForm.Height = value
-            Else
+            ElseIf Me.ParentForm IsNot Nothing Then
                 Me.ParentForm.Height = value
+            Else
+                MyBase.Height = value
             End If
         End Set
     End Property
