@@ -110,6 +110,10 @@ Public Class ChartsTests
         w("CurrentTrace") = 2
         w("Value") = 7.0F
         Assert.Equal(New Single() {1.0F, 7.0F}, w("Values"))
+        WidgetManagement.ClearLastError()
+        w("ValidPoints") = 3
+        Assert.Equal(Errors.ValueOutOfRange, WidgetManagement.GetLastError())
+        Assert.Equal(2, w("ValidPoints"))
         Close(w)
     End Sub
 

@@ -2196,9 +2196,13 @@ Partial Public Class WStripChart
                 Return Values.Count
             End Get
             Set(ByVal value As Integer)
-                ' This can only shorten the list, because GetRange throws ArgumentException when
-                ' value exceeds the current count. The list is replaced by a new instance, so a
-                ' reference taken earlier from Values keeps the old points.
+                ' This can only shorten the list: a value above the current count is refused. The
+                ' list is replaced by a new instance, so a reference taken earlier from Values
+                ' keeps the old points.
+                If value > m_value.Count Then
+                    WidgetManagement.Report_Error(Errors.ValueOutOfRange)
+                    Exit Property
+                End If
                 Dim newlist As New List(Of PointF)
                 newlist.AddRange(m_value.GetRange(0, value))
                 m_value = newlist
