@@ -428,7 +428,9 @@ Imports System.ComponentModel
 		' The width and height are one pixel smaller so that the right and bottom edges are the
 		' last pixel column and row inside the client area.
 		Dim innerRect As Rectangle = New Rectangle(clientRect.X, clientRect.Y, Me.ClientRectangle.Width - 1, Me.ClientRectangle.Height - 1)
-		e.Graphics.FillRectangle(New SolidBrush(Me.Background), Me.ClientRectangle)
+		Using backgroundBrush As New SolidBrush(Me.Background)
+			e.Graphics.FillRectangle(backgroundBrush, Me.ClientRectangle)
+		End Using
 		Dim tm As WidgetControl.CustomDrawing.TEXTMETRIC = WidgetControl.CustomDrawing.GetFontTextMetrics(e.Graphics, Me.Font)
 		Using format As StringFormat = New StringFormat(StringFormatFlags.NoWrap)
 			format.LineAlignment = StringAlignment.Center
