@@ -78,9 +78,9 @@ Friend Class StripChartAxis
                     m_origin = 1.0#
                 End If
             End If
-            ' Ticks are not rebuilt here; they follow the next setter that calls UpdateTicks.
             m_tickOrigin = 0.0#
             UpdateRatio()
+            UpdateTicks()
         End Set
     End Property
 
