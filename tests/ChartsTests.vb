@@ -86,6 +86,11 @@ Public Class ChartsTests
         Assert.Equal(Color.Red, w("TracePen"))
         w("CurrentTrace") = 1
         Assert.Equal(0, w("ValidPoints"))
+        ' Dropping the current trace leaves no current trace, so the pen goes to every trace left.
+        w("CurrentTrace") = 2
+        w("TraceCount") = 1
+        w("TracePen") = Color.Blue
+        Assert.Equal(Color.Blue, Field(CType(Field(w, "m_traces"), IList)(0), "m_TracePen"))
         Close(w)
     End Sub
 
@@ -137,10 +142,6 @@ Public Class ChartsTests
         w("YData") = New Single() {7, 8, 9}
         Dim pts As List(Of PointF) = CType(Field(CType(Field(w, "m_traces"), IList)(1), "m_value"), List(Of PointF))
         Assert.Equal(New PointF(2, 8), pts(1))
-        ' Dropping the current trace leaves no current trace, so the pen goes to every trace left.
-        w("TraceCount") = 1
-        w("TracePen") = Color.Blue
-        Assert.Equal(Color.Blue, Field(CType(Field(w, "m_traces"), IList)(0), "m_TracePen"))
         Close(w)
     End Sub
 

@@ -1364,6 +1364,9 @@ Partial Public Class WStripChart
                     trace.Dispose()
                 End If
             Next
+            If m_currentTrace IsNot Nothing AndAlso Not newlist.Contains(m_currentTrace) Then
+                m_currentTrace = Nothing
+            End If
 
             ' The same list instance is refilled rather than replaced.
             m_traces.Clear()
