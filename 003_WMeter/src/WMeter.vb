@@ -507,7 +507,7 @@ Imports System.ComponentModel
 				highBound = Math.Log10(m_highLimit)
 				meterValue = Math.Log10(m_value.n)
 			Else
-				WidgetControl.WidgetManagement.Report_Error(CType(WidgetControl.Errors.LogOfNonPositiveNumber, WidgetControl.Errors))
+				WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.LogOfNonPositiveNumber)
 			End If
 		Else
 			minLimit = m_minimum.n
@@ -725,7 +725,7 @@ Imports System.ComponentModel
 			' When the maximum does not exceed the minimum it is 0, and every position collapses
 			' onto the start.
 			If maxLimit > minLimit Then
-				rateOfChange = CDbl(Me.SweepAngle / (maxLimit - minLimit))
+				rateOfChange = Me.SweepAngle / (maxLimit - minLimit)
 			Else
 				rateOfChange = 0.0
 			End If
@@ -814,11 +814,11 @@ Imports System.ComponentModel
 				tickDrawX = WidgetControl.CustomDrawing.VectorToPoint(startAngle, meterScale - CInt(m_tickLength / 2), centerPoint)
 				tickDrawY = WidgetControl.CustomDrawing.VectorToPoint(startAngle, meterScale + CInt(m_tickLength / 2), centerPoint)
 			ElseIf m_tickLocation = MeterTickLocation.Inside Then
-				tickDrawX = WidgetControl.CustomDrawing.VectorToPoint(startAngle, CInt(meterScale - m_tickLength), centerPoint)
-				tickDrawY = WidgetControl.CustomDrawing.VectorToPoint(startAngle, CInt(meterScale), centerPoint)
+				tickDrawX = WidgetControl.CustomDrawing.VectorToPoint(startAngle, meterScale - m_tickLength, centerPoint)
+				tickDrawY = WidgetControl.CustomDrawing.VectorToPoint(startAngle, meterScale, centerPoint)
 			Else
-				tickDrawX = WidgetControl.CustomDrawing.VectorToPoint(startAngle, CInt(meterScale), centerPoint)
-				tickDrawY = WidgetControl.CustomDrawing.VectorToPoint(startAngle, CInt(meterScale + m_tickLength), centerPoint)
+				tickDrawX = WidgetControl.CustomDrawing.VectorToPoint(startAngle, meterScale, centerPoint)
+				tickDrawY = WidgetControl.CustomDrawing.VectorToPoint(startAngle, meterScale + m_tickLength, centerPoint)
 			End If
 
 			g.DrawLine(tickLinePen, tickDrawX, tickDrawY)
@@ -828,11 +828,11 @@ Imports System.ComponentModel
 				tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((startAngle + Me.SweepAngle), meterScale - CInt(m_tickLength / 2), centerPoint)
 				tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((startAngle + Me.SweepAngle), meterScale + CInt(m_tickLength / 2), centerPoint)
 			ElseIf m_tickLocation = MeterTickLocation.Inside Then
-				tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((startAngle + Me.SweepAngle), CInt(meterScale - m_tickLength), centerPoint)
-				tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((startAngle + Me.SweepAngle), CInt(meterScale), centerPoint)
+				tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((startAngle + Me.SweepAngle), meterScale - m_tickLength, centerPoint)
+				tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((startAngle + Me.SweepAngle), meterScale, centerPoint)
 			Else
-				tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((startAngle + Me.SweepAngle), CInt(meterScale), centerPoint)
-				tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((startAngle + Me.SweepAngle), CInt(meterScale + m_tickLength), centerPoint)
+				tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((startAngle + Me.SweepAngle), meterScale, centerPoint)
+				tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((startAngle + Me.SweepAngle), meterScale + m_tickLength, centerPoint)
 			End If
 
 			g.DrawLine(tickLinePen, tickDrawX, tickDrawY)
@@ -847,11 +847,11 @@ Imports System.ComponentModel
 						tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((angle - posLow), meterScale - CInt(m_tickLength / 2), centerPoint)
 						tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((angle - posLow), meterScale + CInt(m_tickLength / 2), centerPoint)
 					ElseIf m_tickLocation = MeterTickLocation.Inside Then
-						tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((angle - posLow), CInt(meterScale - m_tickLength), centerPoint)
-						tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((angle - posLow), CInt(meterScale), centerPoint)
+						tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((angle - posLow), meterScale - m_tickLength, centerPoint)
+						tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((angle - posLow), meterScale, centerPoint)
 					Else
-						tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((angle - posLow), CInt(meterScale), centerPoint)
-						tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((angle - posLow), CInt(meterScale + m_tickLength), centerPoint)
+						tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((angle - posLow), meterScale, centerPoint)
+						tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((angle - posLow), meterScale + m_tickLength, centerPoint)
 					End If
 
 					g.DrawLine(tickLinePen, tickDrawX, tickDrawY)
@@ -861,11 +861,11 @@ Imports System.ComponentModel
 						tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((angle - posHigh), meterScale - CInt(m_tickLength / 2), centerPoint)
 						tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((angle - posHigh), meterScale + CInt(m_tickLength / 2), centerPoint)
 					ElseIf m_tickLocation = MeterTickLocation.Inside Then
-						tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((angle - posHigh), CInt(meterScale - m_tickLength), centerPoint)
-						tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((angle - posHigh), CInt(meterScale), centerPoint)
+						tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((angle - posHigh), meterScale - m_tickLength, centerPoint)
+						tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((angle - posHigh), meterScale, centerPoint)
 					Else
-						tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((angle - posHigh), CInt(meterScale), centerPoint)
-						tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((angle - posHigh), CInt(meterScale + m_tickLength), centerPoint)
+						tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((angle - posHigh), meterScale, centerPoint)
+						tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((angle - posHigh), meterScale + m_tickLength, centerPoint)
 					End If
 
 					g.DrawLine(tickLinePen, tickDrawX, tickDrawY)
@@ -876,11 +876,11 @@ Imports System.ComponentModel
 						tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((startAngle + posLow), meterScale - CInt(m_tickLength / 2), centerPoint)
 						tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((startAngle + posLow), meterScale + CInt(m_tickLength / 2), centerPoint)
 					ElseIf m_tickLocation = MeterTickLocation.Inside Then
-						tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((startAngle + posLow), CInt(meterScale - m_tickLength), centerPoint)
-						tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((startAngle + posLow), CInt(meterScale), centerPoint)
+						tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((startAngle + posLow), meterScale - m_tickLength, centerPoint)
+						tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((startAngle + posLow), meterScale, centerPoint)
 					Else
-						tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((startAngle + posLow), CInt(meterScale), centerPoint)
-						tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((startAngle + posLow), CInt(meterScale + m_tickLength), centerPoint)
+						tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((startAngle + posLow), meterScale, centerPoint)
+						tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((startAngle + posLow), meterScale + m_tickLength, centerPoint)
 					End If
 					g.DrawLine(tickLinePen, tickDrawX, tickDrawY)
 				End If
@@ -890,11 +890,11 @@ Imports System.ComponentModel
 						tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((startAngle + posHigh), meterScale - CInt(m_tickLength / 2), centerPoint)
 						tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((startAngle + posHigh), meterScale + CInt(m_tickLength / 2), centerPoint)
 					ElseIf m_tickLocation = MeterTickLocation.Inside Then
-						tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((startAngle + posHigh), CInt(meterScale - m_tickLength), centerPoint)
-						tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((startAngle + posHigh), CInt(meterScale), centerPoint)
+						tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((startAngle + posHigh), meterScale - m_tickLength, centerPoint)
+						tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((startAngle + posHigh), meterScale, centerPoint)
 					Else
-						tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((startAngle + posHigh), CInt(meterScale), centerPoint)
-						tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((startAngle + posHigh), CInt(meterScale + m_tickLength), centerPoint)
+						tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((startAngle + posHigh), meterScale, centerPoint)
+						tickDrawY = WidgetControl.CustomDrawing.VectorToPoint((startAngle + posHigh), meterScale + m_tickLength, centerPoint)
 					End If
 					g.DrawLine(tickLinePen, tickDrawX, tickDrawY)
 				End If
@@ -960,7 +960,7 @@ Imports System.ComponentModel
 			' unknown token reports PRPVLINV, but the string is stored either way.
 			For Each element As String In value.Split(New Char() {" "c, ","c})
 				If Not String.IsNullOrEmpty(element) AndAlso element.ToLower <> "high" AndAlso element.ToLower <> "low" AndAlso element.ToLower <> "middle" Then
-					WidgetControl.WidgetManagement.Report_Error(CType(WidgetControl.Errors.InvalidValue, WidgetControl.Errors))
+					WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.InvalidValue)
 				Else
 					'nop
 				End If
@@ -988,7 +988,7 @@ Imports System.ComponentModel
 			' Accepts 0..10. Out of range reports PRPVLBAD and keeps the old width without
 			' repainting.
 			If Value < 0 Or Value > 10 Then
-				WidgetControl.WidgetManagement.Report_Error(CType(WidgetControl.Errors.ValueOutOfRange, WidgetControl.Errors))
+				WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ValueOutOfRange)
 			Else
 				Me.m_arcWidth = Value
 				Me.Invalidate()
@@ -1128,7 +1128,7 @@ Imports System.ComponentModel
 			' Non-positive limits are rejected only if Logarithmic is already on. Turning it on
 			' later does not recheck them, and DrawMeter checks again at paint time.
 			If Logarithmic AndAlso Value.n <= 0 Then
-				WidgetControl.WidgetManagement.Report_Error(CType(WidgetControl.Errors.LogOfNonPositiveNumber, WidgetControl.Errors))
+				WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.LogOfNonPositiveNumber)
 			Else
 				Me.m_maximum = Value
 				Me.Invalidate()
@@ -1190,7 +1190,7 @@ Imports System.ComponentModel
 			' This is the same rule as Maximum: in logarithmic mode a non-positive minimum is
 			' reported and the old value kept.
 			If Logarithmic AndAlso Value.n <= 0 Then
-				WidgetControl.WidgetManagement.Report_Error(CType(WidgetControl.Errors.LogOfNonPositiveNumber, WidgetControl.Errors))
+				WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.LogOfNonPositiveNumber)
 			Else
 				Me.m_minimum = Value
 				Me.Invalidate()
@@ -1282,7 +1282,7 @@ Imports System.ComponentModel
 		Set(ByVal Value As Integer)
 			' Accepts 1..360. Out of range reports PRPVLBAD and keeps the previous sweep.
 			If Value < 1 Or Value > 360 Then
-				WidgetControl.WidgetManagement.Report_Error(CType(WidgetControl.Errors.ValueOutOfRange, WidgetControl.Errors))
+				WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ValueOutOfRange)
 			Else
 				Me.m_sweepAngle = Value
 				Me.Invalidate()
@@ -1298,7 +1298,7 @@ Imports System.ComponentModel
 		Set(ByVal Value As Integer)
 			' Accepts 0..100. Out of range reports PRPVLBAD and keeps the previous length.
 			If Value < 0 Or Value > 100 Then
-				WidgetControl.WidgetManagement.Report_Error(CType(WidgetControl.Errors.ValueOutOfRange, WidgetControl.Errors))
+				WidgetControl.WidgetManagement.Report_Error(WidgetControl.Errors.ValueOutOfRange)
 			Else
 				Me.m_tickLength = Value
 				Me.Invalidate()
@@ -1397,7 +1397,7 @@ Imports System.ComponentModel
 		If AlarmType = MeterAlarmType.Beep Then
 			Beep()
 		ElseIf AlarmType = MeterAlarmType.Event Then
-			WidgetControl.WidgetManagement.BPW_log_event(DirectCast(Me, WidgetControl.IWidget), 0, "ALARM")
+			WidgetControl.WidgetManagement.BPW_log_event(Me, 0, "ALARM")
 		End If
 	End Sub
 
