@@ -818,7 +818,7 @@ Public NotInheritable Class WidgetSharedLibrary
                                 ' The height of the first sibling whose exact type is MenuStrip,
                                 ' which the setter added, is taken off the reported Y. A control on
                                 ' a form without one reports its Location.Y as is.
-                                Return CInt(y - ctrl.Height)
+                                Return y - ctrl.Height
 
                             End If
 
@@ -840,7 +840,7 @@ Public NotInheritable Class WidgetSharedLibrary
 
                     ' Set the value directly.
                     WidgetSharedLibrary.SetY(CType(cont.Parent, Form), _
-                        CInt(value))
+                        value)
 
                 Else
 
@@ -856,7 +856,7 @@ Public NotInheritable Class WidgetSharedLibrary
                                 ' The height of the first sibling MenuStrip is added to the
                                 ' requested value before it is stored. Only the first MenuStrip is
                                 ' counted.
-                                y = CInt(y + ctrl.Height)
+                                y = y + ctrl.Height
                                 Exit For
 
                             End If
