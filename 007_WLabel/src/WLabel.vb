@@ -532,7 +532,7 @@ Public Class WLabel
 
             ' The handle comes only from the last FONTS assignment. Setting Font directly changes
             ' the drawn font but not this spec.
-            s = WidgetManagement.WidgetGetFontSpec(CType(m_hFont, IntPtr))
+            s = WidgetManagement.WidgetGetFontSpec(m_hFont)
 
             Return s
         End Get
