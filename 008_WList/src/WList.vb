@@ -569,9 +569,9 @@ Public Class WList
                 Dim lim As Integer = MyBase.Items.Count - 1
                 For i As Integer = 0 To lim
                     If MyBase.SelectedIndices.Contains(i) Then
-                        l.Add(CInt(1))
+                        l.Add(1)
                     Else
-                        l.Add(CInt(0))
+                        l.Add(0)
                     End If
                 Next
                 sel.a = l.ToArray()
