@@ -57,7 +57,7 @@ Public NotInheritable Class CustomDrawing
 
     Try
       Dim hfontPrev As IntPtr = SelectObject(hdc, hfont)
-      Dim Success As Boolean = GetTextMetrics(hdc, txtm)
+      GetTextMetrics(hdc, txtm)
       ' The previous font is selected back before the Finally deletes hfont, so the font is no
       ' longer selected into the device context when it is deleted.
       SelectObject(hdc, hfontPrev)

@@ -124,7 +124,6 @@ Public Class WidgetDialog
             Next
 
             'Force the layout to update and put the buttons in the pane
-            Dim sTemp As Size = m_buttonPanel.Size
             ' Layout must run before AdjustBPSize because MinBPWidth reads the button bounds.
             m_buttonPanel.ResumeLayout()
             m_buttonPanel.PerformLayout()

@@ -249,7 +249,6 @@ Public Class WidgetForm
             ' Skips the base handler, so the minimum track size is always 20 by 20 and Form's
             ' MinimumSize and MaximumSize are not applied here.
             Case Win32.Msgs.WM_GETMINMAXINFO
-                Dim newSize As Size = Me.Size
                 ' NOTE: The Minimum size can still freak out when connected to a dual or quad widget.  Resizing a dialog when
                 '         dual or quad are resized so that the minimum size has not been reached in the dialog, can only be resolved
                 '         by resizing the parent dual or quad so that the size of the dialog is greater than the minimum tracking size.
@@ -264,7 +263,6 @@ Public Class WidgetForm
                 ' Only when AutoSize is off; the window can shrink but never grow past the last
                 ' size set through the shadowed properties.
                 If Not Me.AutoSize Then
-                    Dim newSize As Size = Me.Size
                     Dim pos As Win32.WINDOWPOS
                     pos = CType(m.GetLParam(pos.GetType), Win32.WINDOWPOS)
 
