@@ -807,8 +807,6 @@ Public Class WPrinter
         End Get
         Set(ByVal Value As WidgetControl.StringOrStringArray)
 
-            Dim sTotal As Integer = Me.TextLength
-
             If Value.t Is GetType(String) Then
                 ' If value is empty string then try to do just that,
                 ' do not want to append extra line to control
