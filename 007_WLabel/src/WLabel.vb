@@ -13,14 +13,11 @@ Public Class WLabel
     ''' is off so the text does not resize the label away from the Columns and Rows set below.
     ''' </summary>
     Public Sub Initialize() Implements IWidget.Initialize
-        Dim lbl As Label
-
-        lbl = Me
-        lbl.AutoSize = False
-        lbl.AutoEllipsis = True
-        lbl.TextAlign = ContentAlignment.MiddleCenter
-        lbl.BackColor = SystemColors.Control
-        lbl.ForeColor = SystemColors.ControlText
+        Me.AutoSize = False
+        Me.AutoEllipsis = True
+        Me.TextAlign = ContentAlignment.MiddleCenter
+        Me.BackColor = SystemColors.Control
+        Me.ForeColor = SystemColors.ControlText
 
         Me.Title = "Label"
         Me.Columns = 20
