@@ -128,7 +128,7 @@ Public Class WidgetForm
         Public Shared Sub EnableClose(ByVal form As Form)
             ' Get the system menu
             Dim hMenu As IntPtr = GetSystemMenu(form.Handle, 0)
-            EnableMenuItem(hMenu, Win32.SC_CLOSE, 0)
+            EnableMenuItem(hMenu, Win32.SC_CLOSE, MF_BYCOMMAND Or MF_ENABLED)
         End Sub
 
         ''' <summary>
@@ -137,7 +137,7 @@ Public Class WidgetForm
         Public Shared Sub DisableClose(ByVal form As Form)
             ' Get the system menu
             Dim hMenu As IntPtr = GetSystemMenu(form.Handle, 0)
-            EnableMenuItem(hMenu, Win32.SC_CLOSE, 1)
+            EnableMenuItem(hMenu, Win32.SC_CLOSE, MF_BYCOMMAND Or MF_GRAYED)
         End Sub
 
     End Class
@@ -254,8 +254,8 @@ Public Class WidgetForm
                 '         by resizing the parent dual or quad so that the size of the dialog is greater than the minimum tracking size.
                 Dim pos As Win32.MINMAXINFO
                 pos = CType(m.GetLParam(pos.GetType), Win32.MINMAXINFO)
-                pos.ptMinTrackSize.x = 20
-                pos.ptMinTrackSize.y = 20
+                pos.ptMinTrackSize.x = m_MinTrackWidth
+                pos.ptMinTrackSize.y = m_MinTrackHeight
                 Marshal.StructureToPtr(pos, m.LParam, True)
                 m.Result = IntPtr.Zero
                 Exit Sub
@@ -268,7 +268,7 @@ Public Class WidgetForm
 
                     ' Bit 1 is SWP_NOSIZE; when it is set, or flags is 0, cx and cy stay
                     ' unchanged. Example: Width set to 300, a drag to 350 arrives as 300.
-                    If ((pos.flags And 1) <> 1) AndAlso pos.flags <> 0 Then
+                    If ((pos.flags And SWP_NOSIZE) <> SWP_NOSIZE) AndAlso pos.flags <> 0 Then
                         If (m_NewWidth < pos.cx) Then
                             pos.cx = m_NewWidth
                         End If
