@@ -113,18 +113,18 @@ Public Class WPanel
     End Property
 
     ''' <summary>
-    ''' Despite its name, invisibleProperties holds the visible names. A descriptor survives only if
+    ''' A descriptor survives only if
     ''' its Name matches one of them exactly, and the result keeps the order of pdc, not of
     ''' VisibleProperties. A listed name with no matching property adds nothing.
     ''' </summary>
     Private Function FilterProperties(ByVal pdc As System.ComponentModel.PropertyDescriptorCollection) As System.ComponentModel.PropertyDescriptorCollection
-        Dim invisibleProperties As New List(Of String)
+        Dim visibleNames As New List(Of String)
         For Each p As String In VisibleProperties
-            invisibleProperties.Add(p)
+            visibleNames.Add(p)
         Next
         Dim props As New System.ComponentModel.PropertyDescriptorCollection(New System.ComponentModel.PropertyDescriptor() {})
         For Each pd As System.ComponentModel.PropertyDescriptor In pdc
-            If invisibleProperties.Contains(pd.Name) Then
+            If visibleNames.Contains(pd.Name) Then
                 props.Add(pd)
             End If
         Next
