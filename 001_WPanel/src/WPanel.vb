@@ -491,21 +491,21 @@ Public Class WPanel
 
 #Region "Attributes"
     ''' <summary> Path to the background image of the panel. </summary>
-    Private m_backgroundImage As String = ""
+    Private m_backgroundPath As String = ""
     Property BackgroundBitmap() As String
         Get
-            Return m_backgroundImage
+            Return m_backgroundPath
         End Get
         Set(ByVal value As String)
             ' Nothing or an empty string clears both the path and the image.
             If value Is Nothing Or value = "" Then
-                m_backgroundImage = ""
+                m_backgroundPath = ""
                 BackgroundImage = Nothing
             Else
                 ' A missing file reports an error and keeps the previous path and image.
                 If My.Computer.FileSystem.FileExists(value) Then
-                    m_backgroundImage = value
-                    Dim image As Image = System.Drawing.Image.FromFile(m_backgroundImage)
+                    m_backgroundPath = value
+                    Dim image As Image = System.Drawing.Image.FromFile(m_backgroundPath)
                     Dim oldImage As Image = BackgroundImage
                     BackgroundImage = image
                     If oldImage IsNot Nothing AndAlso oldImage IsNot image Then oldImage.Dispose()
