@@ -414,28 +414,28 @@ Public Class WSeparator
                headRegion = New Rectangle(CInt(Me.ClientRectangle.Width / 2 - Me.ClientRectangle.Width / 6), 0, CInt(Me.ClientRectangle.Width / 3), Me.ClientRectangle.Height)
            End If
 
-           Dim pen2 As Color
+           Dim endColor As Color
 
            If m_orientation = SeparatorOrientation.Horizontal Then
                ' Both orientations use the same 10% darkening.
-               pen2 = ControlPaint.Dark(Pen, 0.1F)
+               endColor = ControlPaint.Dark(Pen, 0.1F)
            Else
-               pen2 = ControlPaint.Dark(Pen, 0.1F)
+               endColor = ControlPaint.Dark(Pen, 0.1F)
            End If
-           Dim customPenBrush As Drawing2D.LinearGradientMode
+           Dim gradientMode As Drawing2D.LinearGradientMode
            If m_orientation = SeparatorOrientation.Horizontal Then
                ' The gradient runs along the length of the bar, left to right when horizontal and
                ' top to bottom when vertical.
-               customPenBrush = Drawing2D.LinearGradientMode.Horizontal
+               gradientMode = Drawing2D.LinearGradientMode.Horizontal
            Else
-               customPenBrush = Drawing2D.LinearGradientMode.Vertical
+               gradientMode = Drawing2D.LinearGradientMode.Vertical
            End If
 
            ' LinearGradientBrush throws when the rectangle has zero width or height, so the band
            ' must be at least one pixel in each direction. The colours run from Pen lightened by
            ' 10% to Pen darkened by 10%.
-           Using customPen As New Drawing2D.LinearGradientBrush(headRegion, ControlPaint.Light(Pen, 0.1F), pen2, customPenBrush)
-               e.Graphics.FillRectangle(customPen, headRegion)
+           Using gradientBrush As New Drawing2D.LinearGradientBrush(headRegion, ControlPaint.Light(Pen, 0.1F), endColor, gradientMode)
+               e.Graphics.FillRectangle(gradientBrush, headRegion)
            End Using
        End Sub
 
