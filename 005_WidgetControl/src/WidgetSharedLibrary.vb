@@ -1392,7 +1392,7 @@ Public NotInheritable Class WidgetSharedLibrary
     Public Shared Sub ShowContextHelp(ByVal widg As Object, ByVal widgetName As String)
         Dim helpFile As String = "HTBasic Help.chm"
         Dim HelpTopic As String = widgetName
-        Dim isUserDefinedTopic As Boolean = False
+        Dim isUserDefinedFile As Boolean = False
 
         Try
             ' Help is shown only when the widget has both help properties. The default file and
@@ -1401,7 +1401,7 @@ Public NotInheritable Class WidgetSharedLibrary
             If HasAttribute(widg, "HELP FILE") AndAlso HasAttribute(widg, "HELP TOPIC") Then
                 If Attribute(widg, "HELP FILE") IsNot Nothing Then
                     helpFile = Attribute(widg, "HELP FILE").ToString
-                    isUserDefinedTopic = True
+                    isUserDefinedFile = True
                 End If
 
                 If Attribute(widg, "HELP TOPIC") IsNot Nothing Then
@@ -1413,7 +1413,7 @@ Public NotInheritable Class WidgetSharedLibrary
                 If My.Computer.FileSystem.FileExists(helpFile) Then
                     Help.ShowHelp(CType(widg, Control).FindForm(), helpFile, HelpTopic)
                 Else
-                    If isUserDefinedTopic = True Then
+                    If isUserDefinedFile = True Then
                         ' Display error message to user
                         MessageBox.Show(String.Format("Cannot find the {0} help file.", helpFile), _
                         "Help file not found.", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -1428,12 +1428,12 @@ Public NotInheritable Class WidgetSharedLibrary
             Try
                 ' This builds a help macro string, for example JumpId("a.chm","Topic"). It is sent
                 ' as a HELP_COMMAND after the HELP_POPUPID request.
-                Dim htmlHelpTopic As String = String.Format("JumpId(""{0}"",""{1}"")", helpFile, HelpTopic)
+                Dim helpMacro As String = String.Format("JumpId(""{0}"",""{1}"")", helpFile, HelpTopic)
 
                 ' FindForm can return Nothing, which throws here. That exception is caught by the
                 ' inner handler and ignored, as is every failure of this fallback.
                 WinHelp(CType(widg, Control).FindForm().Handle, helpFile, HELP_POPUPID, HelpTopic)
-                WinHelp(CType(widg, Control).FindForm().Handle, helpFile, HELP_COMMAND, htmlHelpTopic)
+                WinHelp(CType(widg, Control).FindForm().Handle, helpFile, HELP_COMMAND, helpMacro)
             Catch ee As Exception
             End Try
 
