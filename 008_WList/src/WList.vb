@@ -278,11 +278,11 @@ Public Class WList
 
     Public ReadOnly Property InsideWidth() As Integer Implements IGenericAttributes.InsideWidth
         Get
-            Dim h As Integer = Me.ClientSize.Width
+            Dim w As Integer = Me.ClientSize.Width
             If WidgetSharedLibrary.IsLevel0Widget(Me) Then
-                h = Me.ImmediateParentForm.ClientSize.Width
+                w = Me.ImmediateParentForm.ClientSize.Width
             End If
-            Return h
+            Return w
         End Get
     End Property
 
