@@ -427,9 +427,9 @@ Public Class WList
         End Get
         Set(ByVal value As String)
             ' The setter replaces the whole system menu with a single entry. It does not append.
-            Dim A_SS As New List(Of String)
-            A_SS.Add(value)
-            SystemMenu = A_SS.ToArray()
+            Dim menuItems As New List(Of String)
+            menuItems.Add(value)
+            SystemMenu = menuItems.ToArray()
         End Set
     End Property
 
