@@ -16,8 +16,8 @@ Public Class WList
     ''' <summary>
     ''' Passing False stops selection changes from being logged to the host.
     ''' </summary>
-    Public Sub New(ByVal DoEvents As Boolean)
-        m_PassEvents = DoEvents
+    Public Sub New(ByVal passEvents As Boolean)
+        m_PassEvents = passEvents
         DoubleBuffered = True
     End Sub
 
