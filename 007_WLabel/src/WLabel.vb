@@ -534,14 +534,14 @@ Public Class WLabel
             Return s
         End Get
         Set(ByVal value As String)
-            Dim ret As IntPtr
+            Dim hFont As IntPtr
             Dim fnt As Font
 
-            fnt = WidgetManagement.WidgetCreateFont(value, ret)
+            fnt = WidgetManagement.WidgetCreateFont(value, hFont)
             Me.Font = fnt
             ' Keep this handle in step with Font. The getter reads the spec from the handle, not
             ' from the Font object.
-            Me.m_hFont = ret
+            Me.m_hFont = hFont
 
         End Set
     End Property
