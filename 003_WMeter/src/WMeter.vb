@@ -577,18 +577,18 @@ Imports System.ComponentModel
 			End If
 
 			'Scale the metric to fit our region.
-			Dim percent As Double
-			' The unit bounds are scaled by whichever side of innerRect limits first, so percent
+			Dim pixelsPerUnit As Double
+			' The unit bounds are scaled by whichever side of innerRect limits first, so pixelsPerUnit
 			' ends up as pixels per unit radius. Bounds of 2x1 in a 200x80 area give 2 < 2.5, so
-			' the height limits it and percent is 80.
+			' the height limits it and pixelsPerUnit is 80.
 			If meterBounds.Width / meterBounds.Height < innerRect.Width / innerRect.Height Then
-				percent = CSng(innerRect.Height / meterBounds.Height)
+				pixelsPerUnit = CSng(innerRect.Height / meterBounds.Height)
 			Else
-				percent = CSng(innerRect.Width / meterBounds.Width)
+				pixelsPerUnit = CSng(innerRect.Width / meterBounds.Width)
 			End If
 
-			meterBounds.Width *= CSng(percent)
-			meterBounds.Height *= CSng(percent)
+			meterBounds.Width *= CSng(pixelsPerUnit)
+			meterBounds.Height *= CSng(pixelsPerUnit)
 
 			'Set the meter (x,y) starting location.
 			If Me.Orientation = MeterOrientation.Right OrElse Me.Orientation = MeterOrientation.Horizontal Then
@@ -623,7 +623,7 @@ Imports System.ComponentModel
 
 			' meterScale is the dial radius in whole pixels. CInt rounds rather than truncates, so
 			' 80.6 becomes 81.
-			meterScale = CInt(percent)
+			meterScale = CInt(pixelsPerUnit)
 
 			Dim centerPoint As Point
 
@@ -737,11 +737,11 @@ Imports System.ComponentModel
 			Dim posHigh As Integer = CInt((highBound - minLimit) * rateOfChange)
 			' Only the needle position is clamped to 0..SweepAngle, so an out-of-range value pins
 			' the needle at an end of the dial.
-			Dim value1 As Integer = CInt((meterValue - minLimit) * rateOfChange)
-			If value1 < 0 Then
-				value1 = 0
-			ElseIf value1 > Me.SweepAngle Then
-				value1 = Me.SweepAngle
+			Dim posValue As Integer = CInt((meterValue - minLimit) * rateOfChange)
+			If posValue < 0 Then
+				posValue = 0
+			ElseIf posValue > Me.SweepAngle Then
+				posValue = Me.SweepAngle
 			End If
 
 			'We now draw the value and range arcs.
@@ -904,12 +904,12 @@ Imports System.ComponentModel
 			If increasing Then
 				' The needle stops 5 pixels short of the arc. Increasing orientations measure it
 				' back from the end angle so that it agrees with the bands.
-				tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((startAngle + Me.SweepAngle) - value1, meterScale - 5, centerPoint)
+				tickDrawX = WidgetControl.CustomDrawing.VectorToPoint((startAngle + Me.SweepAngle) - posValue, meterScale - 5, centerPoint)
 			Else
-				tickDrawX = WidgetControl.CustomDrawing.VectorToPoint(startAngle + value1, meterScale - 5, centerPoint)
+				tickDrawX = WidgetControl.CustomDrawing.VectorToPoint(startAngle + posValue, meterScale - 5, centerPoint)
 			End If
 
-			'or it can be startangle and sweep angle reversed just like, startangle +value1. and that is what it is now....
+			'or it can be startangle and sweep angle reversed just like, startangle +posValue. and that is what it is now....
 			g.DrawLine(needleLinePen, centerPoint, tickDrawX)
 		Catch ex As Exception
 			'Ignore cases where started/completed arguments where zero.
