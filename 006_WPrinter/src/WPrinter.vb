@@ -710,7 +710,7 @@ Public Class WPrinter
         Dim selLine As Integer = CurrentLine - 1
         Dim numTotal As Integer = TotalLines
         Dim numValid As Integer = ValidLines
-        Dim sS As Integer = 0
+        Dim savedSelectionStart As Integer = 0
         ' unHide records that the highlight must be painted again once the text has changed.
         Dim unHide As Boolean = False
 
@@ -773,7 +773,7 @@ Public Class WPrinter
 
         ' The caret position after the append is saved because HiliteLine moves SelectionStart to
         ' the highlighted line; it is restored below.
-        sS = Me.SelectionStart
+        savedSelectionStart = Me.SelectionStart
 
         If unHide Then
             ' Now unhide the current line
@@ -781,7 +781,7 @@ Public Class WPrinter
         End If
 
         ' Reset selection info
-        SelectionStart = sS
+        SelectionStart = savedSelectionStart
 
     End Sub
 
@@ -1037,7 +1037,7 @@ Public Class WPrinter
     Private Sub InsertLine(ByVal line As String)
         Dim numValid As Integer = Me.ValidLines
         Dim curLine As Integer = Me.CurrentLine - 1
-        Dim sS As Integer = 0
+        Dim savedSelectionStart As Integer = 0
 
         ' Unhilite current line in case it moves
         UnHiliteLine(curLine)
@@ -1074,7 +1074,7 @@ Public Class WPrinter
         MyBase.Text = MyBase.Text.Insert(sIdx, newText)
 
         ' SelectionStart is saved here and restored at the end because HiliteLine moves it.
-        sS = Me.SelectionStart
+        savedSelectionStart = Me.SelectionStart
 
         If m_CurrentLine = 0 Then
             m_CurrentLine = 1
@@ -1088,7 +1088,7 @@ Public Class WPrinter
         HiliteLine(curLine)
 
         ' Reset selection info
-        SelectionStart = sS
+        SelectionStart = savedSelectionStart
 
     End Sub
 
