@@ -1359,8 +1359,7 @@ Public Class WPrinter
             ' inside a wrapped continuation still maps to the line it belongs to.
             Dim startIdx As Integer = GetFirstCharIndex(selStart)
             Dim iLine As Integer = GetLineFromCharIdx(startIdx)
-            Dim curLine As Integer = Me.CurrentLine
-            curLine = iLine + 1
+            Dim curLine As Integer = iLine + 1
             ' Clicking past the last line selects the last valid line.
             If curLine > Me.ValidLines Then
                 curLine = Me.ValidLines
