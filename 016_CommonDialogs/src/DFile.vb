@@ -35,22 +35,22 @@ Public Class DFile
     End Sub
 
     Private Sub CenterPrompt()
-        Dim wf As Rectangle = ImmediateParentForm.ClientRectangle
+        Dim ParentLocation As Rectangle = ImmediateParentForm.ClientRectangle
         Dim ImageBoxBounds As Rectangle = m_ImageBox.Bounds
         Dim LabelBounds As Rectangle = m_Label.Bounds
         Dim ValueBounds = Me.Bounds
-        Dim FormPoint As Integer = CInt(wf.Size.Width / 2)
+        Dim FormPoint As Integer = CInt(ParentLocation.Size.Width / 2)
         Dim ValuePoint As Integer = CInt(ValueBounds.Size.Width / 2)
         Dim LabPoint As Integer = CInt(LabelBounds.Size.Width / 2)
         ' The label X is half the control width minus half the label width, plus half the
         ' client-area slack. CInt rounds halves to even, so 477 / 2 gives 238.
-        Dim interval As Integer = ValuePoint - LabPoint
-        Dim BorderSize As Integer = CInt((wf.Width - ValueBounds.Width) / 2)
-        Dim s As Integer = interval + BorderSize
-        Dim CurRight = LabelBounds.Y
+        Dim labelX As Integer = ValuePoint - LabPoint
+        Dim BorderSize As Integer = CInt((ParentLocation.Width - ValueBounds.Width) / 2)
+        Dim s As Integer = labelX + BorderSize
+        Dim Yloc = LabelBounds.Y
         ' A centred X to the left of the current X is applied only when the label starts below the
         ' icon, so a centred label never moves left over the icon.
-        If (s > LabelBounds.X Or CurRight > ImageBoxBounds.Bottom) Then
+        If (s > LabelBounds.X Or Yloc > ImageBoxBounds.Bottom) Then
             m_Label.Location = New Point(s, LabelBounds.Y)
         End If
     End Sub
@@ -60,16 +60,16 @@ Public Class DFile
     ''' label has its final position.
     ''' </summary>
     Private Sub CenterWidget()
-        Dim wf As Rectangle = ImmediateParentForm.ClientRectangle
+        Dim ParentLocation As Rectangle = ImmediateParentForm.ClientRectangle
         Dim ValueBounds = Me.Bounds
         Dim LabelBounds = m_Label.Bounds
         Dim fBounds = m_fileWidget.Bounds
-        Dim FormPoint As Integer = CInt(wf.Size.Width / 2)
+        Dim FormPoint As Integer = CInt(ParentLocation.Size.Width / 2)
         Dim ValuePoint As Integer = CInt(ValueBounds.Size.Width / 2)
         Dim fPoint As Integer = CInt(fBounds.Size.Width / 2)
-        Dim interval As Integer = ValuePoint - fPoint
-        Dim BorderSize As Integer = CInt((wf.Width - ValueBounds.Width) / 2)
-        Dim s As Integer = interval + BorderSize
+        Dim listX As Integer = ValuePoint - fPoint
+        Dim BorderSize As Integer = CInt((ParentLocation.Width - ValueBounds.Width) / 2)
+        Dim s As Integer = listX + BorderSize
         Dim t As Integer = LabelBounds.Bottom
         m_fileWidget.Location = New Point(s, t)
     End Sub
@@ -86,50 +86,50 @@ Public Class DFile
         'We need to restore the anchors to their pre-fixed sizes so that we can expand them
         m_Label.Location = m_LabelAnchor
         m_fileWidget.Location = m_fWidgAnchor
-        Dim wf = ImmediateParentForm.Bounds
-        Dim cs = Me.Bounds
-        Dim ip = m_ImageBox.Bounds
+        Dim parentBounds = ImmediateParentForm.Bounds
+        Dim BPBounds = Me.Bounds
+        Dim imageBounds = m_ImageBox.Bounds
         Dim LabelBounds = m_Label.Bounds
-        Dim v = m_fileWidget.Bounds
-        Dim h As Integer = Math.Max(v.Width, LabelBounds.Width)
-        Dim nuw As Integer = wf.Width - cs.Width
-        Dim nuh As Integer = wf.Height - ImmediateParentForm.ClientRectangle.Height
+        Dim widgetBounds = m_fileWidget.Bounds
+        Dim maxWidth As Integer = Math.Max(widgetBounds.Width, LabelBounds.Width)
+        Dim widthAdjust As Integer = parentBounds.Width - BPBounds.Width
+        Dim captionHeight As Integer = parentBounds.Height - ImmediateParentForm.ClientRectangle.Height
 
-        Dim l As Integer
-        Dim r As Integer = 0
-        Dim b As Integer = 0
-        r += LabelBounds.Y
-        r += LabelBounds.Height
-        r += v.Height
-        r += 10
-        Dim announce As Integer
+        Dim deltaY As Integer
+        Dim vPadding As Integer = 0
+        Dim hPadding As Integer = 0
+        vPadding += LabelBounds.Y
+        vPadding += LabelBounds.Height
+        vPadding += widgetBounds.Height
+        vPadding += 10
+        Dim delta As Integer
         ' When the widget starts less than 4 px below the icon, twice that overlap is added to the
         ' height asked for. With the designer layout the icon ends at 50 and the widget starts at
         ' 38, so 16 is added twice: 12 + 23 + 331 + 10 + 32 = 408.
-        If (v.Top < ip.Bottom + 4) Then
-            announce = ip.Bottom - v.Top + 4
-            r += (announce * 2)
+        If (widgetBounds.Top < imageBounds.Bottom + 4) Then
+            delta = imageBounds.Bottom - widgetBounds.Top + 4
+            vPadding += (delta * 2)
         End If
-        b += Math.Max(LabelBounds.Width, v.Width)
-        b += (nuw * 2)
+        hPadding += Math.Max(LabelBounds.Width, widgetBounds.Width)
+        hPadding += (widthAdjust * 2)
         ' Both values are the differences from the current size, not new sizes. The width adds the
         ' form-minus-control frame on each side.
-        l = r - cs.Height
-        Dim frms As Integer = b - wf.Width
-        ImmediateParentForm.AutoSizeInflate(frms, l)
+        deltaY = vPadding - BPBounds.Height
+        Dim deltaX As Integer = hPadding - parentBounds.Width
+        ImmediateParentForm.AutoSizeInflate(deltaX, deltaY)
         ' The bounds are read again because the inflate call changes both the form and this
         ' control.
-        wf = ImmediateParentForm.Bounds
-        cs = Me.Bounds
-        Dim trt As Integer = LabelBounds.Height + v.Height
-        Dim ctlHeight As Integer = cs.Height
+        parentBounds = ImmediateParentForm.Bounds
+        BPBounds = Me.Bounds
+        Dim totalHeight As Integer = LabelBounds.Height + widgetBounds.Height
+        Dim ctlHeight As Integer = BPBounds.Height
         ' This centres the label and widget block vertically. For example, a control height of 400
         ' with a 354 px block gives a top of 200 - 177 = 23.
-        Dim upon As Integer = CInt((ctlHeight / 2) - (trt / 2))
-        m_Label.Location = New Point(LabelBounds.X, upon)
+        Dim Yloc As Integer = CInt((ctlHeight / 2) - (totalHeight / 2))
+        m_Label.Location = New Point(LabelBounds.X, Yloc)
         LabelBounds = m_Label.Bounds
-        m_fileWidget.Location = New Point(v.X, LabelBounds.Bottom)
-        v = m_fileWidget.Bounds
+        m_fileWidget.Location = New Point(widgetBounds.X, LabelBounds.Bottom)
+        widgetBounds = m_fileWidget.Bounds
         If (Justification = DialogJustification.Center) Then
             CenterPrompt()
         Else
@@ -147,48 +147,48 @@ Public Class DFile
     Private Sub FixedSizeAdjust()
         m_Label.Location = m_LabelAnchor
         m_fileWidget.Location = m_fWidgAnchor
-        Dim wf = ImmediateParentForm.Bounds
-        Dim cs = Me.Bounds
+        Dim parentBounds = ImmediateParentForm.Bounds
+        Dim BPBounds = Me.Bounds
         Dim LabelBounds = m_Label.Bounds
-        Dim v = m_fileWidget.Bounds
-        Dim ip = m_ImageBox.Bounds
+        Dim widgetBounds = m_fileWidget.Bounds
+        Dim imageBounds = m_ImageBox.Bounds
         ' Only the width overflow is passed to the inflate call. The height is never grown on this
         ' path.
-        If (LabelBounds.Right > cs.Width) Then
-            Dim wre As Integer = LabelBounds.Right - cs.Width
-            ImmediateParentForm.AutoSizeInflate(wre, 0)
-            wf = ImmediateParentForm.Bounds
-            cs = Me.Bounds
+        If (LabelBounds.Right > BPBounds.Width) Then
+            Dim widthExtra As Integer = LabelBounds.Right - BPBounds.Width
+            ImmediateParentForm.AutoSizeInflate(widthExtra, 0)
+            parentBounds = ImmediateParentForm.Bounds
+            BPBounds = Me.Bounds
         End If
 
-        Dim h As Integer = cs.Height
-        h -= LabelBounds.Y
-        h -= LabelBounds.Height
-        Dim announce As Integer
+        Dim newHeight As Integer = BPBounds.Height
+        newHeight -= LabelBounds.Y
+        newHeight -= LabelBounds.Height
+        Dim delta As Integer
         ' If the label ends less than 5 px below the icon, twice that gap is taken from the widget
         ' height. For example, a label bottom of 35 against an icon bottom of 50 gives (55 - 35) *
         ' 2 = 40.
-        If (LabelBounds.Bottom < ip.Bottom + 5) Then
-            announce = (((ip.Bottom + 5) - LabelBounds.Bottom) * 2)
-            h -= (announce)
+        If (LabelBounds.Bottom < imageBounds.Bottom + 5) Then
+            delta = (((imageBounds.Bottom + 5) - LabelBounds.Bottom) * 2)
+            newHeight -= (delta)
         End If
-        Dim w As Integer = cs.Width
+        Dim w As Integer = BPBounds.Width
         w -= 20
 
-        m_fileWidget.Size = New Size(w, h)
-        v = m_fileWidget.Bounds
-        Dim nc As Integer = LabelBounds.Height + v.Height
-        Dim ctlHeight As Integer = cs.Height
-        Dim upon As Integer = CInt((ctlHeight / 2) - (nc / 2))
+        m_fileWidget.Size = New Size(w, newHeight)
+        widgetBounds = m_fileWidget.Bounds
+        Dim totalHeight As Integer = LabelBounds.Height + widgetBounds.Height
+        Dim ctlHeight As Integer = BPBounds.Height
+        Dim Yloc As Integer = CInt((ctlHeight / 2) - (totalHeight / 2))
         ' This pushes the centred block down so the label ends at least 5 px below the icon. For
         ' example, a height of 388 gives a top of 26, and 26 + 23 < 55 moves it to 32.
-        If ((upon + LabelBounds.Height) < (ip.Bottom + 5)) Then
-            upon += (ip.Bottom + 5) - (upon + LabelBounds.Height)
+        If ((Yloc + LabelBounds.Height) < (imageBounds.Bottom + 5)) Then
+            Yloc += (imageBounds.Bottom + 5) - (Yloc + LabelBounds.Height)
         End If
-        m_Label.Location = New Point(LabelBounds.X, upon)
+        m_Label.Location = New Point(LabelBounds.X, Yloc)
         LabelBounds = m_Label.Bounds
-        m_fileWidget.Location = New Point(v.X, LabelBounds.Bottom)
-        v = m_fileWidget.Bounds
+        m_fileWidget.Location = New Point(widgetBounds.X, LabelBounds.Bottom)
+        widgetBounds = m_fileWidget.Bounds
 
         If (Justification = DialogJustification.Center) Then
             CenterPrompt()
