@@ -1641,39 +1641,39 @@ Partial Public Class WXYGraph
                 m_tickSpacing = 1
             Else
                 ' This aims for one major tick per MAJOR_TICK_PIXEL_SPACING pixels and then snaps
-                ' to a 1-2-5 step. For example, range 7 over 400 pixels gives 0.7, then orig 7
-                ' with decmod 0.1, which snaps to a spacing of 0.5.
+                ' to a 1-2-5 step. For example, range 7 over 400 pixels gives 0.7, then
+                ' optimalTickMultiplier 7 with fraction 0.1, which snaps to a spacing of 0.5.
                 Dim TickSpacing As Double = m_range / (m_Size.Y / MAJOR_TICK_PIXEL_SPACING)
                 ' This is a power of ten taken from the digit count of the rounded spacing. For
-                ' example, 250 gives "250", then 100, then orig 2.5, which snaps to 2 for a
-                ' spacing of 200.
-                Dim [module] As Double = 10 ^ (CInt(TickSpacing).ToString().Length - 1)
-                Dim orig As Double = TickSpacing / [module]
-                Dim decmod As Double = 1
+                ' example, 250 gives "250", then 100, then optimalTickMultiplier 2.5, which snaps
+                ' to 2 for a spacing of 200.
+                Dim powerOfTen As Double = 10 ^ (CInt(TickSpacing).ToString().Length - 1)
+                Dim optimalTickMultiplier As Double = TickSpacing / powerOfTen
+                Dim fraction As Double = 1
 
-                ' Spacings below 1 are scaled up into the 1 to 10 band, and decmod records the
+                ' Spacings below 1 are scaled up into the 1 to 10 band, and fraction records the
                 ' scale so it can be undone in the final product.
-                While orig < 1 AndAlso Not Double.IsNegativeInfinity(orig)
-                    orig *= 10
-                    decmod /= 10
+                While optimalTickMultiplier < 1 AndAlso Not Double.IsNegativeInfinity(optimalTickMultiplier)
+                    optimalTickMultiplier *= 10
+                    fraction /= 10
                 End While
-                While orig > 10 AndAlso Not Double.IsPositiveInfinity(orig)
-                    orig /= 10
-                    orig *= 10
+                While optimalTickMultiplier > 10 AndAlso Not Double.IsPositiveInfinity(optimalTickMultiplier)
+                    optimalTickMultiplier /= 10
+                    optimalTickMultiplier *= 10
                 End While
 
-                If (orig < 0.5) Then
-                    orig = 0.1
-                ElseIf (orig > 0.5 AndAlso orig < 1.5) Then
-                    orig = 1
-                ElseIf (orig >= 1.5 AndAlso orig < 3.5) Then
-                    orig = 2
-                ElseIf (orig >= 3.5 AndAlso orig < 7.5) Then
-                    orig = 5
+                If (optimalTickMultiplier < 0.5) Then
+                    optimalTickMultiplier = 0.1
+                ElseIf (optimalTickMultiplier > 0.5 AndAlso optimalTickMultiplier < 1.5) Then
+                    optimalTickMultiplier = 1
+                ElseIf (optimalTickMultiplier >= 1.5 AndAlso optimalTickMultiplier < 3.5) Then
+                    optimalTickMultiplier = 2
+                ElseIf (optimalTickMultiplier >= 3.5 AndAlso optimalTickMultiplier < 7.5) Then
+                    optimalTickMultiplier = 5
                 Else
-                    orig = 10
+                    optimalTickMultiplier = 10
                 End If
-                m_tickSpacing = orig * [module] * decmod
+                m_tickSpacing = optimalTickMultiplier * powerOfTen * fraction
             End If
         End Sub
         Private Sub UpdateRatio()
