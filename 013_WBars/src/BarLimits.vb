@@ -92,8 +92,8 @@ Public Class BarLimits
 
         'if label sind selected then the size of the control must be bigger as well
 
-        Dim rectLimit As Rectangle
         Dim rectMax As Rectangle
+        Dim rectMin As Rectangle
         Dim controlLength As Integer
         Dim maxLenght As Integer = Math.Ceiling(e.Graphics.MeasureString(Max.s, Me.Font, 300).Width)
         Dim minLenght As Integer = Math.Ceiling(e.Graphics.MeasureString(Min.s, Me.Font, 300).Width)
@@ -104,30 +104,30 @@ Public Class BarLimits
         'layout the labels and the bar
         If Me.Orientation = WidgetControl.BarOrientation.Vertical Then
             ' Vertical text runs along the height, so the fitted length goes to Height here and to
-            ' Width otherwise. rectLimit holds the Max text and rectMax the Min text.
+            ' Width otherwise. rectMax holds the Max text and rectMin the Min text.
             Me.Height = controlLength
-            rectLimit = New Rectangle(Me.ClientRectangle.Right - (limitLength + 2), 2, limitLength, Me.ClientRectangle.Height - 4)
+            rectMax = New Rectangle(Me.ClientRectangle.Right - (limitLength + 2), 2, limitLength, Me.ClientRectangle.Height - 4)
             Dim extraSpace As Integer
             extraSpace = Me.ClientRectangle.Left
             ' The Min panel moves right by one column per shown value and label panel.
             If Me.ShowValues Then extraSpace += (limitLength + 2)
             If Me.ShowLabels Then extraSpace += (limitLength + 2)
-            rectMax = New Rectangle(extraSpace, 2, limitLength, Me.ClientRectangle.Height - 4)
+            rectMin = New Rectangle(extraSpace, 2, limitLength, Me.ClientRectangle.Height - 4)
         Else
             Me.Width = controlLength
-            rectLimit = New Rectangle(2, 2, Me.ClientRectangle.Width - 4, limitLength)
+            rectMax = New Rectangle(2, 2, Me.ClientRectangle.Width - 4, limitLength)
             Dim extraSpace As Integer
             ' The Min panel sits above the bottom rows kept for value and label panels. With
             ' bottom 100 and font height 12, it starts at 80, or at 40 with both shown.
             extraSpace = Me.ClientRectangle.Bottom - (limitLength + 2)
             If Me.ShowValues Then extraSpace -= (limitLength + 2)
             If Me.ShowLabels Then extraSpace -= (limitLength + 2)
-            rectMax = New Rectangle(2, extraSpace, Me.ClientRectangle.Width - 4, limitLength)
+            rectMin = New Rectangle(2, extraSpace, Me.ClientRectangle.Width - 4, limitLength)
         End If
 
         'Render the textpanels
-        WidgetControl.CustomDrawing.RenderButton(e.Graphics, rectLimit, m_limitsBackground, ButtonState.Normal, True)
         WidgetControl.CustomDrawing.RenderButton(e.Graphics, rectMax, m_limitsBackground, ButtonState.Normal, True)
+        WidgetControl.CustomDrawing.RenderButton(e.Graphics, rectMin, m_limitsBackground, ButtonState.Normal, True)
 
         'text drawing
         Using sf As New StringFormat(System.Drawing.StringFormatFlags.NoWrap)
@@ -137,8 +137,8 @@ Public Class BarLimits
                 sf.FormatFlags = sf.FormatFlags Or StringFormatFlags.DirectionVertical
             End If
             Using brush As New SolidBrush(Me.ForeColor)
-                e.Graphics.DrawString(Max.s, Me.Font, brush, rectLimit, sf)
-                e.Graphics.DrawString(Min.s, Me.Font, brush, rectMax, sf)
+                e.Graphics.DrawString(Max.s, Me.Font, brush, rectMax, sf)
+                e.Graphics.DrawString(Min.s, Me.Font, brush, rectMin, sf)
             End Using
         End Using
     End Sub
