@@ -172,17 +172,17 @@ Partial Public Class WClock
 
         ' This list holds the names to keep; descriptors not named in VisibleProperties are
         ' dropped.
-        Dim blackList As New List(Of String)
+        Dim visibleList As New List(Of String)
 
         For Each s As String In Me.VisibleProperties
-            blackList.Add(s)
+            visibleList.Add(s)
         Next
 
         Dim newPDC As PropertyDescriptorCollection
         newPDC = New PropertyDescriptorCollection(New PropertyDescriptor() {})
 
         For Each pd As PropertyDescriptor In pdc
-            If blackList.Contains(pd.Name) Then
+            If visibleList.Contains(pd.Name) Then
                 newPDC.Add(pd)
             End If
         Next
