@@ -920,8 +920,6 @@ Partial Public Class WClock
     End Function
 
     Private Function GetSquareBounds(ByVal bounds As Rectangle) As Rectangle
-        Dim newBounds As New Rectangle
-
         If bounds.Width < bounds.Height Then
             ' This is the largest square centred on the shorter side, inset 5 px. For example,
             ' 150x200 gives (5, 30, 140, 140).
