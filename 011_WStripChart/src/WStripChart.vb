@@ -1495,7 +1495,6 @@ Partial Public Class WStripChart
                     p.TracePen = value
                 Next
             End If
-            Dim rgn As New Region
             Invalidate()
         End Set
     End Property
