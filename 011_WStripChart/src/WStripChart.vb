@@ -1415,10 +1415,10 @@ Partial Public Class WStripChart
             End If
 
             If m_currentTrace IsNot Nothing Then
-                m_currentTrace.PointCapacity = CType(value, Long)
+                m_currentTrace.PointCapacity = value
             Else
                 For Each p As StripChartTrace In m_traces
-                    p.PointCapacity = CType(value, Long)
+                    p.PointCapacity = value
                 Next
             End If
         End Set
@@ -1926,7 +1926,7 @@ Partial Public Class WStripChart
                 If value > (m_YAxis.Origin + m_YAxis.GetRange()) Then
                     'value above range
                     Dim amount As Double = value - (m_YAxis.Origin + m_YAxis.GetRange())
-                    m_YAxis.SetRange(CType(amount, Double))
+                    m_YAxis.SetRange(amount)
                 ElseIf value < m_YAxis.Origin Then
                     'value below origin
                     Dim amount As Double = m_YAxis.Origin - value
@@ -1991,7 +1991,7 @@ Partial Public Class WStripChart
                         If value(i) > m_YAxis.Origin + m_YAxis.Range Then
                             'value above range
                             Dim amount As Double = value(i) - (m_YAxis.Origin + m_YAxis.Range)
-                            m_YAxis.SetRange(CType(amount, Double))
+                            m_YAxis.SetRange(amount)
                         ElseIf value(i) < m_YAxis.Origin Then
                             'value below origin
                             Dim amount As Double = m_YAxis.Origin - value(i)
