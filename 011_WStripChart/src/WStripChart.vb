@@ -2448,7 +2448,7 @@ Partial Public Class WStripChart
     ''' <param name="decimalPlaces"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Function FindBestFitFormat(ByVal n As Double, ByVal logGlag As Boolean, ByVal decimalPlaces As Integer) As StripChartNumberFormat
+    Private Function FindBestFitFormat(ByVal n As Double, ByVal logFlag As Boolean, ByVal decimalPlaces As Integer) As StripChartNumberFormat
 
         Dim best As Integer = 0, min As Integer = 1000
 
