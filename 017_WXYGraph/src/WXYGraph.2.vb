@@ -442,7 +442,7 @@ Partial Public Class WXYGraph
         End Select
     End Function
 
-    Private Function FindBestFitFormat(ByVal n As Double, ByVal logGlag As Boolean, ByVal decimalPlaces As Integer) As XYGraphNumberFormat
+    Private Function FindBestFitFormat(ByVal n As Double, ByVal logFlag As Boolean, ByVal decimalPlaces As Integer) As XYGraphNumberFormat
         Dim bestFormat As Integer = 0
         Dim shortestLength As Integer = 1000
         Dim length As Integer
