@@ -446,7 +446,7 @@ Partial Public Class WXYGraph
         Dim bestFormat As Integer = 0
         Dim shortestLength As Integer = 1000
         Dim length As Integer
-        For format As Integer = 1 To 3
+        For format As Integer = 1 To CInt(XYGraphNumberFormat.Scientific)
             length = FormatToString(n, CType(format, XYGraphNumberFormat), decimalPlaces).Length
             If length < shortestLength Then
                 shortestLength = length
