@@ -891,8 +891,7 @@ Partial Public Class WXYGraph
     End Sub
 
     Private Shared Function inflateRect(ByVal rect As Rectangle) As Rectangle
-        Dim inflated As New Rectangle(rect.X, rect.Y, rect.Width + 1, rect.Height + 1)
-        Return inflated
+        Return New Rectangle(rect.X, rect.Y, rect.Width + 1, rect.Height + 1)
     End Function
 
     Private Sub DrawMarker(ByVal g As Graphics, ByVal rect As Rectangle, ByVal position As Integer)
