@@ -33,35 +33,35 @@ Public Class DQuestion
     Private Sub CenterPrompt()
         Dim containerRect As Rectangle = ImmediateParentForm.ClientRectangle
         Dim imageRect As Rectangle = m_ImageBox.Bounds
-        Dim controlRect As Rectangle = m_Label.Bounds
+        Dim labelRect As Rectangle = m_Label.Bounds
 
-        Dim dbounds As Rectangle = Bounds
+        Dim controlRect As Rectangle = Bounds
 
         Dim centerx1 As Integer
         Dim centercontrolx1 As Integer
-        Dim leftpadding As Integer
+        Dim halfWidth As Integer
         Dim insetcontrolx1 As Integer
         Dim insetx1 As Integer
 
         ' "/" yields a Double and CInt rounds half to even, so an odd width of 101 gives 50, not
         ' 51.
         centerx1 = CInt(containerRect.Size.Width / 2)
-        leftpadding = CInt(dbounds.Size.Width / 2)
-        centercontrolx1 = CInt(CInt(controlRect.Size.Width / 2))
-        insetcontrolx1 = (leftpadding - centercontrolx1)
+        halfWidth = CInt(controlRect.Size.Width / 2)
+        centercontrolx1 = CInt(CInt(labelRect.Size.Width / 2))
+        insetcontrolx1 = (halfWidth - centercontrolx1)
 
-        insetx1 = CInt((containerRect.Width - dbounds.Width) / 2)
+        insetx1 = CInt((containerRect.Width - controlRect.Width) / 2)
         Dim iX As Integer
         ' Centre of this control, shifted by how far the control sits inside the form's client
         ' area. Example: client 300, control 200, label 100 gives (100 - 50) + 50 = 100.
         iX = insetcontrolx1 + insetx1
 
         Dim iY As Integer
-        iY = controlRect.Y
+        iY = labelRect.Y
         ' The label moves only if the centred X lies right of its current X, or if the label sits
         ' below the image. A short prompt beside the image is never pulled left over it.
-        If iX > controlRect.X Or iY > imageRect.Bottom Then
-            Me.m_Label.Location = New Point(iX, controlRect.Y)
+        If iX > labelRect.X Or iY > imageRect.Bottom Then
+            Me.m_Label.Location = New Point(iX, labelRect.Y)
         End If
     End Sub
 
@@ -74,47 +74,47 @@ Public Class DQuestion
         'container
         Dim containerRect As Rectangle = ImmediateParentForm.Bounds
         Dim imageRect As Rectangle
-        Dim controlRect As Rectangle
-        Dim dbounds As Rectangle = Bounds
+        Dim labelRect As Rectangle
+        Dim controlRect As Rectangle = Bounds
         imageRect = m_ImageBox.Bounds
-        controlRect = m_Label.Bounds
+        labelRect = m_Label.Bounds
 
         Dim w As Integer
-        w = controlRect.Width
+        w = labelRect.Width
 
         Dim margin As Integer
-        margin = CInt(CInt(containerRect.Width - dbounds.Width))
+        margin = CInt(CInt(containerRect.Width - controlRect.Width))
         Dim windowtrim As Integer
         windowtrim = CInt(CInt(containerRect.Size.Height - ImmediateParentForm.ClientRectangle.Size.Height))
         Dim diffy As Integer
         Dim diffx As Integer
 
-        Dim m As Integer = 0
-        Dim n As Integer = 0
+        Dim neededHeight As Integer = 0
+        Dim neededWidth As Integer = 0
 
-        m = CInt(m + CInt(controlRect.Y))
-        m = m + controlRect.Height
-        m = CInt(m + 10)
-        n = n + controlRect.Width
-        n = n + (margin * 2)
+        neededHeight = CInt(neededHeight + CInt(labelRect.Y))
+        neededHeight = neededHeight + labelRect.Height
+        neededHeight = CInt(neededHeight + 10)
+        neededWidth = neededWidth + labelRect.Width
+        neededWidth = neededWidth + (margin * 2)
 
         ' Deltas are measured against the control height and the form width. They are negative
         ' when the prompt needs less room than the window now has. Example: label Y 12 plus height
         ' 23 plus 10 is 45, and against a height of 53 that gives -8.
-        diffy = CInt(m - dbounds.Height)
-        diffx = CInt(n - containerRect.Width)
+        diffy = CInt(neededHeight - controlRect.Height)
+        diffx = CInt(neededWidth - containerRect.Width)
         Me.ImmediateParentForm.AutoSizeInflate(diffx, diffy)
         ' get the new container rect
         containerRect = ImmediateParentForm.Bounds
-        dbounds = Bounds
+        controlRect = Bounds
         Dim centery As Integer
 
         ' The label height is taken before the inflate, which does not change it. Example: control
         ' height 80 and label 23 give 40 - 11.5 = 28.5, which rounds to 28.
-        centery = CInt((dbounds.Height / 2) - (controlRect.Height / 2))
+        centery = CInt((controlRect.Height / 2) - (labelRect.Height / 2))
 
-        m_Label.Location = New Point(controlRect.X, centery)
-        controlRect = m_Label.Bounds
+        m_Label.Location = New Point(labelRect.X, centery)
+        labelRect = m_Label.Bounds
 
 
         ' Vertical placement is done first; justification only changes X afterwards.
@@ -132,9 +132,9 @@ Public Class DQuestion
         'container
         Dim containerRect As Rectangle = ImmediateParentForm.Bounds
         Dim imageRect As Rectangle
-        Dim controlRect As Rectangle
-        Dim dbounds As Rectangle = Bounds
-        controlRect = m_Label.Bounds
+        Dim labelRect As Rectangle
+        Dim controlRect As Rectangle = Bounds
+        labelRect = m_Label.Bounds
         imageRect = m_ImageBox.Bounds
 
 
@@ -143,45 +143,45 @@ Public Class DQuestion
         ' right boundry will not present a problem, however, if 
         ' the prompt is indeed lenghty, the display area must be
         ' expanded to meet the message
-        If controlRect.Right > dbounds.Width Then
+        If labelRect.Right > controlRect.Width Then
             Dim itrim As Integer
-            itrim = controlRect.Right - dbounds.Width
+            itrim = labelRect.Right - controlRect.Width
             ImmediateParentForm.AutoSizeInflate(itrim, 0)
             containerRect = ImmediateParentForm.Bounds
-            dbounds = Bounds
+            controlRect = Bounds
         End If
 
         Dim h As Integer
 
         ' 1st stage, calc current workspace
-        h = dbounds.Height
-        h = h - controlRect.Y
-        h = h - controlRect.Height
+        h = controlRect.Height
+        h = h - labelRect.Y
+        h = h - labelRect.Height
         ' determine how much the prompt clases the image
-        If controlRect.Bottom < imageRect.Bottom + 5 Then
+        If labelRect.Bottom < imageRect.Bottom + 5 Then
             Dim diff As Integer
-            diff = ((imageRect.Bottom + 5) - controlRect.Bottom) * 2
+            diff = ((imageRect.Bottom + 5) - labelRect.Bottom) * 2
             h = h - diff
         End If
 
         Dim w As Integer
-        w = dbounds.Width
+        w = controlRect.Width
         w = w - 20
 
         Dim centery As Integer
 
-        centery = CInt((dbounds.Height / 2) - (controlRect.Height / 2))
+        centery = CInt((controlRect.Height / 2) - (labelRect.Height / 2))
         ' If the centred label would end above the image bottom plus 5, it is pushed down so its
         ' bottom lands exactly there. Example: image bottom 50, control height 60, label 23 gives
         ' 18, then 32, bottom 55.
-        If centery + controlRect.Height < imageRect.Bottom + 5 Then
-            centery = centery + ((imageRect.Bottom + 5) - (centery + controlRect.Height))
+        If centery + labelRect.Height < imageRect.Bottom + 5 Then
+            centery = centery + ((imageRect.Bottom + 5) - (centery + labelRect.Height))
         End If
 
 
 
-        m_Label.Location = New Point(controlRect.X, centery)
-        controlRect = m_Label.Bounds
+        m_Label.Location = New Point(labelRect.X, centery)
+        labelRect = m_Label.Bounds
         If Me.Justification = DialogJustification.Center Then
             CenterPrompt()
         Else
