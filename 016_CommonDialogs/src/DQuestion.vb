@@ -47,7 +47,7 @@ Public Class DQuestion
         ' 51.
         centerx1 = CInt(containerRect.Size.Width / 2)
         halfWidth = CInt(controlRect.Size.Width / 2)
-        centercontrolx1 = CInt(CInt(labelRect.Size.Width / 2))
+        centercontrolx1 = CInt(labelRect.Size.Width / 2)
         insetcontrolx1 = (halfWidth - centercontrolx1)
 
         insetx1 = CInt((containerRect.Width - controlRect.Width) / 2)
@@ -83,26 +83,26 @@ Public Class DQuestion
         w = labelRect.Width
 
         Dim margin As Integer
-        margin = CInt(CInt(containerRect.Width - controlRect.Width))
+        margin = containerRect.Width - controlRect.Width
         Dim windowtrim As Integer
-        windowtrim = CInt(CInt(containerRect.Size.Height - ImmediateParentForm.ClientRectangle.Size.Height))
+        windowtrim = containerRect.Size.Height - ImmediateParentForm.ClientRectangle.Size.Height
         Dim diffy As Integer
         Dim diffx As Integer
 
         Dim neededHeight As Integer = 0
         Dim neededWidth As Integer = 0
 
-        neededHeight = CInt(neededHeight + CInt(labelRect.Y))
+        neededHeight = neededHeight + labelRect.Y
         neededHeight = neededHeight + labelRect.Height
-        neededHeight = CInt(neededHeight + 10)
+        neededHeight = neededHeight + 10
         neededWidth = neededWidth + labelRect.Width
         neededWidth = neededWidth + (margin * 2)
 
         ' Deltas are measured against the control height and the form width. They are negative
         ' when the prompt needs less room than the window now has. Example: label Y 12 plus height
         ' 23 plus 10 is 45, and against a height of 53 that gives -8.
-        diffy = CInt(neededHeight - controlRect.Height)
-        diffx = CInt(neededWidth - containerRect.Width)
+        diffy = neededHeight - controlRect.Height
+        diffx = neededWidth - containerRect.Width
         Me.ImmediateParentForm.AutoSizeInflate(diffx, diffy)
         ' get the new container rect
         containerRect = ImmediateParentForm.Bounds
