@@ -470,13 +470,13 @@ Public Class DQuestion
     Private Sub SetFont(ByVal value As Font)
         ' Setting Font can rescale the form and its children. The sizes saved here are put back
         ' afterwards, so only the text metrics change.
-        Dim imagebp As Size = ImmediateParentForm.Size
+        Dim parentSize As Size = ImmediateParentForm.Size
         Dim imagesize As Size = m_ImageBox.Image.Size
 
         Me.Font = value
         Me.ImmediateParentForm.Font = value
         m_ImageBox.Size = imagesize
-        ImmediateParentForm.Size = imagebp
+        ImmediateParentForm.Size = parentSize
 
         m_Label.Location = New Point(68, 15)
 
