@@ -1718,11 +1718,11 @@ Partial Public Class WKeypad
         Select Case ValidateNumber()
             Case ValidateReturnTypes.ValidNumber
                 If m_PassEvents Then
-                    WidgetManagement.BPW_log_event(Me, 1, "KEYSTROKE")
+                    WidgetManagement.BPW_log_event(Me, EVENT_KEYSTROKE, "KEYSTROKE")
                 End If
             Case ValidateReturnTypes.InvalidNumber
                 If m_PassEvents Then
-                    WidgetManagement.BPW_log_event(Me, 3, "INVALID NUMBER")
+                    WidgetManagement.BPW_log_event(Me, EVENT_INVALID_NUMBER, "INVALID NUMBER")
                 End If
         End Select
     End Sub
@@ -1740,11 +1740,11 @@ Partial Public Class WKeypad
             Select Case ValidateNumber()
                 Case ValidateReturnTypes.ValidNumber
                     If m_PassEvents Then
-                        WidgetManagement.BPW_log_event(Me, 0, "DONE")
+                        WidgetManagement.BPW_log_event(Me, EVENT_DONE, "DONE")
                     End If
                 Case ValidateReturnTypes.InvalidNumber
                     If m_PassEvents Then
-                        WidgetManagement.BPW_log_event(Me, 3, "INVALID NUMBER")
+                        WidgetManagement.BPW_log_event(Me, EVENT_INVALID_NUMBER, "INVALID NUMBER")
                     End If
             End Select
         End If
@@ -1756,11 +1756,11 @@ Partial Public Class WKeypad
             Select Case ValidateNumber()
                 Case ValidateReturnTypes.ValidNumber
                     If m_PassEvents Then
-                        WidgetManagement.BPW_log_event(Me, 0, "DONE")
+                        WidgetManagement.BPW_log_event(Me, EVENT_DONE, "DONE")
                     End If
                 Case ValidateReturnTypes.InvalidNumber
                     If m_PassEvents Then
-                        WidgetManagement.BPW_log_event(Me, 3, "INVALID NUMBER")
+                        WidgetManagement.BPW_log_event(Me, EVENT_INVALID_NUMBER, "INVALID NUMBER")
                     End If
             End Select
         End If
@@ -1791,11 +1791,11 @@ Partial Public Class WKeypad
         Select Case ValidateNumber()
             Case ValidateReturnTypes.ValidNumber
                 If m_PassEvents Then
-                    WidgetManagement.BPW_log_event(Me, 2, "RETURN")
+                    WidgetManagement.BPW_log_event(Me, EVENT_RETURN, "RETURN")
                 End If
             Case ValidateReturnTypes.InvalidNumber
                 If m_PassEvents Then
-                    WidgetManagement.BPW_log_event(Me, 3, "INVALID NUMBER")
+                    WidgetManagement.BPW_log_event(Me, EVENT_INVALID_NUMBER, "INVALID NUMBER")
                 End If
         End Select
         m_ValueText.Focus()
