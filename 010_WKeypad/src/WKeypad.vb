@@ -1352,8 +1352,7 @@ Partial Public Class WKeypad
                         tmp32 = Convert.ToInt32(m_ValueText.Text, 16)
                         Result = tmp32
                     Case WKeypad.numTypes.RealScientific, WKeypad.numTypes.RealEngineering, WKeypad.numTypes.RealFixed
-                        Dim tmpD As Double = Convert.ToDouble(m_ValueText.Text)
-                        Result = tmpD
+                        Result = Convert.ToDouble(m_ValueText.Text)
                 End Select
             Catch Ex As Exception
                 Result = 0
@@ -1624,8 +1623,7 @@ Partial Public Class WKeypad
         Dim selectionStart As Integer = m_ValueText.SelectionStart
         ' Removes the character after the caret; at the end of the text it does nothing.
         If selectionStart < m_ValueText.Text.Length Then
-            Dim str As String = m_ValueText.Text.Remove(selectionStart, 1)
-            m_ValueText.Text = str
+            m_ValueText.Text = m_ValueText.Text.Remove(selectionStart, 1)
             m_ValueText.SelectionStart = selectionStart
         End If
         m_ValueText.Focus()
