@@ -99,7 +99,7 @@ Public Class DInformation
         Dim Deltay As Integer
         Dim rcf As Rectangle, rci As Rectangle
         Dim rLabel As Rectangle
-        Dim rButton As Rectangle
+        Dim rImage As Rectangle
 
         ' get current inside area of the dialog, and set the dialog size
         ' so that the client area will fit the area it needs
@@ -108,10 +108,10 @@ Public Class DInformation
         rcf = ImmediateParentForm.Bounds
         rci = Me.Bounds
         rLabel = m_Label.Bounds
-        rButton = m_ImageBox.Bounds
+        rImage = m_ImageBox.Bounds
 
 
-        Dim ButtonHeight As Integer = rLabel.Width
+        Dim labelWidth As Integer = rLabel.Width
 
         ' This first holds the host's width beyond this control, and is used as a margin on each
         ' side.
@@ -139,14 +139,14 @@ Public Class DInformation
 
         rcf = ImmediateParentForm.Bounds
         rci = Me.Bounds
-        Dim rlp As Integer = rLabel.Height
+        Dim labelHeight As Integer = rLabel.Height
 
         Dim TextOnly As Integer
 
-        Dim bpy As Integer = rci.Height / 2 - rlp / 2
+        Dim labelTop As Integer = rci.Height / 2 - labelHeight / 2
 
         With m_Label
-            .Location = New Point(rLabel.X, bpy)
+            .Location = New Point(rLabel.X, labelTop)
         End With
 
         rLabel = m_Label.Bounds
@@ -165,14 +165,14 @@ Public Class DInformation
         Dim DeltaY As Integer
         Dim rcf As Rectangle, rci As Rectangle
         Dim rLabel As Rectangle
-        Dim rButton As Rectangle
+        Dim rImage As Rectangle
 
         ' get the rectangles of the form, the control, the label and the image
 
         rcf = ImmediateParentForm.Bounds
         rci = Me.Bounds
         rLabel = m_Label.Bounds
-        rButton = m_ImageBox.Bounds
+        rImage = m_ImageBox.Bounds
 
         ' The host is only ever widened here, never shrunk, and only by the amount the label
         ' overhangs this control's right edge.
@@ -191,8 +191,8 @@ Public Class DInformation
         DeltaY = DeltaY - rLabel.Height
 
         Dim Overlap As Integer
-        If rLabel.Bottom < rButton.Bottom + 5 Then
-            Overlap = ((rButton.Bottom + 5) - rLabel.Bottom) * 2
+        If rLabel.Bottom < rImage.Bottom + 5 Then
+            Overlap = ((rImage.Bottom + 5) - rLabel.Bottom) * 2
             DeltaY = DeltaY - Overlap
         End If
 
@@ -200,23 +200,23 @@ Public Class DInformation
         Width = rci.Width
         Width = Width - 20
 
-        Dim rlp As Integer = rLabel.Height
+        Dim labelHeight As Integer = rLabel.Height
 
         Dim TextOnly As Integer
 
         ' VB "/" divides as floating point and the result is rounded to even when stored as
         ' Integer. Example: control height 60 and label height 23 give 30 - 11.5 = 18.5, which
         ' becomes 18.
-        Dim bpy As Integer = rci.Height / 2 - rlp / 2
+        Dim labelTop As Integer = rci.Height / 2 - labelHeight / 2
 
         ' Pushes the label down until its bottom is 5 px below the icon. Example: icon bottom 50,
-        ' label height 23 and bpy 15 give 38 < 55, so bpy becomes 32.
-        If bpy + rLabel.Height < rButton.Bottom + 5 Then
-            bpy = bpy + ((rButton.Bottom + 5) - (bpy + rLabel.Height))
+        ' label height 23 and labelTop 15 give 38 < 55, so labelTop becomes 32.
+        If labelTop + rLabel.Height < rImage.Bottom + 5 Then
+            labelTop = labelTop + ((rImage.Bottom + 5) - (labelTop + rLabel.Height))
         End If
 
         With m_Label
-            .Location = New Point(rLabel.X, bpy)
+            .Location = New Point(rLabel.X, labelTop)
         End With
 
         rLabel = m_Label.Bounds
