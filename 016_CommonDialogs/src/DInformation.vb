@@ -305,7 +305,7 @@ Public Class DInformation
         End Get
         Set(ByVal value As Boolean)
             If ImmediateParentForm IsNot Nothing Then
-                DirectCast(ImmediateParentForm, WidgetControl.WidgetDialog).Maximizable = value
+                ImmediateParentForm.Maximizable = value
             End If
         End Set
     End Property
@@ -315,7 +315,7 @@ Public Class DInformation
         End Get
         Set(ByVal value As Boolean)
             If ImmediateParentForm IsNot Nothing Then
-                DirectCast(ImmediateParentForm, WidgetControl.WidgetDialog).Minimizable = value
+                ImmediateParentForm.Minimizable = value
             End If
         End Set
     End Property
@@ -325,7 +325,7 @@ Public Class DInformation
         End Get
         Set(ByVal value As Boolean)
             If ImmediateParentForm IsNot Nothing Then
-                DirectCast(ImmediateParentForm, WidgetControl.WidgetDialog).Movable = value
+                ImmediateParentForm.Movable = value
             End If
         End Set
     End Property
@@ -335,7 +335,7 @@ Public Class DInformation
         End Get
         Set(ByVal value As Boolean)
             If ImmediateParentForm IsNot Nothing Then
-                DirectCast(ImmediateParentForm, WidgetControl.WidgetDialog).Resizable = value
+                ImmediateParentForm.Resizable = value
             End If
         End Set
     End Property
@@ -345,7 +345,7 @@ Public Class DInformation
         End Get
         Set(ByVal value() As String)
             If ImmediateParentForm IsNot Nothing Then
-                DirectCast(ImmediateParentForm, WidgetDialog).SystemMenu = value
+                ImmediateParentForm.SystemMenu = value
             End If
         End Set
     End Property
@@ -387,7 +387,7 @@ Public Class DInformation
         End Get
         Set(ByVal value As String)
             If ImmediateParentForm IsNot Nothing Then
-                DirectCast(ImmediateParentForm, WidgetControl.WidgetDialog).Title = value
+                ImmediateParentForm.Title = value
             End If
         End Set
     End Property
@@ -584,7 +584,7 @@ Public Class DInformation
         Set(ByVal value As Integer)
             If ImmediateParentForm IsNot Nothing Then
                 ' This moves the host window and keeps its current Y.
-                DirectCast(ImmediateParentForm, WidgetDialog).Location = New Point(value, ImmediateParentForm.Location.Y)
+                ImmediateParentForm.Location = New Point(value, ImmediateParentForm.Location.Y)
             Else
                 Me.Location = New Point(value, Me.Location.Y)
             End If
@@ -597,7 +597,7 @@ Public Class DInformation
         Set(ByVal value As Integer)
             If ImmediateParentForm IsNot Nothing Then
                 ' This moves the host window and keeps its current X.
-                DirectCast(ImmediateParentForm, WidgetDialog).Location = New Point(ImmediateParentForm.Location.X, value)
+                ImmediateParentForm.Location = New Point(ImmediateParentForm.Location.X, value)
             Else
                 Me.Location = New Point(Me.Location.X, value)
             End If
