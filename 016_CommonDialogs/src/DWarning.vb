@@ -61,16 +61,16 @@ Public Class DWarning
         Dim labelLeft, labelTop As Integer
         Dim imageRect As Rectangle = m_ImageBox.Bounds
         Dim labelRect As Rectangle = m_Label.Bounds
-        Dim Win32Rect As Rectangle = Me.Bounds
+        Dim WidgetRect As Rectangle = Me.Bounds
         Dim ClientRect As Rectangle = Me.ImmediateParentForm.ClientRectangle
         midpoint = ClientRect.Size.Width / 2
-        halfsize = Win32Rect.Size.Width / 2
+        halfsize = WidgetRect.Size.Width / 2
         halfPrompt = labelRect.Size.Width / 2
         labelLeft = halfsize - halfPrompt
         ' Adding half the gap between client width and widget width turns the offset into
         ' client-area centring, assuming the widget sits at the left edge. Example: client 300,
         ' widget 280, label 101 gives 140 - 50 + 10 = 100, and 150 - 50 is also 100.
-        labelTop = (ClientRect.Width - Win32Rect.Width) / 2
+        labelTop = (ClientRect.Width - WidgetRect.Width) / 2
         labelLeft += labelTop
         ' Use textbox top, text can grow downward indefinately
 
@@ -91,12 +91,12 @@ Public Class DWarning
         m_Label.Location = m_LabelAnchor
         Dim FormRect As Rectangle = Me.ImmediateParentForm.Bounds
         Dim WidgetRect As Rectangle = Me.Bounds
-        Dim textboxRect As Rectangle = m_ImageBox.Bounds
+        Dim imageRect As Rectangle = m_ImageBox.Bounds
         Dim promptRect As Rectangle = m_Label.Bounds
 
         Dim promptWidth As Integer = promptRect.Width
         Dim growRL, growTB, hMargins, wMargins As Integer
-        Dim imageTop As Integer
+        Dim labelTop As Integer
         ' wMargins is the horizontal space the form has beyond the widget. The width growth
         ' reserves it twice around the prompt.
         wMargins = FormRect.Width - WidgetRect.Width
@@ -122,8 +122,8 @@ Public Class DWarning
         promptWidth = promptRect.Height
         ' promptWidth now holds the label height, which centres the label vertically in the
         ' widget. Example: (53 / 2) - (23 / 2) = 26.5 - 11.5 = 15.
-        imageTop = WidgetRect.Height / 2 - promptWidth / 2
-        m_Label.Location = New Point(promptRect.X, imageTop)
+        labelTop = WidgetRect.Height / 2 - promptWidth / 2
+        m_Label.Location = New Point(promptRect.X, labelTop)
         ' now centre the prompt as close as we center the buttons
         promptRect = m_Label.Bounds
 
@@ -143,7 +143,7 @@ Public Class DWarning
         Dim WidgetRect As Rectangle = Me.Bounds
         Dim promptHeight As Integer = labelRect.Height
         Dim imageRect As Rectangle = m_ImageBox.Bounds
-        Dim imageTopwardAdjust As Integer
+        Dim labelTop As Integer
         Dim growBy As Integer
         ' A fixed-size form is only widened, by exactly the label's overflow past the widget's
         ' right edge. It is never made taller here.
@@ -162,14 +162,14 @@ Public Class DWarning
         End If
         growBy = WidgetRect.Width
         growBy = growBy - 20
-        imageTopwardAdjust = labelRect.Height
+        labelTop = labelRect.Height
         promptHeight = WidgetRect.Height
         ' The label is centred vertically and then pushed down so its bottom is at least 5 pixels
         ' below the icon. Example: widget 53, label 23 gives 15. Its bottom is 38, less than 50 +
         ' 5, so it moves down 17 to Y 32.
-        imageTopwardAdjust = WidgetRect.Height / 2 - labelRect.Height / 2
-        If imageTopwardAdjust + labelRect.Height < imageRect.Bottom + 5 Then imageTopwardAdjust += imageRect.Bottom + 5 - (imageTopwardAdjust + labelRect.Height)
-        m_Label.Location = New Point(labelRect.X, imageTopwardAdjust)
+        labelTop = WidgetRect.Height / 2 - labelRect.Height / 2
+        If labelTop + labelRect.Height < imageRect.Bottom + 5 Then labelTop += imageRect.Bottom + 5 - (labelTop + labelRect.Height)
+        m_Label.Location = New Point(labelRect.X, labelTop)
         labelRect = m_Label.Bounds
         If Me.Justification = DialogJustification.Center Then
             CenterPrompt()
