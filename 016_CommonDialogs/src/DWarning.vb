@@ -506,11 +506,11 @@ Public Class DWarning
             Return WidgetManagement.WidgetGetFontSpec(m_hFont)
         End Get
         Set(ByVal value As String)
-            Dim Apply As Font
+            Dim newFont As Font
             Dim hFont As IntPtr
-            Apply = WidgetManagement.WidgetCreateFont(value, hFont)
+            newFont = WidgetManagement.WidgetCreateFont(value, hFont)
             m_hFont = hFont
-            SetFont(Apply)
+            SetFont(newFont)
         End Set
     End Property
     '
