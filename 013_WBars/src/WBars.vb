@@ -274,7 +274,7 @@ Partial Public Class WBars
 
     Public Property Height() As Integer Implements WidgetControl.IGenericAttributes.Height
         Get
-            Return CType(WidgetSharedLibrary.DialogHeight(Me), Integer)
+            Return WidgetSharedLibrary.DialogHeight(Me)
         End Get
         Set(ByVal Value As Integer)
             WidgetSharedLibrary.DialogHeight(Me) = Value
@@ -313,9 +313,9 @@ Partial Public Class WBars
 
     Public ReadOnly Property InsideWidth() As Integer Implements WidgetControl.IGenericAttributes.InsideWidth
         Get
-            Dim clientWidth As Integer = CType(Me.ClientSize.Width, Integer)
+            Dim clientWidth As Integer = Me.ClientSize.Width
             If WidgetSharedLibrary.IsLevel0Widget(Me) Then
-                clientWidth = CType(Me.ImmediateParentForm.ClientSize.Width, Integer)
+                clientWidth = Me.ImmediateParentForm.ClientSize.Width
             End If
             Return clientWidth
         End Get
@@ -373,7 +373,7 @@ Partial Public Class WBars
 
     Public Property Width() As Integer Implements WidgetControl.IGenericAttributes.Width
         Get
-            Return CType(WidgetSharedLibrary.DialogWidth(Me), Integer)
+            Return WidgetSharedLibrary.DialogWidth(Me)
         End Get
         Set(ByVal Value As Integer)
             WidgetSharedLibrary.DialogWidth(Me) = Value
@@ -382,7 +382,7 @@ Partial Public Class WBars
 
     Public Property X() As Integer Implements WidgetControl.IGenericAttributes.X
         Get
-            Return CType(WidgetSharedLibrary.DialogX(Me), Integer)
+            Return WidgetSharedLibrary.DialogX(Me)
         End Get
         Set(ByVal Value As Integer)
             WidgetSharedLibrary.DialogX(Me) = Value
@@ -391,7 +391,7 @@ Partial Public Class WBars
 
     Public Property Y() As Integer Implements WidgetControl.IGenericAttributes.Y
         Get
-            Return CType(WidgetSharedLibrary.DialogY(Me), Integer)
+            Return WidgetSharedLibrary.DialogY(Me)
         End Get
         Set(ByVal Value As Integer)
             WidgetSharedLibrary.DialogY(Me) = Value
@@ -508,10 +508,10 @@ Partial Public Class WBars
     <System.ComponentModel.Category("Appearance")> _
     Public Property Appearance() As WidgetControl.Appearance
         Get
-            Return CType(Me.m_appearance, WidgetControl.Appearance)
+            Return Me.m_appearance
         End Get
         Set(ByVal Value As WidgetControl.Appearance)
-            Me.m_appearance = CType(Value, WidgetControl.Appearance)
+            Me.m_appearance = Value
             ' SingleBar members reached through the type name are Shared. This and the other
             ' SingleBar assignments change every bar of every WBars in the process, not just this
             ' control.
@@ -544,10 +544,10 @@ Partial Public Class WBars
 
     Public Property AlarmType() As WBars.BarsAlarmType
         Get
-            Return CType(Me.m_currentBar.AlarmType, WBars.BarsAlarmType)
+            Return Me.m_currentBar.AlarmType
         End Get
         Set(ByVal Value As WBars.BarsAlarmType)
-            Me.m_currentBar.AlarmType = CType(Value, WBars.BarsAlarmType)
+            Me.m_currentBar.AlarmType = Value
         End Set
     End Property
 
@@ -805,11 +805,11 @@ Partial Public Class WBars
                 Me.m_barSeparation = value
                 If Me.m_orientation = WidgetControl.BarOrientation.Vertical Then
                     For Each bar As SingleBar In Me.m_bars
-                        bar.Height = CType((Me.m_barSeparation + Me.m_barWidth), Integer)
+                        bar.Height = Me.m_barSeparation + Me.m_barWidth
                     Next
                 Else
                     For Each bar As SingleBar In Me.m_bars
-                        bar.Width = CType((Me.m_barSeparation + Me.m_barWidth), Integer)
+                        bar.Width = Me.m_barSeparation + Me.m_barWidth
                     Next
                 End If
             End If
@@ -832,7 +832,7 @@ Partial Public Class WBars
     Public Property CurrentBar() As Integer
         Get
             If Me.m_currentBar Is Nothing AndAlso Me.m_bars.Count > 0 Then
-                Me.m_currentBar = CType(Me.m_bars.Item(0), SingleBar)
+                Me.m_currentBar = Me.m_bars.Item(0)
             ElseIf Me.m_bars.Count = 0 Then
                 Return -1
             End If
@@ -843,7 +843,7 @@ Partial Public Class WBars
         Set(ByVal value As Integer)
             ' Values outside 1 to BarCount leave the current bar unchanged.
             If value > 0 AndAlso value <= Me.m_bars.Count Then
-                Me.m_currentBar = CType(Me.m_bars.Item(value - 1), SingleBar)
+                Me.m_currentBar = Me.m_bars.Item(value - 1)
             End If
         End Set
     End Property
@@ -1054,10 +1054,10 @@ Partial Public Class WBars
 
     Public Property ScrollIncrement() As WBars.BarsScrollIncrement
         Get
-            Return CType(Me.m_scrollIncrement, WBars.BarsScrollIncrement)
+            Return Me.m_scrollIncrement
         End Get
         Set(ByVal Value As WBars.BarsScrollIncrement)
-            Me.m_scrollIncrement = CType(Value, WBars.BarsScrollIncrement)
+            Me.m_scrollIncrement = Value
         End Set
     End Property
 
@@ -1162,7 +1162,7 @@ Partial Public Class WBars
             If Vals.Length >= m_bars.Count Then
                 length = m_bars.Count - 1
             Else
-                length = CType(Vals.Length() - 1, Integer)
+                length = Vals.Length() - 1
             End If
             For i As Integer = 0 To length
                 m_bars.Item(i).Value = Vals(i)
@@ -1291,14 +1291,14 @@ Partial Public Class WBars
             ' divides as Double and CType rounds half to even: 300 - 2 = 298 over 4 bars is 74.5,
             ' which gives 74. With no bars the quotient is infinity or NaN and the conversion
             ' throws OverflowException, so every caller needs at least one bar.
-            Dim slotHeight As Integer = CType((CType(Me.BarsContainer.ClientRectangle.Height - 2, Integer) / Me.m_bars.Count), Integer)
+            Dim slotHeight As Integer = CType(((Me.BarsContainer.ClientRectangle.Height - 2) / Me.m_bars.Count), Integer)
             ' When a slot is larger than a bar, the surplus becomes the separation. A slot of 74
             ' with bar width 20 gives separation 54 and each bar 74 high. Otherwise separation
             ' drops to 0 and the bars shrink to the slot.
             If slotHeight > m_barWidth Then
                 Me.m_barSeparation = slotHeight - m_barWidth
                 For Each bar As SingleBar In Me.m_bars
-                    bar.Height = CType((Me.m_barSeparation + Me.m_barWidth), Integer)
+                    bar.Height = Me.m_barSeparation + Me.m_barWidth
                 Next
             Else
                 Me.m_barSeparation = 0
@@ -1309,11 +1309,11 @@ Partial Public Class WBars
         Else
             ' Same split along the width for horizontal bars: 277 - 2 = 275 over 10 bars is 27.5,
             ' which rounds to 28.
-            Dim slotWidth As Integer = CType((CType(Me.BarsContainer.ClientRectangle.Width - 2, Integer) / Me.m_bars.Count), Integer)
+            Dim slotWidth As Integer = CType(((Me.BarsContainer.ClientRectangle.Width - 2) / Me.m_bars.Count), Integer)
             If slotWidth > m_barWidth Then
                 Me.m_barSeparation = slotWidth - m_barWidth
                 For Each bar As SingleBar In Me.m_bars
-                    bar.Width = CType((Me.m_barSeparation + Me.m_barWidth), Integer)
+                    bar.Width = Me.m_barSeparation + Me.m_barWidth
                 Next
             Else
                 Me.m_barSeparation = 0
