@@ -675,8 +675,7 @@ Partial Public Class WBars
         Set(ByVal value As Double)
             ' Unlike Value, RVALUE, SVALUE and IVALUE skip the Logarithmic check, auto-scaling and
             ' the repaint.
-            Dim nos As New NumberOrString(value)
-            Me.m_currentBar.Value = nos
+            Me.m_currentBar.Value = New NumberOrString(value)
         End Set
     End Property
 
@@ -685,8 +684,7 @@ Partial Public Class WBars
             Return Me.m_currentBar.Value.s
         End Get
         Set(ByVal value As String)
-            Dim nos As New NumberOrString(value)
-            Me.m_currentBar.Value = nos
+            Me.m_currentBar.Value = New NumberOrString(value)
         End Set
     End Property
 
@@ -697,8 +695,7 @@ Partial Public Class WBars
             Return CType(Me.m_currentBar.Value.n, Integer)
         End Get
         Set(ByVal value As Integer)
-            Dim nos As New NumberOrString(value)
-            Me.m_currentBar.Value = nos
+            Me.m_currentBar.Value = New NumberOrString(value)
         End Set
     End Property
 
@@ -970,8 +967,7 @@ Partial Public Class WBars
             Return Me.m_maximum.n
         End Get
         Set(ByVal value As Double)
-            Dim nos As New NumberOrString(value)
-            Me.Maximum = nos
+            Me.Maximum = New NumberOrString(value)
         End Set
     End Property
 
@@ -980,8 +976,7 @@ Partial Public Class WBars
             Return Me.m_maximum.s
         End Get
         Set(ByVal value As String)
-            Dim nos As New NumberOrString(value)
-            Me.Maximum = nos
+            Me.Maximum = New NumberOrString(value)
         End Set
     End Property
 
@@ -990,8 +985,7 @@ Partial Public Class WBars
             Return CType(Me.m_maximum.n, Integer)
         End Get
         Set(ByVal value As Integer)
-            Dim nos As New NumberOrString(value)
-            Me.Maximum = nos
+            Me.Maximum = New NumberOrString(value)
         End Set
     End Property
 
@@ -1017,8 +1011,7 @@ Partial Public Class WBars
             Return Me.m_minimum.n
         End Get
         Set(ByVal value As Double)
-            Dim nos As New NumberOrString(value)
-            Me.Minimum = nos
+            Me.Minimum = New NumberOrString(value)
         End Set
     End Property
 
@@ -1027,8 +1020,7 @@ Partial Public Class WBars
             Return Me.m_minimum.s
         End Get
         Set(ByVal value As String)
-            Dim nos As New NumberOrString(value)
-            Me.Minimum = nos
+            Me.Minimum = New NumberOrString(value)
         End Set
     End Property
 
@@ -1037,8 +1029,7 @@ Partial Public Class WBars
             Return CType(Me.m_minimum.n, Integer)
         End Get
         Set(ByVal value As Integer)
-            Dim nos As New NumberOrString(value)
-            Me.Minimum = nos
+            Me.Minimum = New NumberOrString(value)
         End Set
     End Property
 
