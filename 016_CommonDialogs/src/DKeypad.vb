@@ -349,44 +349,44 @@ Public Class DKeypad
     '========================================================
     Public Property Maximizable() As Boolean Implements WidgetControl.IDialogAttributes.Maximizable
         Get
-            Return Not Me.ImmediateParentForm Is Nothing AndAlso CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Maximizable
+            Return Not Me.ImmediateParentForm Is Nothing AndAlso Me.ImmediateParentForm.Maximizable
         End Get
         Set(ByVal value As Boolean)
             If Not Me.ImmediateParentForm Is Nothing Then
-                CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Maximizable = value
+                Me.ImmediateParentForm.Maximizable = value
             End If
         End Set
     End Property
 
     Public Property Minimizable() As Boolean Implements WidgetControl.IDialogAttributes.Minimizable
         Get
-            Return Not Me.ImmediateParentForm Is Nothing AndAlso CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Minimizable
+            Return Not Me.ImmediateParentForm Is Nothing AndAlso Me.ImmediateParentForm.Minimizable
         End Get
         Set(ByVal value As Boolean)
             If Not Me.ImmediateParentForm Is Nothing Then
-                CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Minimizable = value
+                Me.ImmediateParentForm.Minimizable = value
             End If
         End Set
     End Property
 
     Public Property Movable() As Boolean Implements WidgetControl.IDialogAttributes.Movable
         Get
-            Return Not Me.ImmediateParentForm Is Nothing AndAlso CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Movable
+            Return Not Me.ImmediateParentForm Is Nothing AndAlso Me.ImmediateParentForm.Movable
         End Get
         Set(ByVal value As Boolean)
             If Not Me.ImmediateParentForm Is Nothing Then
-                CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Movable = value
+                Me.ImmediateParentForm.Movable = value
             End If
         End Set
     End Property
 
     Public Property Resizable() As Boolean Implements WidgetControl.IDialogAttributes.Resizable
         Get
-            Return Not Me.ImmediateParentForm Is Nothing AndAlso CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Resizable
+            Return Not Me.ImmediateParentForm Is Nothing AndAlso Me.ImmediateParentForm.Resizable
         End Get
         Set(ByVal value As Boolean)
             If Not Me.ImmediateParentForm Is Nothing Then
-                CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Resizable = value
+                Me.ImmediateParentForm.Resizable = value
             End If
         End Set
     End Property
@@ -394,13 +394,13 @@ Public Class DKeypad
     Public Property SystemMenu() As String() Implements WidgetControl.IDialogAttributes.SystemMenu
         Get
             If Not Me.ImmediateParentForm Is Nothing Then
-                Return CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).SystemMenu
+                Return Me.ImmediateParentForm.SystemMenu
             End If
             Return Nothing
         End Get
         Set(ByVal value As String())
             If Not Me.ImmediateParentForm Is Nothing Then
-                CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).SystemMenu = value
+                Me.ImmediateParentForm.SystemMenu = value
             End If
         End Set
     End Property
@@ -434,7 +434,7 @@ Public Class DKeypad
     Public ReadOnly Property SystemMenuCount() As Integer Implements WidgetControl.IDialogAttributes.SystemMenuCount
         Get
             If Not Me.ImmediateParentForm Is Nothing Then
-                Return CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).SystemMenuCount
+                Return Me.ImmediateParentForm.SystemMenuCount
             End If
             Return 0
         End Get
@@ -443,7 +443,7 @@ Public Class DKeypad
     Public ReadOnly Property SystemMenuEvent() As Integer Implements WidgetControl.IDialogAttributes.SystemMenuEvent
         Get
             If Not Me.ImmediateParentForm Is Nothing Then
-                Return CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).SystemMenuEvent
+                Return Me.ImmediateParentForm.SystemMenuEvent
             End If
             Return 0
         End Get
@@ -452,13 +452,13 @@ Public Class DKeypad
     Public Property Title() As String Implements WidgetControl.IDialogAttributes.Title
         Get
             If Not Me.ImmediateParentForm Is Nothing Then
-                Return CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Title
+                Return Me.ImmediateParentForm.Title
             End If
             Return CStr(0)
         End Get
         Set(ByVal value As String)
             If Not Me.ImmediateParentForm Is Nothing Then
-                CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Title = value
+                Me.ImmediateParentForm.Title = value
             End If
         End Set
     End Property
@@ -619,10 +619,10 @@ Public Class DKeypad
 
     Public Property Closeable() As Boolean
         Get
-            Return CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Closeable
+            Return Me.ImmediateParentForm.Closeable
         End Get
         Set(ByVal value As Boolean)
-            CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Closeable = value
+            Me.ImmediateParentForm.Closeable = value
         End Set
     End Property
 
@@ -813,7 +813,7 @@ Public Class DKeypad
     Public Shadows Property Width() As Integer
         Get
             If Not Me.ImmediateParentForm Is Nothing Then
-                Return CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Width
+                Return Me.ImmediateParentForm.Width
             End If
             Return MyBase.Width
         End Get
@@ -821,7 +821,7 @@ Public Class DKeypad
             If Not Me.ImmediateParentForm Is Nothing Then
                 'stop autosizing form
                 Me.ImmediateParentForm.AutoSize = False
-                CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Width = value
+                Me.ImmediateParentForm.Width = value
             ElseIf Not Me.ParentForm Is Nothing Then
                 Me.ParentForm.Width = value
             Else
@@ -833,7 +833,7 @@ Public Class DKeypad
     Public Shadows Property Height() As Integer
         Get
             If Not Me.ImmediateParentForm Is Nothing Then
-                Return CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Height
+                Return Me.ImmediateParentForm.Height
             End If
             Return MyBase.Height
         End Get
@@ -841,7 +841,7 @@ Public Class DKeypad
             If Not Me.ImmediateParentForm Is Nothing Then
                 'stop autosizing form
                 Me.ImmediateParentForm.AutoSize = False
-                CType(Me.ImmediateParentForm, WidgetControl.WidgetForm).Height = value
+                Me.ImmediateParentForm.Height = value
             ElseIf Not Me.ParentForm Is Nothing Then
                 Me.ParentForm.Height = value
             Else
