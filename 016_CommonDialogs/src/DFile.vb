@@ -488,10 +488,10 @@ Public Class DFile
 
     Public Property Closeable() As Boolean
         Get
-            Return CType(ImmediateParentForm, WidgetControl.WidgetForm).Closeable
+            Return ImmediateParentForm.Closeable
         End Get
         Set(ByVal value As Boolean)
-            CType(ImmediateParentForm, WidgetControl.WidgetForm).Closeable = value
+            ImmediateParentForm.Closeable = value
         End Set
     End Property
 
@@ -572,7 +572,7 @@ Public Class DFile
     Public Shadows Property Width() As Integer
         Get
             If (ImmediateParentForm IsNot Nothing) Then
-                Return CType(ImmediateParentForm, WidgetControl.WidgetForm).Width
+                Return ImmediateParentForm.Width
             Else
                 Return MyBase.Width
             End If
@@ -581,7 +581,7 @@ Public Class DFile
             If (ImmediateParentForm IsNot Nothing) Then
                 ' AutoSize is cleared so this width survives the next FinalizeLayout.
                 ImmediateParentForm.AutoSize = False
-                CType(ImmediateParentForm, WidgetControl.WidgetForm).Width = value
+                ImmediateParentForm.Width = value
             ElseIf (Me.ParentForm IsNot Nothing) Then
                 Me.ParentForm.Width = value
             Else
@@ -593,7 +593,7 @@ Public Class DFile
     Public Shadows Property Height() As Integer
         Get
             If (ImmediateParentForm IsNot Nothing) Then
-                Return CType(ImmediateParentForm, WidgetControl.WidgetForm).Height
+                Return ImmediateParentForm.Height
             Else
                 Return MyBase.Height
             End If
@@ -603,7 +603,7 @@ Public Class DFile
             If (ImmediateParentForm IsNot Nothing) Then
                 ' AutoSize is cleared so this height survives the next FinalizeLayout.
                 ImmediateParentForm.AutoSize = False
-                CType(ImmediateParentForm, WidgetControl.WidgetForm).Height = value
+                ImmediateParentForm.Height = value
             ElseIf (Me.ParentForm IsNot Nothing) Then
                 Me.ParentForm.Height = value
             Else
