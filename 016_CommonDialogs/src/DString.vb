@@ -532,7 +532,7 @@ Public Class DString
         Me.SuspendLayout()
         '=================================================================
 
-        If CType(Me.ImmediateParentForm, System.Windows.Forms.Form).AutoSize = True Then
+        If Me.ImmediateParentForm.AutoSize = True Then
             'Do AutoSize Resize
             AutoSizeAdjust()
         Else
@@ -923,7 +923,7 @@ Public Class DString
         End Get
         Set(ByVal value As Integer)
             If ImmediateParentForm IsNot Nothing Then
-                CType(Me.ImmediateParentForm, Form).AutoSize = False
+                Me.ImmediateParentForm.AutoSize = False
                 ImmediateParentForm.Width = value
             ElseIf ParentForm IsNot Nothing Then
                 ParentForm.Width = value
@@ -943,7 +943,7 @@ Public Class DString
         End Get
         Set(ByVal value As Integer)
             If ImmediateParentForm IsNot Nothing Then
-                CType(Me.ImmediateParentForm, Form).AutoSize = False
+                Me.ImmediateParentForm.AutoSize = False
                 ImmediateParentForm.Height = value
             ElseIf ParentForm IsNot Nothing Then
                 ParentForm.Height = value
