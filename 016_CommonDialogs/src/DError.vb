@@ -609,7 +609,7 @@ Public Class DError
     Public Sub FinalizeLayout() Implements WidgetControl.IDialog.FinalizeLayout
         'this procedure is supposed to do the layout work after I'm all adjust and stuff in place
         SuspendLayout()
-        If CType(ImmediateParentForm, Form).AutoSize = True Then
+        If ImmediateParentForm.AutoSize = True Then
             AutoSizeAdjust()
         Else
             FixedSizeAdjust()
