@@ -29,7 +29,7 @@ Public Class WMenuButton
 
     Public Property ID() As Short Implements IWidget.ID
         Get
-            Return CType(m_ID, Short)
+            Return m_ID
         End Get
         Set(ByVal value As Short)
             m_ID = value
@@ -38,7 +38,7 @@ Public Class WMenuButton
 
     Public Property SysID() As Short Implements IWidget.SysID
         Get
-            Return CType(m_SysID, Short)
+            Return m_SysID
         End Get
         Set(ByVal value As Short)
             m_SysID = value
