@@ -1073,7 +1073,7 @@ Public Class WSlider
 
     Private Sub DrawIncrementButton(ByVal g As Graphics)
         ' Centres an 18 by 18 arrow in the button area, hence the offset of 9 from the centre.
-        Dim iButtonRect As New Rectangle(CInt(m_incrementRect.X + m_incrementRect.Width / 2 - 9), CInt(m_incrementRect.Y + m_incrementRect.Height / 2 - 9), CInt(18), CInt(18))
+        Dim iButtonRect As New Rectangle(CInt(m_incrementRect.X + m_incrementRect.Width / 2 - 9), CInt(m_incrementRect.Y + m_incrementRect.Height / 2 - 9), 18, 18)
         If m_horizontal Then
             WidgetControl.CustomDrawing.RenderArrowButton(g, iButtonRect, ScrollButton.Right, ButtonState.Normal)
         Else
@@ -1082,7 +1082,7 @@ Public Class WSlider
     End Sub
 
     Private Sub DrawDecrementButton(ByVal g As Graphics)
-        Dim iButtonRect As New Rectangle(CInt(m_decrementRect.X + m_decrementRect.Width / 2 - 9), CInt(m_decrementRect.Y + m_decrementRect.Height / 2 - 9), CInt(18), CInt(18))
+        Dim iButtonRect As New Rectangle(CInt(m_decrementRect.X + m_decrementRect.Width / 2 - 9), CInt(m_decrementRect.Y + m_decrementRect.Height / 2 - 9), 18, 18)
 
         If m_horizontal Then
             WidgetControl.CustomDrawing.RenderArrowButton(g, iButtonRect, ScrollButton.Left, ButtonState.Normal)
