@@ -1040,14 +1040,14 @@ Public Class WSlider
         If m_horizontal Then
             WidgetControl.CustomDrawing.RenderButton(g, ThumbRect(), Me.DisplayBackground, ButtonState.Normal, True)
             If Me.ShowValue Then
-                Using thumb_back_brush As New SolidBrush(Me.ForeColor)
+                Using textBrush As New SolidBrush(Me.ForeColor)
                     ' Vertical text runs along the thumb, which is narrow and tall on a horizontal
                     ' slider.
                     Using string_format As New StringFormat(StringFormatFlags.DirectionVertical Or StringFormatFlags.NoWrap)
                         string_format.Alignment = StringAlignment.Center
                         string_format.LineAlignment = StringAlignment.Center
                         string_format.Trimming = StringTrimming.None
-                        g.DrawString(m_value.ToString(GetFormatString), Me.Font, thumb_back_brush, ThumbRect, string_format)
+                        g.DrawString(m_value.ToString(GetFormatString), Me.Font, textBrush, ThumbRect, string_format)
 
                     End Using
                 End Using
@@ -1056,12 +1056,12 @@ Public Class WSlider
         Else
             WidgetControl.CustomDrawing.RenderButton(g, ThumbRect(), Me.DisplayBackground, ButtonState.Normal, True)
             If Me.ShowValue Then
-                Using thumb_back_brush As New SolidBrush(Me.ForeColor)
+                Using textBrush As New SolidBrush(Me.ForeColor)
                     Using string_format As New StringFormat(StringFormatFlags.NoWrap)
                         string_format.Alignment = StringAlignment.Center
                         string_format.LineAlignment = StringAlignment.Center
                         string_format.Trimming = StringTrimming.None
-                        g.DrawString(m_value.ToString(GetFormatString), Me.Font, thumb_back_brush, ThumbRect, string_format)
+                        g.DrawString(m_value.ToString(GetFormatString), Me.Font, textBrush, ThumbRect, string_format)
 
                     End Using
                 End Using
@@ -1095,7 +1095,7 @@ Public Class WSlider
         ' Draw the maximum limit.
         If Not ShowLimits Then Return
         Dim rect1 As Rectangle
-        Using background_brush As New SolidBrush(Me.ForeColor)
+        Using textBrush As New SolidBrush(Me.ForeColor)
             ' Draw the maximum.
 
             If m_horizontal Then
@@ -1112,7 +1112,7 @@ Public Class WSlider
                     string_format.LineAlignment = StringAlignment.Center
                     string_format.Trimming = StringTrimming.None
                     WidgetControl.CustomDrawing.RenderButton(g, rect1, Me.DisplayBackground, ButtonState.Normal, True)
-                    g.DrawString(m_maximum.ToString(GetFormatString), Me.Font, background_brush, rect1, string_format)
+                    g.DrawString(m_maximum.ToString(GetFormatString), Me.Font, textBrush, rect1, string_format)
                 End Using
 
             Else
@@ -1128,7 +1128,7 @@ Public Class WSlider
                     string_format.LineAlignment = StringAlignment.Center
                     string_format.Trimming = StringTrimming.None
                     WidgetControl.CustomDrawing.RenderButton(g, rect1, Me.DisplayBackground, ButtonState.Normal, True)
-                    g.DrawString(m_maximum.ToString(GetFormatString), Me.Font, background_brush, rect1, string_format)
+                    g.DrawString(m_maximum.ToString(GetFormatString), Me.Font, textBrush, rect1, string_format)
                 End Using
 
             End If
@@ -1140,7 +1140,7 @@ Public Class WSlider
         ' Draw the minimum limit.
         If Not ShowLimits Then Return
         Dim rect1 As Rectangle
-        Using background_brush As New SolidBrush(Me.ForeColor)
+        Using textBrush As New SolidBrush(Me.ForeColor)
 
             ' Draw the minimum.
 
@@ -1158,7 +1158,7 @@ Public Class WSlider
                     string_format.LineAlignment = StringAlignment.Center
                     string_format.Trimming = StringTrimming.None
                     WidgetControl.CustomDrawing.RenderButton(g, rect1, Me.DisplayBackground, ButtonState.Normal, True)
-                    g.DrawString(m_minimum.ToString(GetFormatString), Me.Font, background_brush, rect1, string_format)
+                    g.DrawString(m_minimum.ToString(GetFormatString), Me.Font, textBrush, rect1, string_format)
                 End Using
 
             Else
@@ -1174,7 +1174,7 @@ Public Class WSlider
                     string_format.LineAlignment = StringAlignment.Center
                     string_format.Trimming = StringTrimming.None
                     WidgetControl.CustomDrawing.RenderButton(g, rect1, Me.DisplayBackground, ButtonState.Normal, True)
-                    g.DrawString(m_minimum.ToString(GetFormatString), Me.Font, background_brush, rect1, string_format)
+                    g.DrawString(m_minimum.ToString(GetFormatString), Me.Font, textBrush, rect1, string_format)
                 End Using
 
             End If
