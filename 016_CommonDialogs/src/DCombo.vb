@@ -619,15 +619,15 @@ Public Class DCombo
     ''' <param name="value"></param>
     Private Sub SetFont(ByVal value As Font)
         ' Title, border, menu, etc.
-        Dim m_ImageSize As Size = m_ImageBox.Image.Size
+        Dim imageSize As Size = m_ImageBox.Image.Size
         ' With AutoScaleMode.Font a font change rescales child controls. The icon's image size and
         ' the label padding are captured here and restored after, so the icon stays at its native
         ' size and the 6,0,6,10 padding is not scaled.
-        Dim m_padding As Padding = m_Label.Padding
+        Dim labelPadding As Padding = m_Label.Padding
         MyBase.Font = value
         ImmediateParentForm.Font = value
-        m_ImageBox.Size = m_ImageSize
-        m_Label.Padding = m_padding
+        m_ImageBox.Size = imageSize
+        m_Label.Padding = labelPadding
         ImmediateParentForm.AdjustBPSize()
     End Sub
 
