@@ -189,7 +189,7 @@ Public Class DCombo
         Dim widgCombo As Rectangle = m_ComboBox.Bounds
         Dim maxwidth As Integer = Math.Max(widgCombo.Width, promptRect.Width)
         Dim widgmarginX As Integer
-        Dim labelBottom As Integer
+        Dim captionHeight As Integer
         Dim widthinflate As Integer
         Dim heightinflate As Integer
         Dim finalheight As Integer = 0
@@ -198,7 +198,7 @@ Public Class DCombo
 
         ' Calculate margins between dialog and widget
         widgmarginX = formRect.Width - widgRect.Width
-        labelBottom = formRect.Height - ImmediateParentForm.ClientRectangle.Height
+        captionHeight = formRect.Height - ImmediateParentForm.ClientRectangle.Height
 
         ' calculate final size and things relative 
         ' to edge of ImageBox for height and edge of dialog
