@@ -651,10 +651,7 @@ Public Class DCombo
     ''' </summary>
     Public Shared ReadOnly Property WidgetName() As String
         Get
-            Dim S_LIST As String
-
-            S_LIST = "Combo"
-            Return S_LIST
+            Return "Combo"
         End Get
     End Property
 
@@ -780,10 +777,7 @@ Public Class DCombo
 
     Public Property FONTS() As String
         Get
-            Dim hFont As String
-
-            hFont = WidgetGetFontSpec(m_hFont)
-            Return hFont
+            Return WidgetGetFontSpec(m_hFont)
         End Get
         Set(ByVal value As String)
             Dim fnt As Font
