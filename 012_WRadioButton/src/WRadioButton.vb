@@ -297,8 +297,7 @@ Public Class WRadioButton
     ''' </summary>
     Public Property FONTS() As String
         Get
-            Dim fontSpec As String = WidgetManagement.WidgetGetFontSpec(m_hFont)
-            Return fontSpec
+            Return WidgetManagement.WidgetGetFontSpec(m_hFont)
         End Get
         Set(ByVal value As String)
             Dim newFont As Font
