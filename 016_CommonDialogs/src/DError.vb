@@ -658,12 +658,8 @@ Public Class DError
         '
         ' ****************************************************************************
         Get
-            Dim strFontSpec As String
-
             ' Describes the handle from the last FONTS assignment.
-            strFontSpec = WidgetManagement.WidgetGetFontSpec(m_hFont)
-
-            Return strFontSpec
+            Return WidgetManagement.WidgetGetFontSpec(m_hFont)
         End Get
         Set(ByVal value As String)
 

@@ -506,8 +506,7 @@ Public Class DFile
 
     Public Property FONTS() As String
         Get
-            Dim f As String = WidgetGetFontSpec(m_hFont)
-            Return f
+            Return WidgetGetFontSpec(m_hFont)
         End Get
         Set(ByVal value As String)
             Dim fontHandle As IntPtr

@@ -492,8 +492,7 @@ Public Class DInformation
     End Property
     Public Property FONTS() As String
         Get
-            Dim ss As String = WidgetManagement.WidgetGetFontSpec(m_hFont)
-            Return ss
+            Return WidgetManagement.WidgetGetFontSpec(m_hFont)
         End Get
         Set(ByVal value As String)
             ' WidgetCreateFont returns the handle through w. Fonts set through Attribute("FONT")

@@ -628,8 +628,7 @@ Public Class DKeypad
 
     Public Property FONTS() As String
         Get
-            Dim sFontsSpec As String = WidgetControl.WidgetManagement.WidgetGetFontSpec(Me.m_hFont)
-            Return sFontsSpec
+            Return WidgetControl.WidgetManagement.WidgetGetFontSpec(Me.m_hFont)
         End Get
         Set(ByVal value As String)
             Dim hFont As IntPtr

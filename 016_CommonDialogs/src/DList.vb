@@ -628,9 +628,7 @@ Public Class DList
 
     Public Property FONTS As String
         Get
-            Dim s As String
-            s = WidgetControl.WidgetManagement.WidgetGetFontSpec(m_hFont)
-            Return s
+            Return WidgetControl.WidgetManagement.WidgetGetFontSpec(m_hFont)
         End Get
         Set(ByVal value As String)
             Dim f As Font

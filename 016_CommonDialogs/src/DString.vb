@@ -733,8 +733,7 @@ Public Class DString
     ''' </summary>
     Public Property FONTS() As String
         Get
-            Dim iwField As String = WidgetManagement.WidgetGetFontSpec(m_hFont)
-            Return iwField
+            Return WidgetManagement.WidgetGetFontSpec(m_hFont)
         End Get
         Set(ByVal value As String)
             Dim hFont As System.IntPtr
