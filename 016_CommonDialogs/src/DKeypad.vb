@@ -108,7 +108,7 @@ Public Class DKeypad
     End Sub
 
     Private Sub AutoSizeAdjust()
-        Dim iNudge, iExtra, iWidth, iHeight, iTotal, iBorderSize, iLeft As Integer
+        Dim iNudge, iExtra, iWidth, iHeight, iTotal, iBorderSize, iTop As Integer
         Dim parentBnds, widgBnds, imgR, promptR As Rectangle
 
         'position prompt and keypad
@@ -170,9 +170,9 @@ Public Class DKeypad
         ' The value is a top coordinate that centres the label and keypad block vertically.
         ' Example: height 300, label 23 and keypad 240 give 150 - 131.5 = 18.5, which rounds to
         ' 18.
-        iLeft = CType((iHeight / 2) - (iComponentsHeight / 2), Integer)
+        iTop = CType((iHeight / 2) - (iComponentsHeight / 2), Integer)
 
-        Me.m_Label.Location = New Point(promptR.X, iLeft)
+        Me.m_Label.Location = New Point(promptR.X, iTop)
         ' The label's bounds are re-read so the keypad follows the label's new bottom.
         promptR = Me.m_Label.Bounds
 
@@ -189,7 +189,7 @@ Public Class DKeypad
     End Sub
 
     Private Sub FixedSizeAdjust()
-        Dim iHeight, iWidth, iBorderSize, iExtra, iTotal, iLeft As Integer
+        Dim iHeight, iWidth, iBorderSize, iExtra, iTotal, iTop As Integer
         Dim parentBnds, widgBnds, promptR, imgR, kpR As Rectangle
 
         'position prompt and kypad
@@ -240,15 +240,15 @@ Public Class DKeypad
         'center prompt and keypad
         iExtra = promptR.Height + kpR.Height
         iTotal = widgBnds.Height
-        iLeft = CType(iTotal / 2 - iExtra / 2, Integer)
+        iTop = CType(iTotal / 2 - iExtra / 2, Integer)
 
         ' This keeps the label's bottom at least 5 px below the image. Example: image bottom 50,
         ' top 10 and label height 23 move the top to 32, so the label's bottom is at 55.
-        If iLeft + promptR.Height < imgR.Bottom + 5 Then
-            iLeft = iLeft + ((imgR.Bottom + 5) - (iLeft + promptR.Height))
+        If iTop + promptR.Height < imgR.Bottom + 5 Then
+            iTop = iTop + ((imgR.Bottom + 5) - (iTop + promptR.Height))
         End If
 
-        Me.m_Label.Location = New Point(promptR.X, iLeft)
+        Me.m_Label.Location = New Point(promptR.X, iTop)
         promptR = Me.m_Label.Bounds
 
         Me.m_WKeypad.Location = New Point(kpR.X, promptR.Bottom)
