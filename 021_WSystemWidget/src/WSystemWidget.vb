@@ -715,13 +715,13 @@ Public Class WSystemWidget
             If Integer.TryParse(definition.Substring(startCharCount, nextColon - startCharCount), nextByteCount) Then
                 startCharCount = nextColon + 1
                 Dim CreationExpression As String = definition.Substring(startCharCount, nextByteCount)
-                Dim parentName As String = ""
+                Dim name As String = ""
                 startCharCount += nextByteCount
                 nextColon = definition.IndexOf(":"c, startCharCount)
                 If Integer.TryParse(definition.Substring(startCharCount, nextColon - startCharCount), nextByteCount) Then
                     startCharCount = nextColon + 1
                     'Get the next part of the string...
-                    parentName = definition.Substring(startCharCount, nextByteCount)
+                    name = definition.Substring(startCharCount, nextByteCount)
                     startCharCount += nextByteCount
                     'Now all that's left needs to be parsed...
 
@@ -765,7 +765,7 @@ Public Class WSystemWidget
                         newWidgetID = BPWSysCreateWidget(efn, parentSysID)
                     End If
 
-                    newWidget = createWidget(parentName, parentWidgetName, widgNumber, CreationExpression)
+                    newWidget = createWidget(name, parentWidgetName, widgNumber, CreationExpression)
                     ' createWidget has reported why it made no widget.
                     If newWidget Is Nothing Then Return Nothing
 
