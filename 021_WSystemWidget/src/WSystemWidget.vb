@@ -297,13 +297,13 @@ Public Class WSystemWidget
                 Return
             End If
 
-            Dim parentWidget As IWidget = Nothing
+            Dim newWidget As IWidget = Nothing
             Dim parentName As String = ParseParentName(m_Name)
             Dim name As String = ParseWidgetName(m_Name)
             Dim efn As New StringBuilder(value)
             Dim parentSysID As Int16 = 0
             Dim eventFilter As Int32 = 0
-            Dim renderedFormWidgetID As Int16 = 0
+            Dim newWidgetID As Int16 = 0
             ' This system widget's own ID is stored on every child as its SysID.
             Dim sysID As Int16 = WidgetManagement.GetWidgetID(Me)
 
@@ -317,29 +317,29 @@ Public Class WSystemWidget
             parentSysID = GetParentWidgetID(parentName)
 
             'Create window in BP/4 ... This needs to be handled here so that the parent is correctly tracked
-            renderedFormWidgetID = BPWSysCreateWidget(efn, parentSysID)
+            newWidgetID = BPWSysCreateWidget(efn, parentSysID)
             ' A parent ID of 0 means a new top-level window. The form must be added to m_Forms
             ' before createWidget, because GetParentWidget looks up unparented widgets there by
             ' create number.
             If parentSysID = 0 Then
                 'the new widget has win_id as it's parent... i.e. a new window
-                myPForm = WidgetManagement.SysCreateDialog(renderedFormWidgetID)
+                myPForm = WidgetManagement.SysCreateDialog(newWidgetID)
                 WidgetManagement.ShowDialog(myPForm, False)
                 m_Forms(m_widgetCreateCount) = myPForm
                 m_currentForm = myPForm
             End If
 
             'Create widget
-            parentWidget = createWidget(name, parentName, m_widgetCreateCount, value)
-            If parentWidget IsNot Nothing Then
+            newWidget = createWidget(name, parentName, m_widgetCreateCount, value)
+            If newWidget IsNot Nothing Then
                 ' Reads back the fully qualified name that createWidget stored, e.g. "main/ok"
                 ' rather than "ok".
                 name = m_myWidgetList(m_widgetCreateCount)
                 'Set BP/4 IDs and such...
-                parentWidget.SysID = sysID
-                parentWidget.ID = renderedFormWidgetID
-                eventFilter = BPWSysSetEvents(sysID, renderedFormWidgetID)
-                WidgetManagement.AddNamedWidget(name, renderedFormWidgetID, parentWidget)
+                newWidget.SysID = sysID
+                newWidget.ID = newWidgetID
+                eventFilter = BPWSysSetEvents(sysID, newWidgetID)
+                WidgetManagement.AddNamedWidget(name, newWidgetID, newWidget)
 
                 ' The form is brought forward and shown only after its widget is attached and
                 ' registered.
