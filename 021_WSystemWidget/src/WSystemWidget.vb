@@ -220,17 +220,11 @@ Public Class WSystemWidget
     End Function
 
     Public Function GetProperties(ByVal attributes() As System.Attribute) As System.ComponentModel.PropertyDescriptorCollection Implements ICustomTypeDescriptor.GetProperties
-        Dim pdc As PropertyDescriptorCollection
-        pdc = TypeDescriptor.GetProperties(Me, attributes, True)
-
-        Return FilterProperties(pdc)
+        Return FilterProperties(TypeDescriptor.GetProperties(Me, attributes, True))
     End Function
 
     Public Function GetProperties() As System.ComponentModel.PropertyDescriptorCollection Implements ICustomTypeDescriptor.GetProperties
-        Dim pdc As PropertyDescriptorCollection
-        pdc = TypeDescriptor.GetProperties(Me, True)
-
-        Return FilterProperties(pdc)
+        Return FilterProperties(TypeDescriptor.GetProperties(Me, True))
     End Function
 
     Public Function GetPropertyOwner(ByVal pd As System.ComponentModel.PropertyDescriptor) As Object Implements ICustomTypeDescriptor.GetPropertyOwner
