@@ -860,9 +860,7 @@ Public Class WSystemWidget
                     WidgetSharedLibrary.Attribute(widget, name) = Int64.Parse(value)
                 ElseIf vType Is GetType([Complex_Number]) Then
                     ' Two space-separated numbers, e.g. "1.5 -2" gives r = 1.5 and i = -2.
-                    Dim temp As String = value.Substring(0)
-
-                    Dim bits As String() = temp.Split(New [Char]() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+                    Dim bits As String() = value.Split(New [Char]() {" "c}, StringSplitOptions.RemoveEmptyEntries)
                     Dim cnum As New Complex_Number()
                     cnum.r = [Double].Parse(bits(0))
                     cnum.i = [Double].Parse(bits(1))
@@ -966,7 +964,7 @@ Public Class WSystemWidget
         Dim countOfEntriesReturned As Integer = 0
         Dim valuesReturned As Integer = 0
         Dim rest As String = attributeLine.Substring(nextColon + 1)
-        Dim tmp() As String = rest.Substring(0).Split(New [Char]() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+        Dim tmp() As String = rest.Split(New [Char]() {" "c}, StringSplitOptions.RemoveEmptyEntries)
 
         countOfEntriesReturned = tmp.Length
         While valuesReturned < valuesExpected
@@ -974,7 +972,7 @@ Public Class WSystemWidget
                 rest = ReadAnotherLine()
 
                 If rest IsNot Nothing Then
-                    tmp = rest.Substring(0).Split(New [Char]() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+                    tmp = rest.Split(New [Char]() {" "c}, StringSplitOptions.RemoveEmptyEntries)
                     countOfEntriesReturned = tmp.Length
                 End If
             End If
@@ -1008,7 +1006,7 @@ Public Class WSystemWidget
         Dim countOfEntriesReturned As Integer = 0
         Dim valuesReturned As Integer = 0
         Dim rest As String = attributeLine.Substring(nextColon + 1)
-        Dim tmp() As String = rest.Substring(0).Split(New [Char]() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+        Dim tmp() As String = rest.Split(New [Char]() {" "c}, StringSplitOptions.RemoveEmptyEntries)
 
         countOfEntriesReturned = tmp.Length
 
@@ -1016,7 +1014,7 @@ Public Class WSystemWidget
             If valuesReturned > 0 Then
                 rest = ReadAnotherLine()
                 If rest IsNot Nothing Then
-                    tmp = rest.Substring(0).Split(New [Char]() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+                    tmp = rest.Split(New [Char]() {" "c}, StringSplitOptions.RemoveEmptyEntries)
                     countOfEntriesReturned = tmp.Length
                 End If
             End If
