@@ -55,7 +55,7 @@ Public Class XWDLibrary
   Public Shared Function read_xwd_file(fileName As String) As Image
     Dim xwd_header As XWDFileHeader
     Dim first_flags, first_padding As Byte
-    Dim bits_per_pixel As Byte
+    Dim flags As Byte
     Dim blue, green, red As Integer
     Dim base_address As Long
     Dim bitmap_base As Long
@@ -146,20 +146,20 @@ Public Class XWDLibrary
             red = swapBitShift(brDataRef.ReadUInt16())
             green = swapBitShift(brDataRef.ReadUInt16())
             blue = swapBitShift(brDataRef.ReadUInt16())
-            bits_per_pixel = brDataRef.ReadByte()
+            flags = brDataRef.ReadByte()
             Dim padding = brDataRef.ReadByte()
 
             ' NOTE: Flip correction
             If index = 0 Then
               first_padding = padding
-              first_flags = bits_per_pixel
+              first_flags = flags
             End If
 
             ' When both the pad byte and the flags byte differ from those of the first entry, the
             ' table is taken to be out of step. The reader seeks back 11 of the 12 bytes just read
             ' and reads the same slot again. Each retry moves one byte forward, so a table that
             ' never lines up runs to end of file, and that exception sets error_code.
-            If padding <> first_padding AndAlso bits_per_pixel <> first_flags Then
+            If padding <> first_padding AndAlso flags <> first_flags Then
               fp_xwd.Seek(-11, SeekOrigin.Current)
               index -= 1
             Else
