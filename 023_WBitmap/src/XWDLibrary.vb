@@ -258,15 +258,15 @@ Public Class XWDLibrary
         Dim xwd_header As XWDFileHeader
         ' Each field is byte-swapped here so that BinaryWriter puts it out in the big-endian order
         ' that byte_order = 1 declares.
-        xwd_header.file_version = swapBitShift(System.Convert.ToUInt32(7))
-        xwd_header.pixmap_format = swapBitShift(System.Convert.ToUInt32(2))
+        xwd_header.file_version = swapBitShift(XWD_FILE_VERSION)
+        xwd_header.pixmap_format = swapBitShift(ZPixmap)
         xwd_header.pixmap_depth = swapBitShift(System.Convert.ToUInt32(8))
         xwd_header.pixmap_width = swapBitShift(System.Convert.ToUInt32(.Width))
         xwd_header.pixmap_height = swapBitShift(System.Convert.ToUInt32(.Height))
         xwd_header.xoffset = swapBitShift(0US)
-        xwd_header.byte_order = swapBitShift(System.Convert.ToUInt32(1))
+        xwd_header.byte_order = swapBitShift(MSBFirst)
         xwd_header.bitmap_unit = swapBitShift(System.Convert.ToUInt32(32))
-        xwd_header.bitmap_bit_order = swapBitShift(System.Convert.ToUInt32(1))
+        xwd_header.bitmap_bit_order = swapBitShift(MSBFirst)
         xwd_header.bitmap_pad = swapBitShift(System.Convert.ToUInt32(32))
         xwd_header.bits_per_pixel = swapBitShift(System.Convert.ToUInt32(8))
         ' With one byte per pixel and bytes_per_line equal to the width, rows need no padding. The
