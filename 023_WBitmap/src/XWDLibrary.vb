@@ -315,7 +315,7 @@ Public Class XWDLibrary
         Dim xwColors As New List(Of XWDColor)
 
         For loopIndex32 = 0 To myColors.Length - 1
-          Dim col32 As Color = myColors(CInt(loopIndex32))
+          Dim col32 As Color = myColors(loopIndex32)
           Dim ent As XWDColor = Nothing
           With ent
             ' The format's colour values are 16-bit (0..65535): v * 257 scales 0..255 to them,
@@ -369,11 +369,11 @@ Public Class XWDLibrary
             bwOutput.Write(entry.Padding)
           Next
 
-          For loopIndex32 = 0 To CInt(.Height) - 1
+          For loopIndex32 = 0 To .Height - 1
 
-            For loopIndex8 = 0 To CInt(.Width) - 1
+            For loopIndex8 = 0 To .Width - 1
               ' One byte per pixel, row by row, in the same order the reader's loops expect.
-              bwOutput.Write(colors(.GetPixel(CInt(loopIndex8), CInt(loopIndex32))))
+              bwOutput.Write(colors(.GetPixel(loopIndex8, loopIndex32)))
             Next
 
           Next
