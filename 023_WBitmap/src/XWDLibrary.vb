@@ -74,31 +74,31 @@ Public Class XWDLibrary
 
       Using brFile As System.IO.BinaryReader = New System.IO.BinaryReader(System.IO.File.OpenRead(fileName))
 
-        xwd_header.header_size = swapBitShift(brFile.ReadUInt32())
-        xwd_header.file_version = swapBitShift(brFile.ReadUInt32())
-        xwd_header.pixmap_format = swapBitShift(brFile.ReadUInt32())
-        xwd_header.pixmap_depth = swapBitShift(brFile.ReadUInt32())
-        xwd_header.pixmap_width = swapBitShift(brFile.ReadUInt32())
-        xwd_header.pixmap_height = swapBitShift(brFile.ReadUInt32())
-        xwd_header.xoffset = swapBitShift(brFile.ReadUInt32())
-        xwd_header.byte_order = swapBitShift(brFile.ReadUInt32())
-        xwd_header.bitmap_unit = swapBitShift(brFile.ReadUInt32())
-        xwd_header.bitmap_bit_order = swapBitShift(brFile.ReadUInt32())
-        xwd_header.bitmap_pad = swapBitShift(brFile.ReadUInt32())
-        xwd_header.bits_per_pixel = swapBitShift(brFile.ReadUInt32())
-        xwd_header.bytes_per_line = swapBitShift(brFile.ReadUInt32())
-        xwd_header.visual_class = swapBitShift(brFile.ReadUInt32())
-        xwd_header.red_mask = swapBitShift(brFile.ReadUInt32())
-        xwd_header.green_mask = swapBitShift(brFile.ReadUInt32())
-        xwd_header.blue_mask = swapBitShift(brFile.ReadUInt32())
-        xwd_header.bits_per_rgb = swapBitShift(brFile.ReadUInt32())
-        xwd_header.colormap_entries = swapBitShift(brFile.ReadUInt32())
-        xwd_header.ncolors = swapBitShift(brFile.ReadUInt32())
-        xwd_header.window_width = swapBitShift(brFile.ReadUInt32())
-        xwd_header.window_height = swapBitShift(brFile.ReadUInt32())
-        xwd_header.window_x = swapBitShift(brFile.ReadUInt32())
-        xwd_header.window_y = swapBitShift(brFile.ReadUInt32())
-        xwd_header.window_bdrwidth = swapBitShift(brFile.ReadUInt32())
+        xwd_header.header_size = SwapBytes(brFile.ReadUInt32())
+        xwd_header.file_version = SwapBytes(brFile.ReadUInt32())
+        xwd_header.pixmap_format = SwapBytes(brFile.ReadUInt32())
+        xwd_header.pixmap_depth = SwapBytes(brFile.ReadUInt32())
+        xwd_header.pixmap_width = SwapBytes(brFile.ReadUInt32())
+        xwd_header.pixmap_height = SwapBytes(brFile.ReadUInt32())
+        xwd_header.xoffset = SwapBytes(brFile.ReadUInt32())
+        xwd_header.byte_order = SwapBytes(brFile.ReadUInt32())
+        xwd_header.bitmap_unit = SwapBytes(brFile.ReadUInt32())
+        xwd_header.bitmap_bit_order = SwapBytes(brFile.ReadUInt32())
+        xwd_header.bitmap_pad = SwapBytes(brFile.ReadUInt32())
+        xwd_header.bits_per_pixel = SwapBytes(brFile.ReadUInt32())
+        xwd_header.bytes_per_line = SwapBytes(brFile.ReadUInt32())
+        xwd_header.visual_class = SwapBytes(brFile.ReadUInt32())
+        xwd_header.red_mask = SwapBytes(brFile.ReadUInt32())
+        xwd_header.green_mask = SwapBytes(brFile.ReadUInt32())
+        xwd_header.blue_mask = SwapBytes(brFile.ReadUInt32())
+        xwd_header.bits_per_rgb = SwapBytes(brFile.ReadUInt32())
+        xwd_header.colormap_entries = SwapBytes(brFile.ReadUInt32())
+        xwd_header.ncolors = SwapBytes(brFile.ReadUInt32())
+        xwd_header.window_width = SwapBytes(brFile.ReadUInt32())
+        xwd_header.window_height = SwapBytes(brFile.ReadUInt32())
+        xwd_header.window_x = SwapBytes(brFile.ReadUInt32())
+        xwd_header.window_y = SwapBytes(brFile.ReadUInt32())
+        xwd_header.window_bdrwidth = SwapBytes(brFile.ReadUInt32())
 
         ' The header fields are 25 values of four bytes, so this position is 100. header_size must
         ' be at least that, and any bytes beyond it are skipped by the seek to header_size.
@@ -143,9 +143,9 @@ Public Class XWDLibrary
             ' The pixel value of each colour entry is discarded. Entries are therefore taken to be
             ' in index order.
             brDataRef.ReadUInt32()
-            red = swapBitShift(brDataRef.ReadUInt16())
-            green = swapBitShift(brDataRef.ReadUInt16())
-            blue = swapBitShift(brDataRef.ReadUInt16())
+            red = SwapBytes(brDataRef.ReadUInt16())
+            green = SwapBytes(brDataRef.ReadUInt16())
+            blue = SwapBytes(brDataRef.ReadUInt16())
             flags = brDataRef.ReadByte()
             Dim padding = brDataRef.ReadByte()
 
@@ -258,35 +258,35 @@ Public Class XWDLibrary
         Dim xwd_header As XWDFileHeader
         ' Each field is byte-swapped here so that BinaryWriter puts it out in the big-endian order
         ' that byte_order = 1 declares.
-        xwd_header.file_version = swapBitShift(XWD_FILE_VERSION)
-        xwd_header.pixmap_format = swapBitShift(ZPixmap)
-        xwd_header.pixmap_depth = swapBitShift(System.Convert.ToUInt32(8))
-        xwd_header.pixmap_width = swapBitShift(System.Convert.ToUInt32(.Width))
-        xwd_header.pixmap_height = swapBitShift(System.Convert.ToUInt32(.Height))
-        xwd_header.xoffset = swapBitShift(0US)
-        xwd_header.byte_order = swapBitShift(MSBFirst)
-        xwd_header.bitmap_unit = swapBitShift(System.Convert.ToUInt32(32))
-        xwd_header.bitmap_bit_order = swapBitShift(MSBFirst)
-        xwd_header.bitmap_pad = swapBitShift(System.Convert.ToUInt32(32))
-        xwd_header.bits_per_pixel = swapBitShift(System.Convert.ToUInt32(8))
+        xwd_header.file_version = SwapBytes(XWD_FILE_VERSION)
+        xwd_header.pixmap_format = SwapBytes(ZPixmap)
+        xwd_header.pixmap_depth = SwapBytes(System.Convert.ToUInt32(8))
+        xwd_header.pixmap_width = SwapBytes(System.Convert.ToUInt32(.Width))
+        xwd_header.pixmap_height = SwapBytes(System.Convert.ToUInt32(.Height))
+        xwd_header.xoffset = SwapBytes(0US)
+        xwd_header.byte_order = SwapBytes(MSBFirst)
+        xwd_header.bitmap_unit = SwapBytes(System.Convert.ToUInt32(32))
+        xwd_header.bitmap_bit_order = SwapBytes(MSBFirst)
+        xwd_header.bitmap_pad = SwapBytes(System.Convert.ToUInt32(32))
+        xwd_header.bits_per_pixel = SwapBytes(System.Convert.ToUInt32(8))
         ' With one byte per pixel and bytes_per_line equal to the width, rows need no padding. The
         ' reader reads rows the same way.
-        xwd_header.bytes_per_line = swapBitShift(System.Convert.ToUInt32(.Width))
-        xwd_header.visual_class = swapBitShift(System.Convert.ToUInt32(3))
-        xwd_header.red_mask = swapBitShift(0US)
-        xwd_header.green_mask = swapBitShift(0US)
-        xwd_header.blue_mask = swapBitShift(0US)
-        xwd_header.bits_per_rgb = swapBitShift(System.Convert.ToUInt32(8))
-        xwd_header.colormap_entries = swapBitShift(System.Convert.ToUInt32(.Palette.Entries.Length))
-        xwd_header.ncolors = swapBitShift(System.Convert.ToUInt32(.Palette.Entries.Length))
-        xwd_header.window_height = swapBitShift(System.Convert.ToUInt32(.Height))
-        xwd_header.window_width = swapBitShift(System.Convert.ToUInt32(.Width))
-        xwd_header.window_x = swapBitShift(0US)
-        xwd_header.window_y = swapBitShift(0US)
-        xwd_header.window_bdrwidth = swapBitShift(0US)
+        xwd_header.bytes_per_line = SwapBytes(System.Convert.ToUInt32(.Width))
+        xwd_header.visual_class = SwapBytes(System.Convert.ToUInt32(3))
+        xwd_header.red_mask = SwapBytes(0US)
+        xwd_header.green_mask = SwapBytes(0US)
+        xwd_header.blue_mask = SwapBytes(0US)
+        xwd_header.bits_per_rgb = SwapBytes(System.Convert.ToUInt32(8))
+        xwd_header.colormap_entries = SwapBytes(System.Convert.ToUInt32(.Palette.Entries.Length))
+        xwd_header.ncolors = SwapBytes(System.Convert.ToUInt32(.Palette.Entries.Length))
+        xwd_header.window_height = SwapBytes(System.Convert.ToUInt32(.Height))
+        xwd_header.window_width = SwapBytes(System.Convert.ToUInt32(.Width))
+        xwd_header.window_x = SwapBytes(0US)
+        xwd_header.window_y = SwapBytes(0US)
+        xwd_header.window_bdrwidth = SwapBytes(0US)
         ' 100 is the 25 header fields of four bytes each, with nothing after them, so the colour
         ' table starts at offset 100.
-        xwd_header.header_size = swapBitShift(System.Convert.ToUInt32(100))
+        xwd_header.header_size = SwapBytes(System.Convert.ToUInt32(100))
 
         ' ==========================================================================
         ' Find all of the colors in the image and their
@@ -320,10 +320,10 @@ Public Class XWDLibrary
           With ent
             ' The format's colour values are 16-bit (0..65535): v * 257 scales 0..255 to them,
             ' and the reader's And 255 still gives v back.
-            .EntryNumber = swapBitShift(System.Convert.ToUInt32(loopIndex32))
-            .Blue = swapBitShift(System.Convert.ToUInt16(col32.B * 257))
-            .Red = swapBitShift(System.Convert.ToUInt16(col32.R * 257))
-            .Green = swapBitShift(System.Convert.ToUInt16(col32.G * 257))
+            .EntryNumber = SwapBytes(System.Convert.ToUInt32(loopIndex32))
+            .Blue = SwapBytes(System.Convert.ToUInt16(col32.B * 257))
+            .Red = SwapBytes(System.Convert.ToUInt16(col32.R * 257))
+            .Green = SwapBytes(System.Convert.ToUInt16(col32.G * 257))
             .Flags = 7
             .Padding = 0
           End With
@@ -390,7 +390,7 @@ Public Class XWDLibrary
 #End Region
 
 #Region "Private Methods"
-  Private Shared Function swapBitShift(value As UInt32) As UInt32
+  Private Shared Function SwapBytes(value As UInt32) As UInt32
     Dim tmp As UInt32
     ' Reverses the four bytes of a 32-bit value, converting between the file's big-endian order
     ' and the little-endian order of BinaryReader and BinaryWriter. For example, &H12345678
@@ -399,7 +399,7 @@ Public Class XWDLibrary
     Return tmp
   End Function
 
-  Private Shared Function swapBitShift(value As UInt16) As UInt16
+  Private Shared Function SwapBytes(value As UInt16) As UInt16
     Dim tmp As UInt16
     ' The 16-bit form of the same byte swap, so &H1234 becomes &H3412.
     tmp = System.Convert.ToUInt16(((value And 255) << 8 Or (value And 65280) >> 8))
