@@ -391,19 +391,15 @@ Public Class XWDLibrary
 
 #Region "Private Methods"
   Private Shared Function SwapBytes(value As UInt32) As UInt32
-    Dim tmp As UInt32
     ' Reverses the four bytes of a 32-bit value, converting between the file's big-endian order
     ' and the little-endian order of BinaryReader and BinaryWriter. For example, &H12345678
     ' becomes &H78563412.
-    tmp = System.Convert.ToUInt32(((value And 255) << 24 Or (value And 65280) << 8 Or (value And 16711680) >> 8) Or (value And &HFF000000) >> 24)
-    Return tmp
+    Return System.Convert.ToUInt32(((value And 255) << 24 Or (value And 65280) << 8 Or (value And 16711680) >> 8) Or (value And &HFF000000) >> 24)
   End Function
 
   Private Shared Function SwapBytes(value As UInt16) As UInt16
-    Dim tmp As UInt16
     ' The 16-bit form of the same byte swap, so &H1234 becomes &H3412.
-    tmp = System.Convert.ToUInt16(((value And 255) << 8 Or (value And 65280) >> 8))
-    Return tmp
+    Return System.Convert.ToUInt16(((value And 255) << 8 Or (value And 65280) >> 8))
   End Function
 
 #End Region
