@@ -114,8 +114,8 @@ Public Class CaptureWindow
        End If
 
        Dim bitmap As New Bitmap(rect.Width, rect.Height)
-       Dim graphics__1 As Graphics = Graphics.FromImage(bitmap)
-       Dim hdcDest As IntPtr = graphics__1.GetHdc()
+       Dim bitmapGraphics As Graphics = Graphics.FromImage(bitmap)
+       Dim hdcDest As IntPtr = bitmapGraphics.GetHdc()
 
        ' The window DC includes the title bar and borders, matching the GetWindowRect size, with
        ' 0,0 at the window's top-left corner.
@@ -124,9 +124,9 @@ Public Class CaptureWindow
        Win32.BitBlt(hdcDest, 0, 0, rect.Width, rect.Height, hdcSrc, 0, 0, &HCC0020UI)
        '                              ^^^^^^^^-- dwRop
 
-       graphics__1.ReleaseHdc(hdcDest)
+       bitmapGraphics.ReleaseHdc(hdcDest)
        Win32.ReleaseDC(hWnd, hdcSrc)
-       graphics__1.Dispose()
+       bitmapGraphics.Dispose()
 
        Return bitmap
    End Function
