@@ -296,9 +296,9 @@ Partial Public Class WBitmap
         Set(ByVal value As Boolean)
             ' With a ContainedForm, the value goes to its application focus. Otherwise only True
             ' has an effect, by focusing the form, and False is ignored.
-            Dim bwf As WidgetControl.ContainedForm = TryCast(ImmediateParentForm, WidgetControl.ContainedForm)
-            If bwf IsNot Nothing Then
-                bwf.ApplicationFocus = value
+            Dim containedForm As WidgetControl.ContainedForm = TryCast(ImmediateParentForm, WidgetControl.ContainedForm)
+            If containedForm IsNot Nothing Then
+                containedForm.ApplicationFocus = value
             ElseIf value AndAlso ImmediateParentForm IsNot Nothing Then
                 ImmediateParentForm.Focus()
             End If
@@ -664,18 +664,18 @@ Partial Public Class WBitmap
     WriteOnly Property DumpArea() As String
         Set(ByVal value As String)
             Try
-                Dim rg As New Transparent
-                rg.ShowDialog()
-                Dim bmret As Rectangle
-                bmret = rg.ResultRectangle
+                Dim picker As New Transparent
+                picker.ShowDialog()
+                Dim area As Rectangle
+                area = picker.ResultRectangle
 
                 ' A zero width or height in the selection makes the Bitmap constructor throw. The
                 ' catch swallows it and no file is written. The selected screen rectangle is
                 ' copied to the bitmap's origin.
-                Using bmap As New Bitmap(bmret.Width, bmret.Height)
+                Using bmap As New Bitmap(area.Width, area.Height)
                     Using gfx As Graphics = Graphics.FromImage(bmap)
 
-                        gfx.CopyFromScreen(bmret.X, bmret.Y, 0, 0, bmap.Size)
+                        gfx.CopyFromScreen(area.X, area.Y, 0, 0, bmap.Size)
                         ' This compares against the upper-case value stored by DumpFormat.
                         ' Anything else, including an unset format, is saved as BMP.
                         If m_dumpFormat = "XWD" Then
