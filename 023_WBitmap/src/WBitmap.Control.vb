@@ -722,8 +722,7 @@ Partial Public Class WBitmap
         Get
             ' The spec is read from the native handle, so it reflects the last FONTS assignment,
             ' not a Font set directly.
-            Dim retVal As String = WidgetControl.WidgetManagement.WidgetGetFontSpec(m_hFont)
-            Return retVal
+            Return WidgetControl.WidgetManagement.WidgetGetFontSpec(m_hFont)
 
         End Get
         Set(ByVal value As String)
