@@ -576,8 +576,8 @@ Public Class WFile
                 ' start with "c:", so the drive is switched.
                 If Not rootKey.ToLower.StartsWith(m_DriveListBox.Drive.Substring(0, rootKey.Length - 1)) Then
                     'set the current path for the drive being switched to
-                    Dim oldDrive As New DriveInfo(rootKey)
-                    SetDrive(oldDrive, directoryPath)
+                    Dim newDrive As New DriveInfo(rootKey)
+                    SetDrive(newDrive, directoryPath)
                 Else
                     'drive is the same so we just change to the new directory
                     DirectoryObj = New DirectoryInfo(directoryPath)
