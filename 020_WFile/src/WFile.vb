@@ -1006,19 +1006,19 @@ Public Class WFile
         root.SelectedImageKey = "m_Drive"
 
         ' Wire up first level subdirectories
-        Dim child2 As DirectoryInfo
+        Dim subDir As DirectoryInfo
 
-        For Each child2 In m_root.GetDirectories
+        For Each subDir In m_root.GetDirectories
 
-            child = New System.Windows.Forms.TreeNode(child2.Name)
+            child = New System.Windows.Forms.TreeNode(subDir.Name)
 
             child.ImageKey = "m_FolderClosed"
 
-            child.Tag = child2
+            child.Tag = subDir
 
             ' m_directories uses the default, case-sensitive comparer, so lookups need FullName in
             ' the same case. The Directory setter resolves the case for this reason.
-            m_directories.Add(child2.FullName, child)
+            m_directories.Add(subDir.FullName, child)
 
             root.Nodes.Add(child)
         Next
