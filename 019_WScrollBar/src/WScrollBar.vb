@@ -562,7 +562,7 @@ Public Class WScrollBar
       ' the front of the z-order. With no parent the getter ends without a Return, so it yields
       ' 0, the same value as the front-most child.
       If Me.Parent IsNot Nothing Then
-        Return CType(CType(Me.Parent, Scr.Control).Controls.IndexOf(Me), Integer)
+        Return Me.Parent.Controls.IndexOf(Me)
       End If
 
     End Get
@@ -570,7 +570,7 @@ Public Class WScrollBar
       If Me.Parent IsNot Nothing Then
         ' With no parent the value is dropped. Set a parent before StackingOrder for the value
         ' to take effect.
-        CType(CType(Me.Parent, Scr.Control).Controls, Scr.Control.ControlCollection).SetChildIndex(Me, value)
+        Me.Parent.Controls.SetChildIndex(Me, value)
       End If
     End Set
   End Property
