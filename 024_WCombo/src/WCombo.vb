@@ -860,7 +860,7 @@ Public Class WCombo
             e.Graphics.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
             ' Text starts 5 pixels from the left and is centred vertically with integer division:
             ' with bounds 18 high at top 36 and a font height of 13, y = (18 - 13) \ 2 + 36 = 38.
-            e.Graphics.DrawString(DirectCast(sender, System.Windows.Forms.ComboBox).Items(e.Index).ToString(), DirectCast(sender, System.Windows.Forms.ComboBox).Font, FGBrush, 5, CType(e.Bounds.Height - DirectCast(sender, System.Windows.Forms.ComboBox).Font.Height, Integer) \ 2 + e.Bounds.Top)
+            e.Graphics.DrawString(DirectCast(sender, System.Windows.Forms.ComboBox).Items(e.Index).ToString(), DirectCast(sender, System.Windows.Forms.ComboBox).Font, FGBrush, 5, (e.Bounds.Height - DirectCast(sender, System.Windows.Forms.ComboBox).Font.Height) \ 2 + e.Bounds.Top)
             BGBrush.Dispose()
             FGBrush.Dispose()
         End If
