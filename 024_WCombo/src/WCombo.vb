@@ -665,8 +665,7 @@ Public Class WCombo
     ''' </summary>
     Public Property FONTS() As String
         Get
-            Dim s As String = WidgetManagement.WidgetGetFontSpec(m_hFont)
-            Return s
+            Return WidgetManagement.WidgetGetFontSpec(m_hFont)
         End Get
         Set(ByVal value As String)
             Dim f As Font
