@@ -576,8 +576,7 @@ Public Class WNumber
 
     Public Property FONTS() As String
         Get
-            Dim font_spec As String = WidgetControl.WidgetManagement.WidgetGetFontSpec(m_hFont)
-            Return font_spec
+            Return WidgetControl.WidgetManagement.WidgetGetFontSpec(m_hFont)
         End Get
         Set(ByVal Value As String)
             Dim ctl_font As Font
@@ -590,8 +589,7 @@ Public Class WNumber
 
     Public Function GetFormat(ByVal index As Integer) As String
         Try
-            Dim out As String = m_FORMAT(index)
-            Return out
+            Return m_FORMAT(index)
         Catch ex As System.Exception
             Return String.Empty
         End Try
@@ -972,8 +970,7 @@ Public Class WNumber
 
     Public ReadOnly Property LastGoodValue() As Number
         Get
-            Dim curNum As New Number(m_LastGoodNumber)
-            Return curNum
+            Return New Number(m_LastGoodNumber)
         End Get
     End Property
 
@@ -1186,8 +1183,7 @@ Public Class WNumber
                         temp = Convert.ToInt32(Me.Text, 16)
                         retVal = temp
                     Case numTypes.RealScientific, numTypes.RealEngineering, numTypes.RealFixed
-                        Dim temp2 As Double = Convert.ToDouble(Me.Text)
-                        retVal = temp2
+                        retVal = Convert.ToDouble(Me.Text)
                 End Select
             Catch ex As System.Exception
                 retVal = 0
