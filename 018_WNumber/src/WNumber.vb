@@ -1219,7 +1219,7 @@ Public Class WNumber
         Return False
     End Function
 
-    Private Sub m_DockChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.DockChanged
+    Private Sub WNumber_DockChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.DockChanged
         If Me.Dock = DockStyle.Fill Then
             Me.Height = MyBase.Height + WidgetControl.WidgetSharedLibrary.GetTitlebarHeight(Me.Parent)
         End If
