@@ -919,7 +919,7 @@ Public Class WString
     ''' A single-line control docked to Fill grows by the parent form's title bar height. Parent
     ''' must be a Form for the cast to succeed.
     ''' </summary>
-    Private Sub m_DockChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.DockChanged
+    Private Sub WString_DockChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.DockChanged
         If Not MyBase.Multiline AndAlso Me.Dock = Windows.Forms.DockStyle.Fill Then
             Height = MyBase.Height + WidgetSharedLibrary.GetTitlebarHeight(DirectCast(Parent, System.Windows.Forms.Form))
         End If
