@@ -113,9 +113,8 @@ Public Class WPanel
     End Property
 
     ''' <summary>
-    ''' A descriptor survives only if
-    ''' its Name matches one of them exactly, and the result keeps the order of pdc, not of
-    ''' VisibleProperties. A listed name with no matching property adds nothing.
+    ''' A descriptor survives only if its Name matches one of the VisibleProperties names exactly,
+    ''' and the result keeps the order of pdc, not of VisibleProperties. A listed name with no matching property adds nothing.
     ''' </summary>
     Private Function FilterProperties(ByVal pdc As System.ComponentModel.PropertyDescriptorCollection) As System.ComponentModel.PropertyDescriptorCollection
         Dim visibleNames As New List(Of String)
@@ -508,7 +507,7 @@ Public Class WPanel
                     Dim image As Image = System.Drawing.Image.FromFile(m_backgroundPath)
                     Dim oldImage As Image = BackgroundImage
                     BackgroundImage = image
-                    If oldImage IsNot Nothing AndAlso oldImage IsNot image Then oldImage.Dispose()
+                    If oldImage IsNot Nothing Then oldImage.Dispose()
                     ' Refresh triggers a repaint, which also logs a REPAINT event.
                     Refresh()
                 Else
