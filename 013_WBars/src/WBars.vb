@@ -743,8 +743,7 @@ Partial Public Class WBars
             ' Counts outside 1 to 2000 are reported and then skip the resize below.
             If value <= 0 Or value > 2000 Then
                 WidgetManagement.Report_Error(Errors.ValueOutOfRange)
-            End If
-            If value > 0 AndAlso value <= 2000 Then
+            Else
                 ' Layout is suspended so that adding or removing many bars re-docks only once, at
                 ' ResumeLayout.
                 Me.BarsContainer.SuspendLayout()
