@@ -176,8 +176,8 @@ Public Class DInformation
 
         ' The host is only ever widened here, never shrunk, and only by the amount the label
         ' overhangs this control's right edge.
-        If rLabel.Right > Me.ClientSize.Width Then
-            Deltax = rLabel.Right - Me.ClientSize.Width
+        If rLabel.Right > rci.Width Then
+            Deltax = rLabel.Right - rci.Width
             ImmediateParentForm.AutoSizeInflate(Deltax, 0)
             ' The bounds are read again because the inflate resizes both the host form and this
             ' control.
