@@ -37,4 +37,9 @@ Public NotInheritable Class IconDictionary
     ''' </summary>
     Public Declare Auto Function ExtractIcon Lib "shell32.dll" (ByVal hInst As IntPtr, ByVal file As String, ByVal index As Integer) As IntPtr
 
+    ''' <summary>
+    ''' Frees an icon handle that ExtractIcon gave.
+    ''' </summary>
+    Public Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
+
 End Class

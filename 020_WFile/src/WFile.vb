@@ -698,8 +698,6 @@ Public Class WFile
     Private m_ErrorProcessing As Boolean = False
     Private m_LastDriveSelected As Integer = 0
 
-    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
-
 #Region "ICustomTypeDescriptor implementation instance helper functions"
 
     ''' <summary>
@@ -1170,7 +1168,7 @@ Public Class WFile
                     Using fileIcon As Icon = Icon.FromHandle(iconHandle)
                         m_imageList.Images.Add(fileType, fileIcon.ToBitmap)
                     End Using
-                    DestroyIcon(iconHandle)
+                    IconDictionary.DestroyIcon(iconHandle)
                 Else
                     m_imageList.Images.Add(fileType, m_imageList.Images("m_Generic"))
                 End If
