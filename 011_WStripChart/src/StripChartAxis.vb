@@ -220,8 +220,9 @@ Friend Class StripChartAxis
                 Dim majorTicks As New List(Of Double)
                 Dim minorTicks As New List(Of Double)
                 ' A zero origin makes logBase negative infinity, and adding 1 would never move it,
-                ' so the loop stops there.
-                Do While logBase <= logTop AndAlso Not Double.IsNegativeInfinity(logBase)
+                ' so the loop stops there. A range past about 308 decades (a linear range kept
+                ' when the axis turns logarithmic) makes logTop infinite, which no count reaches.
+                Do While logBase <= logTop AndAlso Not Double.IsNegativeInfinity(logBase) AndAlso Not Double.IsInfinity(logTop)
                     Dim power As Double = Math.Pow(10, logBase)
                     For Each tick As Double In GetMajorLogTicks(Me.LogTicks)
                         majorTicks.Add(tick * power)
@@ -276,6 +277,8 @@ Friend Class StripChartAxis
             m_tickSpacing = 1
             Exit Sub
         End If
+        ' An axis with no pixel length yet keeps its spacing until the Size setter runs.
+        If m_Size.Y = 0 Then Exit Sub
 
         Dim optimalTickSpacing As Double
         ' This is data units per 40-pixel slot. Example: range 1000 over 400 pixels gives 100.
@@ -289,8 +292,8 @@ Friend Class StripChartAxis
         Dim fraction As Double = 1
         ' Example: 0.002 becomes multiplier 2 with fraction 0.001.
         Do While optimalTickMultiplier < 1        '    get to an int
-            ' Negative infinity times 10 stays negative infinity, so this guard stops the loop.
-            If Double.IsNegativeInfinity(optimalTickMultiplier) Then Exit Do
+            ' Zero or negative infinity times 10 stays the same, so this guard stops the loop.
+            If Double.IsNegativeInfinity(optimalTickMultiplier) OrElse optimalTickMultiplier = 0 Then Exit Do
             optimalTickMultiplier *= 10
             fraction /= 10
         Loop

@@ -1585,8 +1585,9 @@ Partial Public Class WXYGraph
                     Dim minorTickValues As New List(Of Double)
                     ' An origin of 0 gives Log10 = negative infinity, which skips the loop and
                     ' leaves no log ticks. This is why the Logarithmic setters force the origin to
-                    ' be positive.
-                    While decade <= upperLimit AndAlso Not Double.IsNegativeInfinity(decade)
+                    ' be positive. A range past about 308 decades (a linear range kept when the
+                    ' axis turns logarithmic) makes upperLimit infinite, which no count reaches.
+                    While decade <= upperLimit AndAlso Not Double.IsNegativeInfinity(decade) AndAlso Not Double.IsInfinity(upperLimit)
                         Dim base As Double = 10 ^ decade
                         For Each mult As Double In GetMajorLogTicks(LogTicks)
                             majorTicks.Add(mult * base)
@@ -1639,7 +1640,8 @@ Partial Public Class WXYGraph
         Private Sub CalculateAutoTick()
             If Logarithmic Then
                 m_tickSpacing = 1
-            Else
+            ElseIf m_Size.Y <> 0 Then
+                ' An axis with no pixel length yet keeps its spacing until the Size setter runs.
                 ' This aims for one major tick per MAJOR_TICK_PIXEL_SPACING pixels and then snaps
                 ' to a 1-2-5 step. For example, range 7 over 400 pixels gives 0.7, then
                 ' optimalTickMultiplier 7 with fraction 0.1, which snaps to a spacing of 0.5.
@@ -1652,8 +1654,8 @@ Partial Public Class WXYGraph
                 Dim fraction As Double = 1
 
                 ' Spacings below 1 are scaled up into the 1 to 10 band, and fraction records the
-                ' scale so it can be undone in the final product.
-                While optimalTickMultiplier < 1 AndAlso Not Double.IsNegativeInfinity(optimalTickMultiplier)
+                ' scale so it can be undone in the final product. A zero range never scales up.
+                While optimalTickMultiplier < 1 AndAlso Not Double.IsNegativeInfinity(optimalTickMultiplier) AndAlso optimalTickMultiplier <> 0
                     optimalTickMultiplier *= 10
                     fraction /= 10
                 End While
