@@ -66,6 +66,13 @@ Public Class SeparatorTests
         Assert.True(Near(Color.White, b.GetPixel(5, 30)))
         s("Pen") = Color.Blue
         Assert.True(Near(Color.Blue, Screen(sep).GetPixel(30, 30)))
+        ' A separator one pixel across still paints.
+        s("Width") = 1
+        Screen(sep).Dispose()
+        s("Orientation") = 0
+        s("Width") = 60
+        s("Height") = 1
+        Assert.True(Near(Color.Blue, Screen(sep).GetPixel(30, 0)))
         sep.FindForm().Close()
     End Sub
 

@@ -406,12 +406,12 @@ Public Class WSeparator
            If m_orientation = SeparatorOrientation.Horizontal Then
                ' The band is the middle third of the height. With CInt rounding, height 12 gives
                ' Y = CInt(6 - 2) = 4 and height 4. The default height 2 gives Y = CInt(0.67) = 1
-               ' and height 1. A client height of 1 or 0 gives a band of height 0.
-               headRegion = New Rectangle(Me.ClientRectangle.X, CInt(Me.ClientRectangle.Height / 2 - Me.ClientRectangle.Height / 6), Me.ClientRectangle.Width, CInt(Me.ClientRectangle.Height / 3))
+               ' and height 1. A client height of 1 or 0 still gives a band of height 1.
+               headRegion = New Rectangle(Me.ClientRectangle.X, CInt(Me.ClientRectangle.Height / 2 - Me.ClientRectangle.Height / 6), Me.ClientRectangle.Width, Math.Max(1, CInt(Me.ClientRectangle.Height / 3)))
            Else
                ' The vertical band is the middle third of the width over the full height. For
                ' example, width 12 gives X = 4 and width 4.
-               headRegion = New Rectangle(CInt(Me.ClientRectangle.Width / 2 - Me.ClientRectangle.Width / 6), 0, CInt(Me.ClientRectangle.Width / 3), Me.ClientRectangle.Height)
+               headRegion = New Rectangle(CInt(Me.ClientRectangle.Width / 2 - Me.ClientRectangle.Width / 6), 0, Math.Max(1, CInt(Me.ClientRectangle.Width / 3)), Me.ClientRectangle.Height)
            End If
 
            Dim endColor As Color
