@@ -253,12 +253,12 @@ Public NotInheritable Class WidgetSharedLibrary
             Dim cont As Control = CType(widg, Control)
             ' The check is marshalled to the control's thread only while recursionStack is zero.
             ' The marshalled call re-enters this function on that thread, where InvokeRequired is
-            ' False, so it goes straight to the parent test.
+            ' False, so it goes straight to the parent test and takes the count back to zero.
             If cont.InvokeRequired AndAlso recursionStack = 0 Then
                 recursionStack += 1
                 Return CType(cont.Invoke(New IsLevel0WidgetDelegate(AddressOf IsLevel0Widget), New Object() {widg}), Boolean)
             Else
-                recursionStack -= 1
+                If recursionStack > 0 Then recursionStack -= 1
                 ' A widget counts as level-0 only when its parent's exact runtime type is
                 ' ContainedForm or WidgetForm, so subclasses do not match. It must also be the
                 ' only control on that parent. Adding a second control to the form makes the
