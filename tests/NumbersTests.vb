@@ -45,6 +45,12 @@ Public Class NumbersTests
             Assert.Equal("11010", s("SVALUE"))
             s("Format") = "OCTAL"
             Assert.Equal("32", s("SVALUE"))
+            ' These formats are unsigned 32-bit, so values past the signed maximum are valid.
+            s("NVALUE") = 3000000000.0
+            Assert.Equal("26264057000", s("SVALUE"))
+            Assert.Equal(3000000000.0, s("NVALUE"))
+            Assert.Equal("ValidNumber", s("ErrorState").ToString())
+            s("NVALUE") = 26.0
             s("Format") = "LONG INTEGER"
             s("FormatLength") = 5
             Assert.Equal("00026", s("SVALUE"))
@@ -60,6 +66,10 @@ Public Class NumbersTests
             s("Format") = "ROMAN"
             Assert.Equal(Errors.InvalidValue, WidgetManagement.GetLastError())
             Assert.Equal("REAL", s("Format"))
+            s("NVALUE") = 100000.0
+            WidgetManagement.ClearLastError()
+            s("Format") = "SHORT INTEGER"
+            Assert.Equal(Errors.InvalidValue, WidgetManagement.GetLastError())
             w.FindForm().Close()
         Next
     End Sub
@@ -234,6 +244,10 @@ Public Class NumbersTests
         s("KeyPen") = Color.Green
         Assert.Equal(Color.Yellow, Key(pad, "Key7").BackColor)
         Assert.Equal(Color.Green, Key(pad, "KeyEnter").ForeColor)
+        s("Focus") = True
+        Assert.True(pad.FindForm().Visible)
+        s("Focus") = False
+        Assert.False(pad.FindForm().Visible)
         pad.FindForm().Close()
     End Sub
 

@@ -233,7 +233,7 @@ Partial Public Class WKeypad
             Return MyBase.Focused
         End Get
         Set(ByVal Value As Boolean)
-            If Not Value Then
+            If Value Then
                 Me.ImmediateParentForm.Show()
                 MyBase.Focus()
             Else
@@ -1105,10 +1105,9 @@ Partial Public Class WKeypad
                     Result = Me.Value.i16
                 Case WKeypad.numTypes.Integer32, WKeypad.numTypes.LongInteger
                     Result = Me.Value.i32
-                ' Binary, octal and hex read the signed i32, so they never return more than
-                ' Int32.MaxValue.
+                ' Binary, octal and hex are unsigned 32-bit values, read from the Long field.
                 Case WKeypad.numTypes.Binary, WKeypad.numTypes.Octal, WKeypad.numTypes.Hexadecimal
-                    Result = Me.Value.i32
+                    Result = Me.Value.i64
             End Select
             Return Result
         End Get
@@ -1189,10 +1188,11 @@ Partial Public Class WKeypad
                 Format = String.Format(m_FormatShortInteger, Math.Min(m_ShortFormatLenMax, m_FormatLength))
                 Dim iNum As Short = 0
                 Try
-                    ' CShort rounds halves to even and throws for values outside Short. The throw
-                    ' is swallowed, so an out-of-range value shows as 0.
+                    ' CShort rounds halves to even and throws for values outside Short. An
+                    ' out-of-range value is reported and shows as 0.
                     iNum = CShort(dNum)
                 Catch _e As System.Exception
+                    WidgetManagement.Report_Error(Errors.InvalidValue)
                 End Try
                 m_ValueText.Text = String.Format(Format, iNum)
             Case WKeypad.numTypes.Integer32, WKeypad.numTypes.LongInteger
@@ -1201,34 +1201,38 @@ Partial Public Class WKeypad
                 Try
                     iNum = CInt(dNum)
                 Catch _e As System.Exception
+                    WidgetManagement.Report_Error(Errors.InvalidValue)
                 End Try
                 m_ValueText.Text = String.Format(Format, iNum)
             Case WKeypad.numTypes.Binary
                 Format = String.Format(m_FormatBinary, Math.Min(m_BinaryFormatLenMax, m_FormatLength))
-                Dim iNum As Integer = 0
+                Dim iNum As Long = 0
                 Try
-                    iNum = CInt(dNum)
+                    iNum = CLng(dNum)
                 Catch _e As System.Exception
+                    WidgetManagement.Report_Error(Errors.InvalidValue)
                 End Try
-                ' Convert.ToString in base 2 writes a negative Integer as its 32-bit two's
-                ' complement; -1 prints as 32 ones.
+                ' Convert.ToString in base 2 writes a negative Long as its 64-bit two's
+                ' complement; -1 prints as 64 ones.
                 m_ValueText.Text = String.Format(Format, Convert.ToString(iNum, 2)).Replace(" "c, "0"c)
             Case WKeypad.numTypes.Octal
                 Format = String.Format(m_FormatOctal, Math.Min(m_OctalFormatLenMax, m_FormatLength))
-                Dim iNum As Integer = 0
+                Dim iNum As Long = 0
                 Try
-                    iNum = CInt(dNum)
+                    iNum = CLng(dNum)
                 Catch _e As System.Exception
+                    WidgetManagement.Report_Error(Errors.InvalidValue)
                 End Try
                 ' Negative values print as the two's complement in octal; -1 prints as
-                ' "37777777777".
+                ' "1777777777777777777777".
                 m_ValueText.Text = String.Format(Format, Convert.ToString(iNum, 8)).Replace(" "c, "0"c)
             Case WKeypad.numTypes.Hexadecimal
                 Format = String.Format(m_FormatHexadecimal, Math.Min(m_HexFormatLenMax, m_FormatLength))
-                Dim iNum As Integer = 0
+                Dim iNum As Long = 0
                 Try
-                    iNum = CInt(dNum)
+                    iNum = CLng(dNum)
                 Catch _e As System.Exception
+                    WidgetManagement.Report_Error(Errors.InvalidValue)
                 End Try
                 ' Convert.ToString in base 16 yields lowercase digits, and ToUpper is needed
                 ' because the hex pattern accepts only A-F. For example, 26 becomes "1a", which
@@ -1283,8 +1287,8 @@ Partial Public Class WKeypad
     '   Throws exceptions
     '
     Private Sub ConvertToNumber()
-        ' The real and Short cases leave early because the shared range check at the end reads
-        ' only i32, which they do not set.
+        ' The real and Short cases leave early; the shared range check at the end reads the
+        ' Integer or Long field that the other cases set.
         Select Case m_numType
             Case WKeypad.numTypes.RealScientific, WKeypad.numTypes.RealEngineering, WKeypad.numTypes.RealFixed
                 m_Number.d = Convert.ToDouble(m_ValueText.Text)
@@ -1303,23 +1307,21 @@ Partial Public Class WKeypad
             Case WKeypad.numTypes.Integer32, WKeypad.numTypes.LongInteger
                 m_Number.i32 = Convert.ToInt32(m_ValueText.Text)
                 m_Number.t = GetType(Integer)
+            ' Binary, octal and hex are unsigned 32-bit values, held in the Long field. For
+            ' example, "FFFFFFFF" is 4294967295.
             Case WKeypad.numTypes.Binary
-                m_Number.i32 = Convert.ToInt32(m_ValueText.Text, 2)
-                m_Number.t = GetType(Integer)
+                m_Number.i64 = Convert.ToUInt32(m_ValueText.Text, 2)
+                m_Number.t = GetType(Long)
             Case WKeypad.numTypes.Octal
-                m_Number.i32 = Convert.ToInt32(m_ValueText.Text, 8)
-                m_Number.t = GetType(Integer)
+                m_Number.i64 = Convert.ToUInt32(m_ValueText.Text, 8)
+                m_Number.t = GetType(Long)
             Case WKeypad.numTypes.Hexadecimal
-                ' Convert.ToInt32 with a radix reads the digits as a 32-bit two's complement
-                ' pattern. "FFFFFFFF" therefore becomes -1 and fails the minimum of 0 below, and
-                ' the same holds for 32 binary ones. With the default hex bounds the largest
-                ' accepted entry is "7FFFFFFF".
-                m_Number.i32 = Convert.ToInt32(m_ValueText.Text, 16)
-                m_Number.t = GetType(Integer)
+                m_Number.i64 = Convert.ToUInt32(m_ValueText.Text, 16)
+                m_Number.t = GetType(Long)
         End Select
         ' Whole-number types are range-checked here, after the conversion itself may already have
-        ' thrown OverflowException for text beyond Int32.
-        If m_Number.i32 < m_Minimum Or m_Number.i32 > m_Maximum Then
+        ' thrown OverflowException for text beyond Int32 or UInt32.
+        If ConvertNumberToDouble(m_Number) < m_Minimum Or ConvertNumberToDouble(m_Number) > m_Maximum Then
             Throw New OverflowException  'Number out of range
         End If
     End Sub
@@ -1334,7 +1336,7 @@ Partial Public Class WKeypad
         Dim Result As Double = 0
         If m_ValueText.TextLength > 0 Then
             Try
-                Dim tmp32 As Integer = 0
+                Dim tmp32 As Long = 0
                 Select Case m_numType
                     Case WKeypad.numTypes.ShortInteger
                         tmp32 = Convert.ToInt16(m_ValueText.Text)
@@ -1343,13 +1345,13 @@ Partial Public Class WKeypad
                         tmp32 = Convert.ToInt32(m_ValueText.Text)
                         Result = tmp32
                     Case WKeypad.numTypes.Binary
-                        tmp32 = Convert.ToInt32(m_ValueText.Text, 2)
+                        tmp32 = Convert.ToUInt32(m_ValueText.Text, 2)
                         Result = tmp32
                     Case WKeypad.numTypes.Octal
-                        tmp32 = Convert.ToInt32(m_ValueText.Text, 8)
+                        tmp32 = Convert.ToUInt32(m_ValueText.Text, 8)
                         Result = tmp32
                     Case WKeypad.numTypes.Hexadecimal
-                        tmp32 = Convert.ToInt32(m_ValueText.Text, 16)
+                        tmp32 = Convert.ToUInt32(m_ValueText.Text, 16)
                         Result = tmp32
                     Case WKeypad.numTypes.RealScientific, WKeypad.numTypes.RealEngineering, WKeypad.numTypes.RealFixed
                         Result = Convert.ToDouble(m_ValueText.Text)

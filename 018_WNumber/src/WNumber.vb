@@ -927,7 +927,7 @@ Public Class WNumber
                 Case numTypes.LongInteger
                     tempNbr = Value.i32
                 Case numTypes.Binary, numTypes.Octal, numTypes.Hexadecimal
-                    tempNbr = Value.i32
+                    tempNbr = Value.i64
             End Select
             Return tempNbr
         End Get
@@ -1000,6 +1000,7 @@ Public Class WNumber
                 Try
                     tNum = CShort(dNum)
                 Catch ex As Exception
+                    Report_Error(Errors.InvalidValue)
                 End Try
                 Me.Text = String.Format(formatstr, tNum)
 
@@ -1009,34 +1010,38 @@ Public Class WNumber
                 Try
                     tNum = CInt(dNum)
                 Catch ex As Exception
+                    Report_Error(Errors.InvalidValue)
                 End Try
 
                 Me.Text = String.Format(formatstr, tNum)
 
             Case numTypes.Binary
                 formatstr = String.Format(m_FormatBinary, Math.Min(m_BinaryFormatLenMax, m_FormatLength))
-                Dim tNum As Integer = 0
+                Dim tNum As Long = 0
                 Try
-                    tNum = CInt(dNum)
+                    tNum = CLng(dNum)
                 Catch ex As Exception
+                    Report_Error(Errors.InvalidValue)
                 End Try
                 Me.Text = String.Format(formatstr, Convert.ToString(tNum, 2)).Replace(" "C, "0"C)
 
             Case numTypes.Octal
                 formatstr = String.Format(m_FormatOctal, Math.Min(m_OctalFormatLenMax, m_FormatLength))
-                Dim tNum As Integer = 0
+                Dim tNum As Long = 0
                 Try
-                    tNum = CInt(dNum)
+                    tNum = CLng(dNum)
                 Catch ex As Exception
+                    Report_Error(Errors.InvalidValue)
                 End Try
                 Me.Text = String.Format(formatstr, Convert.ToString(tNum, 8)).Replace(" "C, "0"C)
 
             Case numTypes.Hexadecimal
                 formatstr = String.Format(m_FormatHexadecimal, Math.Min(m_HexFormatLenMax, m_FormatLength))
-                Dim tNum As Integer = 0
+                Dim tNum As Long = 0
                 Try
-                    tNum = CInt(dNum)
+                    tNum = CLng(dNum)
                 Catch ex As Exception
+                    Report_Error(Errors.InvalidValue)
                 End Try
                 Me.Text = String.Format(formatstr, Convert.ToString(tNum, 16)).ToUpper().Replace(" "C, "0"C)
             Case Else
@@ -1064,6 +1069,7 @@ Public Class WNumber
                 Try
                     tNum = CShort(dNum)
                 Catch ex As Exception
+                    Report_Error(Errors.InvalidValue)
                 End Try
                 Me.Text = String.Format(formatstr, tNum)
 
@@ -1073,34 +1079,38 @@ Public Class WNumber
                 Try
                     tNum = CInt(dNum)
                 Catch ex As Exception
+                    Report_Error(Errors.InvalidValue)
                 End Try
 
                 Me.Text = String.Format(formatstr, tNum)
 
             Case numTypes.Binary
                 formatstr = String.Format(m_FormatBinary, Math.Min(m_BinaryFormatLenMax, m_FormatLength))
-                Dim tNum As Integer = 0
+                Dim tNum As Long = 0
                 Try
-                    tNum = CInt(dNum)
+                    tNum = CLng(dNum)
                 Catch ex As Exception
+                    Report_Error(Errors.InvalidValue)
                 End Try
                 Me.Text = String.Format(formatstr, Convert.ToString(tNum, 2)).Replace(" "C, "0"C)
 
             Case numTypes.Octal
                 formatstr = String.Format(m_FormatOctal, Math.Min(m_OctalFormatLenMax, m_FormatLength))
-                Dim tNum As Integer = 0
+                Dim tNum As Long = 0
                 Try
-                    tNum = CInt(dNum)
+                    tNum = CLng(dNum)
                 Catch ex As Exception
+                    Report_Error(Errors.InvalidValue)
                 End Try
                 Me.Text = String.Format(formatstr, Convert.ToString(tNum, 8)).Replace(" "C, "0"C)
 
             Case numTypes.Hexadecimal
                 formatstr = String.Format(m_FormatHexadecimal, Math.Min(m_HexFormatLenMax, m_FormatLength))
-                Dim tNum As Integer = 0
+                Dim tNum As Long = 0
                 Try
-                    tNum = CInt(dNum)
+                    tNum = CLng(dNum)
                 Catch ex As Exception
+                    Report_Error(Errors.InvalidValue)
                 End Try
                 Me.Text = String.Format(formatstr, Convert.ToString(tNum, 16)).ToUpper().Replace(" "C, "0"C)
             Case Else
@@ -1147,17 +1157,18 @@ Public Class WNumber
             Case numTypes.Integer32, numTypes.LongInteger
                 m_Number.i32 = Convert.ToInt32(Me.Text)
                 m_Number.t = GetType(Integer)
+            ' Binary, octal and hex are unsigned 32-bit values, held in the Long field.
             Case numTypes.Binary
-                m_Number.i32 = Convert.ToInt32(Me.Text, 2)
-                m_Number.t = GetType(Integer)
+                m_Number.i64 = Convert.ToUInt32(Me.Text, 2)
+                m_Number.t = GetType(Long)
             Case numTypes.Octal
-                m_Number.i32 = Convert.ToInt32(Me.Text, 8)
-                m_Number.t = GetType(Integer)
+                m_Number.i64 = Convert.ToUInt32(Me.Text, 8)
+                m_Number.t = GetType(Long)
             Case numTypes.Hexadecimal
-                m_Number.i32 = Convert.ToInt32(Me.Text, 16)
-                m_Number.t = GetType(Integer)
+                m_Number.i64 = Convert.ToUInt32(Me.Text, 16)
+                m_Number.t = GetType(Long)
         End Select
-        If m_Number.i32 < m_Minimum Or m_Number.i32 > m_Maximum Then Throw New OverflowException()
+        If ConvertNumberToDouble(m_Number) < m_Minimum Or ConvertNumberToDouble(m_Number) > m_Maximum Then Throw New OverflowException()
     End Sub
 
     Private Function ConvertCurrentTextToDouble() As Double
@@ -1165,7 +1176,7 @@ Public Class WNumber
 
         If TextLength > 0 Then
             Try
-                Dim temp As Integer = 0
+                Dim temp As Long = 0
                 Select Case m_numType
                     Case numTypes.ShortInteger
                         temp = Convert.ToInt16(Me.Text)
@@ -1174,13 +1185,13 @@ Public Class WNumber
                         temp = Convert.ToInt32(Me.Text)
                         retVal = temp
                     Case numTypes.Binary
-                        temp = Convert.ToInt32(Me.Text, 2)
+                        temp = Convert.ToUInt32(Me.Text, 2)
                         retVal = temp
                     Case numTypes.Octal
-                        temp = Convert.ToInt32(Me.Text, 8)
+                        temp = Convert.ToUInt32(Me.Text, 8)
                         retVal = temp
                     Case numTypes.Hexadecimal
-                        temp = Convert.ToInt32(Me.Text, 16)
+                        temp = Convert.ToUInt32(Me.Text, 16)
                         retVal = temp
                     Case numTypes.RealScientific, numTypes.RealEngineering, numTypes.RealFixed
                         retVal = Convert.ToDouble(Me.Text)
