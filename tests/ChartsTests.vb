@@ -56,6 +56,15 @@ Public Class ChartsTests
         GetType(Control).GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(w, New Object() {args})
     End Sub
 
+    ''' <summary>
+    ''' Whether the action ends within five seconds.
+    ''' </summary>
+    Private Shared Function EndsInTime(ByVal action As Threading.ThreadStart) As Boolean
+        Dim t As New Threading.Thread(action) With {.IsBackground = True}
+        t.Start()
+        Return t.Join(5000)
+    End Function
+
     Private Shared Function Render(ByVal w As IWidget) As Bitmap
         Dim c As Control = CType(w, Control)
         Dim b As New Bitmap(c.Width, c.Height)
@@ -119,6 +128,10 @@ Public Class ChartsTests
         w("ValidPoints") = 3
         Assert.Equal(Errors.ValueOutOfRange, WidgetManagement.GetLastError())
         Assert.Equal(2, w("ValidPoints"))
+        ' A value that auto-scales a negative range to zero leaves the tick spacing workable.
+        Scale(w, 1, 0, -1)
+        w("AutoScale") = True
+        Assert.True(EndsInTime(Sub() w("Value") = 0.0F))
         Close(w)
     End Sub
 
@@ -142,6 +155,13 @@ Public Class ChartsTests
         w("YData") = New Single() {7, 8, 9}
         Dim pts As List(Of PointF) = CType(Field(CType(Field(w, "m_traces"), IList)(1), "m_value"), List(Of PointF))
         Assert.Equal(New PointF(2, 8), pts(1))
+        ' A zero tick spacing seeds auto-scale with a zero range, where auto tick still ends.
+        w("CurrentAxis") = 1
+        w("AutoTick") = False
+        w("TickSpacing") = 0.0
+        w("AutoScale") = True
+        w("YData") = New Single() {4, 4, 4}
+        Assert.True(EndsInTime(Sub() w("AutoTick") = True))
         Close(w)
     End Sub
 
@@ -160,7 +180,10 @@ Public Class ChartsTests
         w("TickSpacing") = 0.5
         Assert.Equal("01:02:05", label.Invoke(w, New Object() {3725.0, [Enum].ToObject(fmt, 8), False}))
         Assert.Equal("3.7E+003", label.Invoke(w, New Object() {3725.0, [Enum].ToObject(fmt, 3), False}))
-        w("Logarithmic") = True
+        ' A linear range of 500 becomes 500 decades, more than a Double holds; the ticks still end.
+        w("Range") = 500.0
+        Assert.True(EndsInTime(Sub() w("Logarithmic") = True))
+        w("Range") = 1.0
         WidgetManagement.ClearLastError()
         w("Origin") = 0.0
         Assert.NotEqual(Errors.Success, WidgetManagement.GetLastError())
@@ -227,14 +250,17 @@ Public Class ChartsTests
         ' A click near the point (5, 5) of trace 1 moves marker 1 there.
         Dim g As Rectangle = Rect(w, "m_gridRect")
         Dim at As New Point(g.Left + g.Width \ 2 + 2, g.Top + g.Height \ 2 - 2)
-        Invoke(w, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, at.X, at.Y, 0))
+        Dim moved = StartTests.Events(Sub() Invoke(w, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, at.X, at.Y, 0)))
         Assert.Equal(5.0, w("Marker1X"))
+        Assert.Contains("MARKER1_MOVED", String.Join(" ", moved))
         ' In Ratio mode the marker 2 button selects marker 2 and steps it to trace 2's first point.
         w("Marker") = [Enum].ToObject(w.AttributeType("Marker"), 4)
         Dim m2 As Rectangle = Rect(w, "m_marker2Rect")
         Invoke(w, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, m2.X + 5, m2.Y + 5, 0))
         Assert.Equal(2, w("Marker2Trace"))
         Assert.Equal(3.0, w("Marker2X"))
+        w("Focus") = True
+        Assert.True(CType(w, Control).FindForm().Visible)
         WidgetManagement.SysQueueEvents = True
         Try
             Dim flushed As Long = WidgetManagement.SysFlushQueuedEvents

@@ -639,21 +639,20 @@ Partial Public Class WStripChart
             ' Update the "application focus" state in the form.
             '
             If (TypeOf ImmediateParentForm Is WidgetControl.ContainedForm) Then
-                ' ApplicationFocus is set to the opposite of value.
-                CType(ImmediateParentForm, WidgetControl.ContainedForm).ApplicationFocus = Not value
+                CType(ImmediateParentForm, WidgetControl.ContainedForm).ApplicationFocus = value
             End If
 
             '
             ' Set or clear the focus.
             '
-            If Not value Then
-                ' Clear focus.
+            If value Then
+                ' Set focus.
                 ImmediateParentForm.Show()
                 ' Both branches use ImmediateParentForm without a check, so the control must be on
                 ' a form.
                 MyBase.Focus()
             Else
-                ' Set focus.
+                ' Clear focus.
                 ImmediateParentForm.Hide()
                 WidgetControl.WidgetManagement.BPW_FocusHTBasicWindow()
             End If
@@ -3468,7 +3467,7 @@ Partial Public Class WStripChart
 
         ' A log X axis turns the result back from log10 with 10 ^ value.
         If m_XAxis.Logarithmic Then retval = New PointF(CType(Math.Pow(10, retval.X), Single), retval.Y)
-        If m_YAxis.Logarithmic Then retval = New PointF(retval.Y, CType(Math.Pow(10, retval.Y), Single))
+        If m_YAxis.Logarithmic Then retval = New PointF(retval.X, CType(Math.Pow(10, retval.Y), Single))
 
         Return retval
     End Function
@@ -3629,13 +3628,12 @@ Partial Public Class WStripChart
                 Dim marker As Integer = ChooseMarker(e.Location, e.Button = Windows.Forms.MouseButtons.Left)
                 Dim p As PointF = ClosestTracePoint(e.Location, marker)
                 If marker = 1 Then
-                    ' The fields are written directly, so a mouse move logs no MARKER1_MOVED or
-                    ' MARKER2_MOVED event, unlike keyboard moves.
-                    m_Marker1X = p.X
-                    m_Marker1Y = p.Y
+                    ' As with keyboard moves, the Y setter logs MARKER1_MOVED or MARKER2_MOVED.
+                    InternalMarker1X = p.X
+                    InternalMarker1Y = p.Y
                 Else
-                    m_Marker2X = p.X
-                    m_Marker2Y = p.Y
+                    InternalMarker2X = p.X
+                    InternalMarker2Y = p.Y
                 End If
                 Invalidate()
             End If

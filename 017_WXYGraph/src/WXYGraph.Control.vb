@@ -1246,11 +1246,11 @@ Partial Public Class WXYGraph
                 Dim markerNumber As Integer = ChooseMarker(e.Location, e.Button = MouseButtons.Left)
                 Dim closestPoint As PointF = ClosestTracePoint(e.Location, markerNumber)
                 If markerNumber = 1 Then
-                    m_Marker1X = closestPoint.X
-                    m_Marker1Y = closestPoint.Y
+                    InternalMarker1X = closestPoint.X
+                    InternalMarker1Y = closestPoint.Y
                 Else
-                    m_Marker2X = closestPoint.X
-                    m_Marker2Y = closestPoint.Y
+                    InternalMarker2X = closestPoint.X
+                    InternalMarker2Y = closestPoint.Y
                 End If
                 Invalidate()
             End If
