@@ -195,6 +195,16 @@ Public Class WSliderTests
             Assert.Equal(Errors.ValueOutOfRange, WidgetManagement.GetLastError())
             Assert.Equal(3S, s.Attribute("DecimalDigits"))
 
+            ' A scale with Maximum equal to Minimum still paints, in either orientation.
+            s.Attribute("Minimum") = 49.0
+            s.Attribute("Maximum") = 49.0
+            Render(s).Dispose()
+            s.Attribute("Orientation") = WSlider.WSlider.SliderOrientation.Horizontal
+            Render(s).Dispose()
+            s.Attribute("Orientation") = WSlider.WSlider.SliderOrientation.Vertical
+            s.Attribute("Maximum") = 100.0
+            s.Attribute("Minimum") = 0.0
+
             WidgetManagement.ClearLastError()
             s.Attribute("Logarithmic") = True
             s.Attribute("Value") = 0.0

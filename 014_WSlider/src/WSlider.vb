@@ -892,12 +892,13 @@ Public Class WSlider
             End If
         Else
             If m_horizontal Then
-                pos = m_trackRect.X + ((m_value - m_minimum) * Ratio())
+                ' Maximum equal to Minimum makes Ratio infinite; the thumb then stays at the start.
+                pos = m_trackRect.X + If(m_maximum = m_minimum, 0, (m_value - m_minimum) * Ratio())
                 Return New Rectangle(pos, 4, Me.FontHeight * 2, Me.ClientRectangle.Height - 8)
             Else
                 ' InvertedValue puts Maximum at the top of a vertical track and Minimum at the
                 ' bottom.
-                pos = m_trackRect.Y + (InvertedValue() * Ratio())
+                pos = m_trackRect.Y + If(m_maximum = m_minimum, 0, InvertedValue() * Ratio())
                 Return New Rectangle(4, pos, Me.ClientRectangle.Width - 8, Me.FontHeight * 2)
             End If
         End If
