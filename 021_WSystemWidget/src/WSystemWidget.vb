@@ -676,6 +676,8 @@ Public Class WSystemWidget
         Catch oom As OutOfMemoryException
             WidgetManagement.Report_Error(Errors.MemoryOverflow)
         Catch ex As Exception
+            ' A value that does not parse for its attribute's type stops the load here.
+            WidgetManagement.Report_Error(Errors.ImproperFileType)
         Finally
             ' Clearing the field makes ReadAnotherLine return an empty string once the load has
             ' finished.
