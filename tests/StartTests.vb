@@ -149,6 +149,16 @@ Public Class StartTests
         Assert.Equal({Errors.CannotLoadObjectFile}, reported.ToArray())
         Assert.Equal(New String() {"main", "main/ok"}, CType(s("*WidgetNames"), String()))
         Find("main/ok").FindForm().Close()
+        ' A value that does not parse for its attribute stops the load with an error.
+        Dim top As String = Unique("m")
+        IO.File.WriteAllLines(file, {"WIDGET 5:PANEL" & top.Length & ":" & top & " -1 100 100 300 200 1", "5:Widthwide", "4::END"})
+        reported.Clear()
+        AddHandler WidgetManagement.ErrorReported, handler
+        s("*Load") = file
+        RemoveHandler WidgetManagement.ErrorReported, handler
+        IO.File.Delete(file)
+        Assert.Equal({Errors.ImproperFileType}, reported.ToArray())
+        Find(top).FindForm().Close()
     End Sub
 
     <Fact>
@@ -356,6 +366,12 @@ Public Class StartTests
         WidgetManagement.ClearLastError()
         s("State") = 9
         Assert.Equal(Errors.ValueOutOfRange, WidgetManagement.GetLastError())
+        ' Fewer states than the current one take the button back to its first state.
+        s("State") = 2
+        s("States") = 2
+        Assert.Equal(0, s("State"))
+        s("Label") = "Stop"
+        Assert.Equal(New String() {"Stop", "B"}, CType(s("Labels"), String()))
         b.FindForm().Close()
     End Sub
 

@@ -710,6 +710,8 @@ Public Class WPushButton
                 Return
             End If
             m_States = value
+            ' A state past the new count goes back to the first, as a click past the last does.
+            If m_State >= value Then State = 0
             'Create a new array filled with values from array LABELS
             newLabels = CType(Array.CreateInstance(GetType(String), value), String())
             ' With no labels yet, every slot gets a generated name. States = 3 gives "Label 1",
