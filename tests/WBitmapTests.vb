@@ -76,7 +76,7 @@ Public Class WBitmapTests
         Next
         Dim xwd As String = Path.Combine(dir, "p.xwd")
         Using img As Image = Image.FromFile(Picture("q.bmp", ImageFormat.Bmp))
-            WBitmap.XWDLibrary.Write_XWD_File(img, xwd)
+            Assert.True(WBitmap.XWDLibrary.Write_XWD_File(img, xwd))
         End Using
         ' The header has window_width (field 20) before window_height (21), as the format has.
         Assert.Equal({40L, 30L}, {Header(xwd, 20), Header(xwd, 21)})
@@ -85,6 +85,29 @@ Public Class WBitmapTests
         Using shot As Bitmap = Snap(c)
             Assert.True(Near(Color.Red, shot.GetPixel(100, 100)))
             Assert.True(Near(Color.Blue, shot.GetPixel(20, 3)))
+        End Using
+        ' Rows longer than the width are read without their padding: here the width (field 4)
+        ' becomes 38 while bytes_per_line stays 40, and each row's last two bytes take the
+        ' top-left pixel's colour.
+        Dim b() As Byte = File.ReadAllBytes(xwd)
+        Dim start As Integer = b.Length - 40 * 30
+        b(4 * 4 + 3) = 38
+        For row As Integer = 0 To 29
+            b(start + row * 40 + 38) = b(start)
+            b(start + row * 40 + 39) = b(start)
+        Next
+        File.WriteAllBytes(xwd, b)
+        Using img As Bitmap = CType(WBitmap.XWDLibrary.read_xwd_file(xwd), Bitmap)
+            Assert.True(Near(Color.Red, img.GetPixel(0, 1)))
+        End Using
+        ' A file that another reader holds open, letting nobody write, still loads.
+        Dim heldFile As String = Path.Combine(dir, "h.bmp")
+        Using small As New Bitmap(10, 20)
+            small.Save(heldFile, ImageFormat.Bmp)
+        End Using
+        Using held As New FileStream(heldFile, FileMode.Open, FileAccess.Read, FileShare.Read)
+            s("BitmapFile") = heldFile
+            Assert.Equal(10, s("BitmapWidth"))
         End Using
         c.FindForm().Close()
     End Sub

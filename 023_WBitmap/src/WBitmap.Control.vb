@@ -604,9 +604,10 @@ Partial Public Class WBitmap
                     If m_bitmapFile.ToLower.EndsWith("xwd") Then
                         loaded = XWDLibrary.read_xwd_file(m_bitmapFile)
                     Else
-                        Dim fs As New FileStream(m_bitmapFile, FileMode.Open)
+                        ' The file is only read. The image reads from its stream for as long as it
+                        ' lives, so the stream is a copy in memory that stays open.
+                        Dim fs As New MemoryStream(File.ReadAllBytes(m_bitmapFile))
                         loaded = Image.FromStream(fs)
-                        fs.Close()
                     End If
 
                     If (m_image IsNot Nothing) Then

@@ -189,8 +189,8 @@ Public Class XWDLibrary
           Using brPixelData As New BinaryReader(fp_pixmap)
 
             ' Only 8 bits per pixel is decoded, so a 1-bit dump passes the check above but returns
-            ' Nothing. The product is taken as Long so large dimensions cannot overflow. Rows are
-            ' read back to back, each Width bytes long.
+            ' Nothing. The product is taken as Long so large dimensions cannot overflow. Each row
+            ' is bytes_per_line long, its Width pixel bytes followed by padding.
             If xwd_header.bits_per_pixel = 8 AndAlso _
                CLng(xwd_header.pixmap_width) * CLng(xwd_header.pixmap_height) <= fp_pixmap.Length - bitmap_base Then
               ' A zero width or height makes the Bitmap constructor throw, which leaves pic as
@@ -207,6 +207,7 @@ Public Class XWDLibrary
                                  row, _
                                  cmap(CInt(brPixelData.ReadByte())))
                 Next
+                brPixelData.ReadBytes(CInt(xwd_header.bytes_per_line - xwd_header.pixmap_width))
               Next
               pic = bmPic
             End If
@@ -240,12 +241,12 @@ Public Class XWDLibrary
     ' cheat the file.
     ' ==============================================================
     If Not picture Is Nothing Then
-      Using ms As New System.IO.MemoryStream
-        ' Going through GIF and reloading the stream gives a Format8bppIndexed bitmap with a
-        ' palette of at most 256 entries. Any other result is rejected by the check below.
-        picture.Save(ms, System.Drawing.Imaging.ImageFormat.Gif)
-        bmPic = New System.Drawing.Bitmap(ms)
-      End Using
+      ' The bitmap reads from this stream for as long as it lives, so the stream stays open.
+      Dim ms As New System.IO.MemoryStream
+      ' Going through GIF and reloading the stream gives a Format8bppIndexed bitmap with a
+      ' palette of at most 256 entries. Any other result is rejected by the check below.
+      picture.Save(ms, System.Drawing.Imaging.ImageFormat.Gif)
+      bmPic = New System.Drawing.Bitmap(ms)
 
     End If
 
@@ -380,6 +381,7 @@ Public Class XWDLibrary
 
         End Using
 
+        Return True
       End If
 
       Return False
