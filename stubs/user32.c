@@ -167,12 +167,12 @@ int HideCaret(void *hWnd)
     return w != NULL;
 }
 
-/* COMBOBOXINFO as WCombo declares it (stateButton is pointer-sized there). */
+/* COMBOBOXINFO in its native layout (stateButton is a 32-bit DWORD). */
 typedef struct { int32_t left, top, right, bottom; } RECT;
 typedef struct {
     int32_t cbSize;
     RECT rcItem, rcButton;
-    intptr_t stateButton;
+    int32_t stateButton;
     void *hwndCombo, *hwndItem, *hwndList;
 } COMBOBOXINFO;
 

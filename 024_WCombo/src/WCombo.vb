@@ -63,7 +63,7 @@ Public Class WCombo
         Public cbSize As Int32
         Public rcItem As RECT
         Public rcButton As RECT
-        Public stateButton As IntPtr
+        Public stateButton As Int32
         Public hwndCombo As IntPtr
         Public hwndEdit As IntPtr
         Public hwndList As IntPtr
