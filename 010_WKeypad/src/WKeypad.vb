@@ -1321,7 +1321,8 @@ Partial Public Class WKeypad
         End Select
         ' Whole-number types are range-checked here, after the conversion itself may already have
         ' thrown OverflowException for text beyond Int32 or UInt32.
-        If ConvertNumberToDouble(m_Number) < m_Minimum Or ConvertNumberToDouble(m_Number) > m_Maximum Then
+        Dim converted As Double = ConvertNumberToDouble(m_Number)
+        If converted < m_Minimum Or converted > m_Maximum Then
             Throw New OverflowException  'Number out of range
         End If
     End Sub

@@ -1168,7 +1168,8 @@ Public Class WNumber
                 m_Number.i64 = Convert.ToUInt32(Me.Text, 16)
                 m_Number.t = GetType(Long)
         End Select
-        If ConvertNumberToDouble(m_Number) < m_Minimum Or ConvertNumberToDouble(m_Number) > m_Maximum Then Throw New OverflowException()
+        Dim converted As Double = ConvertNumberToDouble(m_Number)
+        If converted < m_Minimum Or converted > m_Maximum Then Throw New OverflowException()
     End Sub
 
     Private Function ConvertCurrentTextToDouble() As Double
