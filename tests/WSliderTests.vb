@@ -204,6 +204,9 @@ Public Class WSliderTests
             s.Attribute("Orientation") = WSlider.WSlider.SliderOrientation.Vertical
             s.Attribute("Maximum") = 100.0
             s.Attribute("Minimum") = 0.0
+            ' Turning a linear scale linear again leaves its limits as they are.
+            s.Attribute("Logarithmic") = False
+            Assert.Equal(0.0, s.Attribute("Minimum"))
 
             WidgetManagement.ClearLastError()
             s.Attribute("Logarithmic") = True

@@ -664,14 +664,16 @@ Public Class WSlider
             Return m_logarithmic
         End Get
         Set(ByVal value As Boolean)
-            ' Even when logarithmic mode is switched off, values below 1 are raised to 1 so that
-            ' Log10 stays defined and non-negative. These direct field writes skip the CHANGED
-            ' event. The Minimum, Maximum and Value setters reject only values of 0 or less, so
-            ' values between 0 and 1 can still be set afterwards.
+            ' Switching logarithmic mode on raises values below 1 to 1 so that Log10 stays
+            ' defined and non-negative. These direct field writes skip the CHANGED event. The
+            ' Minimum, Maximum and Value setters reject only values of 0 or less, so values
+            ' between 0 and 1 can still be set afterwards.
             m_logarithmic = value
-            If m_maximum < 1 Then m_maximum = 1
-            If m_minimum < 1 Then m_minimum = 1
-            If m_value < 1 Then m_value = 1
+            If value Then
+                If m_maximum < 1 Then m_maximum = 1
+                If m_minimum < 1 Then m_minimum = 1
+                If m_value < 1 Then m_value = 1
+            End If
             Me.Invalidate()
         End Set
     End Property
