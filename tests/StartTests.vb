@@ -117,6 +117,18 @@ Public Class StartTests
 
         s("*Load") = file
         Assert.Equal(Errors.FileOrPathNotFound, WidgetManagement.GetLastError())
+        ' A pulldown menu moves up the children of its own window only.
+        IO.File.WriteAllLines(file, {
+            "WIDGET 5:PANEL3:mw1 -1 100 100 300 200 1", "4::END",
+            "WIDGET 13:PULLDOWN MENU4:file 0 0 0 50 20 1", "4::END",
+            "WIDGET 5:PANEL3:mw2 -1 500 100 300 200 1", "4::END",
+            "WIDGET 10:PUSHBUTTON2:ok 2 510 150 100 30 1", "4::END"})
+        s("*Load") = file
+        IO.File.Delete(file)
+        c = Find("mw2/ok")
+        Assert.Equal(c.Parent.PointToClient(WidgetManagement.GetClientWindow().PointToScreen(New Point(510, 150))), c.Location)
+        c.FindForm().Close()
+        Find("mw1").FindForm().Close()
     End Sub
 
     <Fact>

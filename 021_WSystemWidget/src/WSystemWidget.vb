@@ -754,6 +754,7 @@ Public Class WSystemWidget
                         containerForm.Location = New Point(widgetX, widgetY)
                         m_Forms.Add(widgNumber, containerForm)
                         m_currentForm = containerForm
+                        m_pdmAdjust = 0
                     Else
                         containerForm = m_currentForm
                         parentWidgetName = m_myWidgetList(parentid)
@@ -775,7 +776,7 @@ Public Class WSystemWidget
                     'A pulldown menu moves the following widgets down by the height of the menu
                     If (CreationExpression = "PULLDOWN MENU") Then
                         ' The pulldown's height is remembered and subtracted from Y for every
-                        ' child positioned after it, not only for this one.
+                        ' child positioned after it in its window, not only for this one.
                         Dim pdm As ToolStripMenuItem = TryCast(newWidget, ToolStripMenuItem)
                         m_pdmAdjust = pdm.Owner.Height
                     End If
