@@ -96,6 +96,13 @@ Public Class WBitmapTests
             b(start + row * 40 + 38) = b(start)
             b(start + row * 40 + 39) = b(start)
         Next
+        ' The colour table's low bytes become 0, as in a dump that keeps each colour's intensity
+        ' in the high byte.
+        For entry As Integer = 0 To CInt(Header(xwd, 19)) - 1
+            b(100 + entry * 12 + 5) = 0
+            b(100 + entry * 12 + 7) = 0
+            b(100 + entry * 12 + 9) = 0
+        Next
         File.WriteAllBytes(xwd, b)
         Using img As Bitmap = CType(WBitmap.XWDLibrary.read_xwd_file(xwd), Bitmap)
             Assert.True(Near(Color.Red, img.GetPixel(0, 1)))

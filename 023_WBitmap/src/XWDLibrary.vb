@@ -163,11 +163,11 @@ Public Class XWDLibrary
               fp_xwd.Seek(-11, SeekOrigin.Current)
               index -= 1
             Else
-              ' Color.FromArgb needs values from 0 to 255, so each 16-bit component is masked to
-              ' its low byte.
-              cmap(index) = Color.FromArgb((red And 255), _
-                                           (green And 255), _
-                                           (blue And 255))
+              ' Color.FromArgb needs values from 0 to 255, so each 16-bit component keeps its
+              ' high byte, which carries the intensity.
+              cmap(index) = Color.FromArgb((red >> 8), _
+                                           (green >> 8), _
+                                           (blue >> 8))
             End If
           Next
 
@@ -320,7 +320,7 @@ Public Class XWDLibrary
           Dim ent As XWDColor = Nothing
           With ent
             ' The format's colour values are 16-bit (0..65535): v * 257 scales 0..255 to them,
-            ' and the reader's And 255 still gives v back.
+            ' and the reader's high byte gives v back.
             .EntryNumber = SwapBytes(System.Convert.ToUInt32(loopIndex32))
             .Blue = SwapBytes(System.Convert.ToUInt16(col32.B * 257))
             .Red = SwapBytes(System.Convert.ToUInt16(col32.R * 257))
