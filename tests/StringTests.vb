@@ -54,6 +54,8 @@ Public Class StringTests
         Assert.Equal("one", s("S_TEXT"))
         s("A_TEXT") = New String() {"a", "b"}
         Assert.Equal("b", w.Text)
+        s("A_TEXT") = New String() {}
+        Assert.Equal("", w.Text)
         s("Multiline") = True
         s("Value") = New StringOrStringArray(New String() {"a", "b"})
         Assert.Equal(New String() {"a", "b"}, CType(s("A_TEXT"), String()))
@@ -140,6 +142,10 @@ Public Class StringTests
         Assert.Equal(5, s("LineLength"))
         Assert.Equal(Errors.ValueOutOfRange, LastError(Sub() s("LineNumber") = 3))
         Assert.Equal(2, s("LineNumber"))
+        ' A line above the last one reads without its line break.
+        s("LineNumber") = 1
+        Assert.Equal("second", s("Line"))
+        Assert.Equal(6, s("LineLength"))
         w.FindForm().Close()
     End Sub
 

@@ -640,7 +640,8 @@ Public Class WString
             thisLine = GetLineFromCharIndex(startIndex)
             stopIndex = SelectionStart
             ' Walks forward from the caret until the index falls on the next line or reaches the
-            ' end of the text. The count from the line start becomes the selection length.
+            ' end of the text. The count from the line start becomes the selection length, and
+            ' the line break it takes in is trimmed from the result.
             While GetLineFromCharIndex(stopIndex) = thisLine And stopIndex < TextLength
                 stopIndex = stopIndex + 1
             End While
@@ -652,7 +653,7 @@ Public Class WString
             ' MyBase is used so the negative-value check in the SelectionLength override is
             ' skipped for this internal selection.
             MyBase.SelectionLength() = stopIndex
-            result = MyBase.SelectedText
+            result = MyBase.SelectedText.TrimEnd(ControlChars.Cr, ControlChars.Lf)
             SelectionStart = selStart
             MyBase.SelectionLength() = selLen
 
@@ -845,7 +846,7 @@ Public Class WString
         End Get
         Set(ByVal Value As WidgetControl.StringOrStringArray)
             ' An array value sets the lines in multiline mode, limited to c_MaxNumLines entries.
-            ' In single-line mode only the last element is used.
+            ' In single-line mode only the last element is used, and an empty array empties it.
             If Value.t Is GetType(System.String) Then
                 Text = Value.s
             Else
@@ -857,7 +858,7 @@ Public Class WString
                         MyBase.Lines = Value.a
                     End If
                 Else
-                    Text = Value.a(Value.a.Length - 1)
+                    Text = If(Value.a.Length = 0, "", Value.a(Value.a.Length - 1))
                 End If
             End If
             If Text.Length > c_MaxTextLength Then
