@@ -87,6 +87,13 @@ Public Class ChartsTests
         w("TraceLabel") = "second"
         Assert.Equal(1, CInt(Field(w, "m_traceLines")))
         Assert.True(Rect(w, "m_traceLabelRect").Bottom < Rect(w, "m_gridRect").Top)
+        ' A legend cell 11 pixels wide still draws the point symbols and ends. The width goes back
+        ' before the check, so that no later paint meets the narrow cell.
+        Dim wide As Integer = CInt(w("Width"))
+        w("Width") = wide - Rect(w, "m_traceLabelRect").Width + 11
+        Dim ends As Boolean = EndsInTime(Sub() Render(w).Dispose())
+        w("Width") = wide
+        Assert.True(ends)
         Feed(w, 2, New Single() {1, 2, 3}, New Single() {4, 5, 6})
         w("PointCapacity") = 2L
         Assert.Equal(3, w("ValidPoints"))
@@ -170,8 +177,13 @@ Public Class ChartsTests
         Dim w As IWidget = Make(name)
         Dim label As MethodInfo = w.GetType().GetMethod("GetTickLabel")
         Dim fmt As Type = label.GetParameters()(1).ParameterType
+        Dim majors As Func(Of Double()) = Function() CType(Field(Field(w, "m_currentAxis"), "m_majorTicks"), Double())
         Scale(w, 0, 0, 10000)
         Assert.True(CDbl(w("TickSpacing")) > 100)
+        ' A range so small that the grid holds billions of spacings still gets its ticks.
+        w("Range") = 0.0000001
+        Assert.True(majors().Length > 1 AndAlso majors().Max() <= 0.0000001)
+        w("Range") = 10000.0
         w("Range") = 1.0
         w("AutoTick") = False
         w("TickSpacing") = 0.001
@@ -184,6 +196,9 @@ Public Class ChartsTests
         w("Range") = 500.0
         Assert.True(EndsInTime(Sub() w("Logarithmic") = True))
         w("Range") = 1.0
+        ' Log ticks fall on whole decades whatever the origin.
+        w("Origin") = 5.0
+        Assert.Contains(10.0, majors())
         WidgetManagement.ClearLastError()
         w("Origin") = 0.0
         Assert.NotEqual(Errors.Success, WidgetManagement.GetLastError())
@@ -223,6 +238,17 @@ Public Class ChartsTests
             Assert.Equal(Color.Yellow.ToArgb(), b.GetPixel(g.Left + 3, g.Top + 3).ToArgb())
             Assert.Equal(Color.Blue.ToArgb(), b.GetPixel(line, g.Top + 3).ToArgb())
         End Using
+        ' A trace at half height is drawn until TraceVisible hides it.
+        Feed(w, 1, New Single() {1, 9}, New Single() {0.5F, 0.5F})
+        w("TracePen") = Color.Red
+        Dim traced As Func(Of Boolean) = Function()
+                                             Using b As Bitmap = Render(w)
+                                                 Return Enumerable.Range(g.Top + g.Height \ 2 - 2, 5).Any(Function(y) b.GetPixel(g.Left + g.Width \ 4, y).ToArgb() = Color.Red.ToArgb())
+                                             End Using
+                                         End Function
+        Assert.True(traced())
+        w("TraceVisible") = False
+        Assert.False(traced())
         w("Appearance") = WidgetControl.Appearance.Standard
         Using b As Bitmap = Render(w)
             Assert.NotEqual(Color.Yellow.ToArgb(), b.GetPixel(g.Left + 3, g.Top + 3).ToArgb())
@@ -240,6 +266,16 @@ Public Class ChartsTests
         w("TraceCount") = 2
         Scale(w, 0, 0, 10)
         Scale(w, 1, 0, 10)
+        ' While the marker's trace holds no points, a click in the grid sends it to the origin.
+        Dim empty As Rectangle = Rect(w, "m_gridRect")
+        Invoke(w, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, empty.Left + empty.Width \ 2, empty.Top + empty.Height \ 2, 0))
+        Assert.Equal(0.0, w("Marker1X"))
+        ' Its button steps marker 1 onto the other empty trace, and the marker stays where it is.
+        w("Marker") = [Enum].ToObject(w.AttributeType("Marker"), 1)
+        Dim m1 As Rectangle = Rect(w, "m_marker1Rect")
+        Invoke(w, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, m1.X + 5, m1.Y + 5, 0))
+        Assert.Equal(2, w("Marker1Trace"))
+        w("Marker1Trace") = 1
         Feed(w, 1, New Single() {2, 5, 8}, New Single() {2, 5, 8})
         Feed(w, 2, New Single() {3, 6}, New Single() {9, 1})
         w("Marker1Trace") = 3
@@ -271,6 +307,10 @@ Public Class ChartsTests
         Finally
             WidgetManagement.SysQueueEvents = False
         End Try
+        ' Dropping trace 2 moves marker 2 back to trace 1, and the chart still paints.
+        w("TraceCount") = 1
+        Assert.Equal(1, w("Marker2Trace"))
+        Render(w).Dispose()
         Close(w)
     End Sub
 

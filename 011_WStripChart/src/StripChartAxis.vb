@@ -213,9 +213,10 @@ Friend Class StripChartAxis
         Try
             If m_logarithmic Then
                 '    Update axis ticks for logarithmic axes
-                Dim logBase As Double = System.Math.Log10(m_origin) - 1.0#
+                Dim logBase As Double = System.Math.Floor(System.Math.Log10(m_origin)) - 1.0#
                 ' Example: origin 1 and range 2 decades give logTop = log10(101), about 2.004, so
-                ' decades -1 to 2 are laid out.
+                ' decades -1 to 2 are laid out. The base is a whole decade, so an origin of 5
+                ' starts at decade -1 too and the ticks fall on 1, 10, 100 and so on.
                 Dim logTop As Double = System.Math.Log10(m_origin + GetRange())
                 Dim majorTicks As New List(Of Double)
                 Dim minorTicks As New List(Of Double)
@@ -241,9 +242,9 @@ Friend Class StripChartAxis
                     minorTicks.ToArray.CopyTo(Me.m_minorTicks, 0)
                 End If
             Else
-                ' Only a capacity hint. An exception raised while the lists are built leaves the
-                ' previous arrays unchanged.
-                Dim majorTicks As New List(Of Double)(CInt(m_Size.Y / m_tickSpacing) + 1)
+                ' Only a capacity hint: the number of spacings in the range. An exception raised
+                ' while the lists are built leaves the previous arrays unchanged.
+                Dim majorTicks As New List(Of Double)(CInt(Math.Abs(m_range / m_tickSpacing)) + 1)
                 Dim minorTicks As New List(Of Double)(majorTicks.Capacity * m_minorTickCount)
                 Dim minorSpacing As Double = m_tickSpacing / (m_minorTickCount + 1)
                 ' The start aligns ticks to tickOrigin plus multiples of the spacing. Example:

@@ -1037,7 +1037,7 @@ Partial Public Class WStripChart
         End Get
         Set(ByVal value As Integer)
             ' This is 1-based and checked against the current TraceCount. Reducing TraceCount
-            ' later does not change it.
+            ' below it later moves the marker to trace 1.
             If value < 1 Or value > m_traces.Count Then
                 WidgetManagement.Report_Error(Errors.ValueOutOfRange)
                 Exit Property
@@ -1366,6 +1366,9 @@ Partial Public Class WStripChart
             If m_currentTrace IsNot Nothing AndAlso Not newlist.Contains(m_currentTrace) Then
                 m_currentTrace = Nothing
             End If
+            ' A marker on a dropped trace goes back to trace 1, as stepping past the last does.
+            If m_Marker1Trace > value Then m_Marker1Trace = 1
+            If m_Marker2Trace > value Then m_Marker2Trace = 1
 
             ' The same list instance is refilled rather than replaced.
             m_traces.Clear()
@@ -2080,7 +2083,7 @@ Partial Public Class WStripChart
         Private m_TracePen As System.Drawing.Color = Color.Black
         Public TrueTracePen As New Pen(Color.Black)
         Public TrueTraceBrush As System.Drawing.Brush = New SolidBrush(Color.Black)
-        Public TraceVisible As Boolean
+        Public TraceVisible As Boolean = True
 
 
         'The m_Value values are stored in pass-length adjusted values
@@ -2932,7 +2935,7 @@ Partial Public Class WStripChart
         'Draw the trace data (note traces are always displayed against the x axis)
         For Each trace As StripChartTrace In m_traces
             ' Traces go on top of the grid, and pointers go on top of the traces.
-            DrawTrace(g, trace)
+            If trace.TraceVisible Then DrawTrace(g, trace)
         Next
 
         'Draw the two  marker pointers
@@ -3068,7 +3071,8 @@ Partial Public Class WStripChart
 
                             ' Symbols sit a quarter of the inner width apart, so a 90-pixel label
                             ' gives a step of 20 and five symbols at offsets 5, 25, 45, 65 and 85.
-                            For bx As Integer = labelrect.Left + 5 To labelrect.Right - 5 Step CInt((labelrect.Width - 10) / 4)
+                            ' The step is at least 1, so a label of 10 to 12 pixels still ends.
+                            For bx As Integer = labelrect.Left + 5 To labelrect.Right - 5 Step Math.Max(1, CInt((labelrect.Width - 10) / 4))
                                 g.DrawImage(p.PointImage, New Rectangle(bx, labelrect.Bottom - 5, 6, 6), 0, 0, 6, 6, GraphicsUnit.Pixel, srcImageAttr)
                             Next
                         End If
@@ -3317,11 +3321,13 @@ Partial Public Class WStripChart
         Else
             t = m_traces(m_Marker2Trace - 1)
         End If
+        ' As with the Home key, a trace with no points sends the marker to the origin.
+        If t.ValidPoints = 0 Then Return New PointF(CType(m_XAxis.Origin, Single), CType(m_YAxis.Origin, Single))
 
         'Find closest point
         Dim closestIndex As Integer = 0
         ' Distance is measured in screen pixels. Index 0 is the starting candidate even when it is
-        ' off screen, and the trace must hold at least one point because Values(0) is read.
+        ' off screen.
         For Each i As Integer In t.GetVisiblePoints(m_XAxis.GetRange(), m_XAxis.Origin)
             If SquaredDistance(point, GraphPointToScreenPoint(t.Values(i))) < SquaredDistance(point, GraphPointToScreenPoint(t.Values(closestIndex))) Then
                 closestIndex = i
@@ -3492,10 +3498,12 @@ Partial Public Class WStripChart
                     Else
                         m_Marker1Trace = 1
                     End If
-                    ' The newly chosen trace must hold at least one point, because Values(0) is
-                    ' read without a check. The Y setter logs the moved event, once per move.
-                    InternalMarker1X = m_traces(m_Marker1Trace - 1).Values(0).X
-                    InternalMarker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                    ' On a trace with no points the marker stays where it is. The Y setter logs the
+                    ' moved event, once per move.
+                    If m_traces(m_Marker1Trace - 1).ValidPoints > 0 Then
+                        InternalMarker1X = m_traces(m_Marker1Trace - 1).Values(0).X
+                        InternalMarker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                    End If
                     Invalidate()
                 Case 2
                     'Increment Marker2Trace
@@ -3504,8 +3512,10 @@ Partial Public Class WStripChart
                     Else
                         m_Marker2Trace = 1
                     End If
-                    InternalMarker2X = m_traces(m_Marker2Trace - 1).Values(0).X
-                    InternalMarker2Y = m_traces(m_Marker2Trace - 1).Values(0).Y
+                    If m_traces(m_Marker2Trace - 1).ValidPoints > 0 Then
+                        InternalMarker2X = m_traces(m_Marker2Trace - 1).Values(0).X
+                        InternalMarker2Y = m_traces(m_Marker2Trace - 1).Values(0).Y
+                    End If
                     Invalidate()
                 Case 3
                     ' Toggle between the two types of label display for delta or ratio marker
@@ -3616,7 +3626,7 @@ Partial Public Class WStripChart
 
     ''' <summary>
     ''' Clicks in the grid move a marker. Clicks on a marker's pointer button select it, step it to
-    ''' another trace and move it to that trace's first point.
+    ''' another trace and move it to that trace's first point, if it has one.
     ''' </summary>
     Private Sub WStripChart_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseClick
 
@@ -3655,8 +3665,10 @@ Partial Public Class WStripChart
                             Else
                                 m_Marker1Trace = 1
                             End If
-                            m_Marker1X = m_traces(m_Marker1Trace - 1).Values(0).X
-                            m_Marker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                            If m_traces(m_Marker1Trace - 1).ValidPoints > 0 Then
+                                m_Marker1X = m_traces(m_Marker1Trace - 1).Values(0).X
+                                m_Marker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                            End If
                             Invalidate()
                         End If
                     ElseIf Marker = StripChartGraphMarker.Two Then
@@ -3667,8 +3679,10 @@ Partial Public Class WStripChart
                             Else
                                 m_Marker1Trace = 1
                             End If
-                            m_Marker1X = m_traces(m_Marker1Trace - 1).Values(0).X
-                            m_Marker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                            If m_traces(m_Marker1Trace - 1).ValidPoints > 0 Then
+                                m_Marker1X = m_traces(m_Marker1Trace - 1).Values(0).X
+                                m_Marker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                            End If
                             Invalidate()
                         ElseIf m_marker2Rect.Contains(e.Location) Then
                             m_selectedMarker = 2
@@ -3677,8 +3691,10 @@ Partial Public Class WStripChart
                             Else
                                 m_Marker2Trace = 1
                             End If
-                            m_Marker2X = m_traces(m_Marker2Trace - 1).Values(0).X
-                            m_Marker2Y = m_traces(m_Marker2Trace - 1).Values(0).Y
+                            If m_traces(m_Marker2Trace - 1).ValidPoints > 0 Then
+                                m_Marker2X = m_traces(m_Marker2Trace - 1).Values(0).X
+                                m_Marker2Y = m_traces(m_Marker2Trace - 1).Values(0).Y
+                            End If
                             Invalidate()
                         End If
                     ElseIf Marker = StripChartGraphMarker.Delta Then
@@ -3689,8 +3705,10 @@ Partial Public Class WStripChart
                             Else
                                 m_Marker1Trace = 1
                             End If
-                            m_Marker1X = m_traces(m_Marker1Trace - 1).Values(0).X
-                            m_Marker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                            If m_traces(m_Marker1Trace - 1).ValidPoints > 0 Then
+                                m_Marker1X = m_traces(m_Marker1Trace - 1).Values(0).X
+                                m_Marker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                            End If
                             Invalidate()
                         ElseIf m_marker2Rect.Contains(e.Location) Then
                             m_selectedMarker = 2
@@ -3699,8 +3717,10 @@ Partial Public Class WStripChart
                             Else
                                 m_Marker2Trace = 1
                             End If
-                            m_Marker2X = m_traces(m_Marker2Trace - 1).Values(0).X
-                            m_Marker2Y = m_traces(m_Marker2Trace - 1).Values(0).Y
+                            If m_traces(m_Marker2Trace - 1).ValidPoints > 0 Then
+                                m_Marker2X = m_traces(m_Marker2Trace - 1).Values(0).X
+                                m_Marker2Y = m_traces(m_Marker2Trace - 1).Values(0).Y
+                            End If
                             Invalidate()
                         ElseIf m_marker3Rect.Contains(e.Location) Then
                             ' Clicking the readout switches Delta to Ratio, and the Ratio branch
@@ -3718,8 +3738,10 @@ Partial Public Class WStripChart
                                 m_Marker1Trace = 1
                             End If
                             Invalidate()
-                            m_Marker1X = m_traces(m_Marker1Trace - 1).Values(0).X
-                            m_Marker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                            If m_traces(m_Marker1Trace - 1).ValidPoints > 0 Then
+                                m_Marker1X = m_traces(m_Marker1Trace - 1).Values(0).X
+                                m_Marker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                            End If
                         ElseIf m_marker2Rect.Contains(e.Location) Then
                             m_selectedMarker = 2
                             If m_Marker2Trace < m_traces.Count Then
@@ -3727,8 +3749,10 @@ Partial Public Class WStripChart
                             Else
                                 m_Marker2Trace = 1
                             End If
-                            m_Marker2X = m_traces(m_Marker2Trace - 1).Values(0).X
-                            m_Marker2Y = m_traces(m_Marker2Trace - 1).Values(0).Y
+                            If m_traces(m_Marker2Trace - 1).ValidPoints > 0 Then
+                                m_Marker2X = m_traces(m_Marker2Trace - 1).Values(0).X
+                                m_Marker2Y = m_traces(m_Marker2Trace - 1).Values(0).Y
+                            End If
                             Invalidate()
                         ElseIf m_marker3Rect.Contains(e.Location) Then
                             m_selectedMarker = 3

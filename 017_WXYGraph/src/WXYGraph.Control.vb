@@ -756,7 +756,7 @@ Partial Public Class WXYGraph
         End If
 
         For Each graphTrace As XYGraphTrace In m_traces
-            DrawTrace(g, graphTrace)
+            If graphTrace.TraceVisible Then DrawTrace(g, graphTrace)
         Next
 
         DrawMarkerPointers(g)
@@ -845,7 +845,8 @@ Partial Public Class WXYGraph
                             colorMap.OldColor = Color.Black
                             colorMap.NewColor = graphTrace.TracePen
                             imageAttr.SetRemapTable(New System.Drawing.Imaging.ColorMap() {colorMap})
-                            For left As Integer = labelRect.Left + 5 To labelRect.Right - 5 Step CInt((labelRect.Width - 10) / 4)
+                            ' The step is at least 1, so a label of 10 to 12 pixels still ends.
+                            For left As Integer = labelRect.Left + 5 To labelRect.Right - 5 Step Math.Max(1, CInt((labelRect.Width - 10) / 4))
                                 g.DrawImage(graphTrace.PointImage, New Rectangle(left, labelRect.Bottom - 5, 6, 6), 0, 0, 6, 6, GraphicsUnit.Pixel, imageAttr)
                             Next
                         End If
@@ -1028,6 +1029,8 @@ Partial Public Class WXYGraph
         Else
             selectedTrace = m_traces(m_Marker2Trace - 1)
         End If
+        ' As with the Home key, a trace with no points sends the marker to the origin.
+        If selectedTrace.ValidPoints = 0 Then Return New PointF(CSng(m_XAxis.Origin), CSng(m_YAxis.Origin))
 
         closestIndex = 0
         For Each index As Integer In selectedTrace.GetVisiblePoints(m_XAxis.GetRange(), m_XAxis.Origin)
@@ -1153,8 +1156,10 @@ Partial Public Class WXYGraph
                     Else
                         m_Marker1Trace = 1
                     End If
-                    InternalMarker1X = m_traces(m_Marker1Trace - 1).Values(0).X
-                    InternalMarker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                    If m_traces(m_Marker1Trace - 1).ValidPoints > 0 Then
+                        InternalMarker1X = m_traces(m_Marker1Trace - 1).Values(0).X
+                        InternalMarker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                    End If
                     Invalidate()
                 Case 2
                     If m_Marker2Trace < m_traces.Count Then
@@ -1162,8 +1167,10 @@ Partial Public Class WXYGraph
                     Else
                         m_Marker2Trace = 1
                     End If
-                    InternalMarker2X = m_traces(m_Marker2Trace - 1).Values(0).X
-                    InternalMarker2Y = m_traces(m_Marker2Trace - 1).Values(0).Y
+                    If m_traces(m_Marker2Trace - 1).ValidPoints > 0 Then
+                        InternalMarker2X = m_traces(m_Marker2Trace - 1).Values(0).X
+                        InternalMarker2Y = m_traces(m_Marker2Trace - 1).Values(0).Y
+                    End If
                     Invalidate()
                 Case 3
                     If m_Marker = XYGraphGraphMarker.Delta Then
@@ -1266,8 +1273,10 @@ Partial Public Class WXYGraph
                         Else
                             m_Marker1Trace = 1
                         End If
-                        m_Marker1X = m_traces(m_Marker1Trace - 1).Values(0).X
-                        m_Marker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                        If m_traces(m_Marker1Trace - 1).ValidPoints > 0 Then
+                            m_Marker1X = m_traces(m_Marker1Trace - 1).Values(0).X
+                            m_Marker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                        End If
                         Invalidate()
                     End If
                 ElseIf Marker = XYGraphGraphMarker.Two Then
@@ -1278,8 +1287,10 @@ Partial Public Class WXYGraph
                         Else
                             m_Marker1Trace = 1
                         End If
-                        m_Marker1X = m_traces(m_Marker1Trace - 1).Values(0).X
-                        m_Marker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                        If m_traces(m_Marker1Trace - 1).ValidPoints > 0 Then
+                            m_Marker1X = m_traces(m_Marker1Trace - 1).Values(0).X
+                            m_Marker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                        End If
                         Invalidate()
                     ElseIf m_marker2Rect.Contains(e.Location) Then
                         m_selectedMarker = 2
@@ -1288,8 +1299,10 @@ Partial Public Class WXYGraph
                         Else
                             m_Marker2Trace = 1
                         End If
-                        m_Marker2X = m_traces(m_Marker2Trace - 1).Values(0).X
-                        m_Marker2Y = m_traces(m_Marker2Trace - 1).Values(0).Y
+                        If m_traces(m_Marker2Trace - 1).ValidPoints > 0 Then
+                            m_Marker2X = m_traces(m_Marker2Trace - 1).Values(0).X
+                            m_Marker2Y = m_traces(m_Marker2Trace - 1).Values(0).Y
+                        End If
                         Invalidate()
                     End If
                 ElseIf Marker = XYGraphGraphMarker.Delta Then
@@ -1300,8 +1313,10 @@ Partial Public Class WXYGraph
                         Else
                             m_Marker1Trace = 1
                         End If
-                        m_Marker1X = m_traces(m_Marker1Trace - 1).Values(0).X
-                        m_Marker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                        If m_traces(m_Marker1Trace - 1).ValidPoints > 0 Then
+                            m_Marker1X = m_traces(m_Marker1Trace - 1).Values(0).X
+                            m_Marker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                        End If
                         Invalidate()
                     ElseIf m_marker2Rect.Contains(e.Location) Then
                         m_selectedMarker = 2
@@ -1310,8 +1325,10 @@ Partial Public Class WXYGraph
                         Else
                             m_Marker2Trace = 1
                         End If
-                        m_Marker2X = m_traces(m_Marker2Trace - 1).Values(0).X
-                        m_Marker2Y = m_traces(m_Marker2Trace - 1).Values(0).Y
+                        If m_traces(m_Marker2Trace - 1).ValidPoints > 0 Then
+                            m_Marker2X = m_traces(m_Marker2Trace - 1).Values(0).X
+                            m_Marker2Y = m_traces(m_Marker2Trace - 1).Values(0).Y
+                        End If
                         Invalidate()
                     ElseIf m_marker3Rect.Contains(e.Location) Then
                         m_selectedMarker = 3
@@ -1327,8 +1344,10 @@ Partial Public Class WXYGraph
                             m_Marker1Trace = 1
                         End If
                         Invalidate()
-                        m_Marker1X = m_traces(m_Marker1Trace - 1).Values(0).X
-                        m_Marker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                        If m_traces(m_Marker1Trace - 1).ValidPoints > 0 Then
+                            m_Marker1X = m_traces(m_Marker1Trace - 1).Values(0).X
+                            m_Marker1Y = m_traces(m_Marker1Trace - 1).Values(0).Y
+                        End If
                     ElseIf m_marker2Rect.Contains(e.Location) Then
                         m_selectedMarker = 2
                         If m_Marker2Trace < m_traces.Count Then
@@ -1336,8 +1355,10 @@ Partial Public Class WXYGraph
                         Else
                             m_Marker2Trace = 1
                         End If
-                        m_Marker2X = m_traces(m_Marker2Trace - 1).Values(0).X
-                        m_Marker2Y = m_traces(m_Marker2Trace - 1).Values(0).Y
+                        If m_traces(m_Marker2Trace - 1).ValidPoints > 0 Then
+                            m_Marker2X = m_traces(m_Marker2Trace - 1).Values(0).X
+                            m_Marker2Y = m_traces(m_Marker2Trace - 1).Values(0).Y
+                        End If
                         Invalidate()
                     ElseIf m_marker3Rect.Contains(e.Location) Then
                         m_selectedMarker = 3

@@ -799,6 +799,9 @@ Partial Public Class WXYGraph
             If m_currentTrace IsNot Nothing AndAlso Not existingTraces.Contains(m_currentTrace) Then
                 m_currentTrace = Nothing
             End If
+            ' A marker on a dropped trace goes back to trace 1, as stepping past the last does.
+            If m_Marker1Trace > value Then m_Marker1Trace = 1
+            If m_Marker2Trace > value Then m_Marker2Trace = 1
 
             m_traces.Clear()
             m_traces.AddRange(existingTraces)
@@ -1572,11 +1575,11 @@ Partial Public Class WXYGraph
                 If Logarithmic Then
                     'Find the number of decades
                     Dim decade As Double
-                    ' Ticks are generated one decade below the origin up to the decade holding
-                    ' origin + GetRange(). Multiplier 10 at decade d lands on 10^(d+1). For
+                    ' Ticks are generated from the decade below the one holding the origin up to
+                    ' the decade holding origin + GetRange(), so they fall on whole decades. Multiplier 10 at decade d lands on 10^(d+1). For
                     ' example, origin 1, a range of 2 decades and LogTicks 4 give decades -1 to 2
                     ' and majors 0.3, 1, 3, 10, 30, 100, 300 and 1000.
-                    decade = Math.Log10(m_origin) - 1
+                    decade = Math.Floor(Math.Log10(m_origin)) - 1
                     Dim upperLimit As Double
                     upperLimit = Math.Log10(m_origin + GetRange())
 
@@ -1610,7 +1613,7 @@ Partial Public Class WXYGraph
                 End If
 
                 'Create major ticks
-                Dim majorTickList As New List(Of Double)(CInt(m_Size.Y / m_tickSpacing) + 1)
+                Dim majorTickList As New List(Of Double)(CInt(Math.Abs(m_range / m_tickSpacing)) + 1)
                 Dim minorTickList As New List(Of Double)(majorTickList.Capacity * m_minorTickCount)
                 Dim minorSpacing As Double = m_tickSpacing / (m_minorTickCount + 1)
 
@@ -1762,7 +1765,7 @@ Partial Public Class WXYGraph
 
         Public TrueTracePen As New System.Drawing.Pen(Drawing.Color.Black)
         Public TrueTraceBrush As System.Drawing.Brush = New SolidBrush(Drawing.Color.Black)
-        Public TraceVisible As Boolean
+        Public TraceVisible As Boolean = True
 
         Private m_xdata() As Single = {}
         Private m_yData() As Single = {}
