@@ -1576,9 +1576,10 @@ Partial Public Class WXYGraph
                     'Find the number of decades
                     Dim decade As Double
                     ' Ticks are generated from the decade below the one holding the origin up to
-                    ' the decade holding origin + GetRange(), so they fall on whole decades. Multiplier 10 at decade d lands on 10^(d+1). For
-                    ' example, origin 1, a range of 2 decades and LogTicks 4 give decades -1 to 2
-                    ' and majors 0.3, 1, 3, 10, 30, 100, 300 and 1000.
+                    ' the decade holding origin + GetRange(), so they fall on whole decades.
+                    ' Multiplier 10 at decade d lands on 10^(d+1). For example, origin 1, a range
+                    ' of 2 decades and LogTicks 4 give decades -1 to 2 and majors 0.3, 1, 3, 10,
+                    ' 30, 100, 300 and 1000.
                     decade = Math.Floor(Math.Log10(m_origin)) - 1
                     Dim upperLimit As Double
                     upperLimit = Math.Log10(m_origin + GetRange())
